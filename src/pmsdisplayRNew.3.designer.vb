@@ -1,0 +1,57 @@
+Partial Class pmsdisplayRNew
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents mnuaccountbookssalesaccount As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuaccountbookssalecreditregister As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuaccountbookssaleparty As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AdjustToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents UnAdjustToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AllToolStripMenuItem4 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AdjustToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents UnAdjustToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AllToolStripMenuItem5 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator31 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator32 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator33 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents GSTLedgerToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents ElectronicCashLedgerToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents ElectronicCreditLedgerOfRegisteredPersonToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents ElectronicLiabilityRegisterOfRegisteredPersonToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents GSTReportToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator48 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripBtnMail As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator51 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents dg As System.Windows.Forms.DataGridView
+    Friend WithEvents ReffByToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuSpecialReport As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PurchaseReportToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents StockReportToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ShortListToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents ReportsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFavorite As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuFav1 As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFrequent As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFre1 As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents AreaToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents HeadQuaterToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents DiscountToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents SchemeToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents BillWiseToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents ProductWiseToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents CompanyWiseToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents SummaryToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents CommissionProductToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents CommissionToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents ProductDetailToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents CompanyWiseToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents CurrentToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents SupplierToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents SupplierAnalysisToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents pnlMenuArrangement As System.Windows.Forms.Panel
+    Friend WithEvents PictureBox3 As System.Windows.Forms.PictureBox
+    Friend WithEvents lblCallHelp As System.Windows.Forms.Label
+    Public WithEvents RegularCustomerToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents PurchaseOrderToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+End Class
