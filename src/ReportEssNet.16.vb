@@ -20,7 +20,7 @@ Partial Public Class ReportEssNet
                                             ByVal constring As String, _
                                             ByVal UseReportDateUniv As Object, _
                                             ByVal cddt1 As Date, ByVal cddt2 As Date, _
-                                            ByVal DispStack _
+                                            ByVal DispStack As Object _
                                             , ByVal DispRecord(,) As Object _
                                             , ByVal LoginOperator As String _
                                             , Optional ByVal RptMenuPath As String = "" _

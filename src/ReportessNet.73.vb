@@ -128,10 +128,10 @@ Partial Public Class ReportEssNet
     End Sub
     Public Function MonthlyRegCustMissing_Main(ByVal myform As Object, _
                     ByVal constring As String, _
-                    ByVal UseReportDateUniv, _
+                    ByVal UseReportDateUniv As Object, _
                     ByVal cddt1 As DateTime, _
                     ByVal cddt2 As DateTime, _
-                    ByVal DispStack, _
+                    ByVal DispStack As Object, _
                     ByVal dispRecord(,) As Object, _
                     ByVal LoginOperator As String, _
                     Optional ByVal RptMenuPath As String = "", _

@@ -1,0 +1,3 @@
+Public Class AS_FrmPopUp
+    Inherits System.Windows.Forms.Form
+End Class

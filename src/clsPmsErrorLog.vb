@@ -1,0 +1,2 @@
+Public Class clsPmsErrorLog
+End Class

@@ -1,0 +1,72 @@
+Imports System.IO
+Imports Mono.Data.Sqlite
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' A fresh data folder made from src/Database/pms.sql, with the test's own rows, and the dialogs
+''' a report opens answered as a user would.
+''' </summary>
+Module TestSupport
+    Public Function NewDatabase(ParamArray Rows() As String) As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "quarenex-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Dim root As String = AppDomain.CurrentDomain.BaseDirectory
+        While Not File.Exists(Path.Combine(root, "src", "Database", "pms.sql"))
+            root = Path.GetDirectoryName(root)
+        End While
+        Dim schema As String = File.ReadAllText(Path.Combine(root, "src", "Database", "pms.sql"))
+        For Each name As String In {"pms4.accdb", "pmsur4.accdb"}
+            Using cn As New SqliteConnection("Data Source=" & Path.Combine(dir, name))
+                cn.Open()
+                Using cmd As SqliteCommand = cn.CreateCommand()
+                    cmd.CommandText = schema & If(name = "pms4.accdb", String.Join(";" & vbLf, Rows), "")
+                    cmd.ExecuteNonQuery()
+                End Using
+            End Using
+        Next
+        Environment.SetEnvironmentVariable("PMS_DATA_DIR", dir)
+        QuareNex.pmsConnectionString = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=D:\Sample\PMSWNET\pms4.accdb;Persist Security Info=False"
+        QuareNex.ADOStrcnn = QuareNex.pmsConnectionString
+        Return dir
+    End Function
+
+    ''' <summary>Opens a report window as MDIParent1's menu does.</summary>
+    Public Function OpenReportWindow() As QuareNex.pmsdisplayRNew
+        Dim main As New QuareNex.MDIParent1
+        main.Show()
+        main.SupplierReportToolStripMenuItem.PerformClick()
+        Return CType(main.ActiveMdiChild, QuareNex.pmsdisplayRNew)
+    End Function
+End Module
+
+''' <summary>
+''' Answers the modal dialogs a click opens, in order: each answer waits for an open dialog of its
+''' type, fills it and presses its button.
+''' </summary>
+Public Class DialogAnswers
+    Private ReadOnly Answers As New Queue(Of KeyValuePair(Of Type, Action(Of Form)))
+    Private WithEvents Poll As New Timer With {.Interval = 50}
+
+    Public Function Answer(Of T As Form)(ByVal act As Action(Of T)) As DialogAnswers
+        Answers.Enqueue(New KeyValuePair(Of Type, Action(Of Form))(GetType(T), Sub(f) act(CType(f, T))))
+        Poll.Start()
+        Return Me
+    End Function
+
+    Public ReadOnly Property Pending As Integer
+        Get
+            Return Answers.Count
+        End Get
+    End Property
+
+    Private Sub Poll_Tick(sender As Object, e As EventArgs) Handles Poll.Tick
+        If Answers.Count = 0 Then Poll.Stop() : Exit Sub
+        For Each f As Form In Application.OpenForms
+            If f.Visible AndAlso f.Modal AndAlso f.GetType() Is Answers.Peek().Key Then
+                Answers.Dequeue().Value.Invoke(f)
+                Exit For
+            End If
+        Next
+    End Sub
+End Class
