@@ -123,5 +123,23 @@ Partial Public Class ReportEssNet
         myform = Nothing
     End Sub
 
+    Function AreaList(ByVal myform As Object, ByVal constring As String, ByVal UseReportDateUniv As Object, ByVal cddt1 As Date, ByVal cddt2 As Date, ByVal DispStack As Object, ByVal DispRecord(,) As Object, ByVal LoginOperator As String, Optional ByVal RptMenuPath As String = "", Optional ByVal RptLegend As String = "") As Object
+        On Error Resume Next
+        Dim dictMain As New Collections.Specialized.ListDictionary
+        myform.dg.Rows.Clear()
+        myform.dg.Columns.Clear()
+        myform.lblGSTR.text = ""
+        DispStack += 1
+        DispRecord(DispStack, 0) = "List Of The Area|PMS|" & CStr(3)
+        DispRecord(DispStack, 1) = myform
+        DispRecord(DispStack, 2) = constring
+        DispRecord(DispStack, 3) = CStr(cdt1)
+        DispRecord(DispStack, 4) = CStr(cdt2)
+        AreaListSub(myform, constring, P_Dt1, P_Dt2, cddt1, cddt2, dtMain, LoginOperator, "", "", 0)
+        dictMain.Add("1", DispStack)
+        dictMain.Add("2", DispRecord)
+        Return dictMain
+    End Function
+
 #End Region
 End Class

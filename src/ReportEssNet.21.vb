@@ -81,7 +81,7 @@ ValueReturn:
         DispRecord(DispStack, 4) = CStr(P_Dt2)
         DispRecord(DispStack, 5) = CStr(cdt1)
         DispRecord(DispStack, 6) = CStr(cdt2)
-        ar_PurOrderDailyWanting_020620(myform, constring, CStr(P_Dt1), CStr(P_Dt2), cddt1, cddt2, dtMain, LoginOperator, "", "", 0)
+        ar_PurOrderDailyWanting_020620_G21022022(myform, constring, CStr(P_Dt1), CStr(P_Dt2), cddt1, cddt2, dtMain, LoginOperator, "", "", 0)
         LUPListv4.Clear()
         ' DispStack is passed ByVal, so the caller reads the new depth from key "1".
         LUPListv4.Add("1", DispStack)

@@ -39,6 +39,8 @@ Partial Public Class ReportEssNet
         End If
         stDate = Format(cdt1, "yyyy/MM/dd")
         enDate = Format(cdt2, "yyyy/MM/dd")
+        P_Dt1 = stDate
+        P_Dt2 = enDate
         rptname = "SELECT pname,pcode from party where accounttype=2 order by pname" : rptHead = "4000,1000" : RptWid = "COMPANY ,CODE"
         RptAlign = "1,1" : rptTitle = "Company Wise Selection"
         Call JK_LoadCusparty(rptname, 0, RptWid, rptHead, RptAlign, 1, cnpms, 0, "", "With Batch", "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", rptTitle)
@@ -51,8 +53,8 @@ Partial Public Class ReportEssNet
         Dim totYes As Integer, selDetectYes As Integer
         totYes = 0
         selDetectYes = 0
-        ' The check box state is stored as 1 or 0.
-        If SK_FrmCusparty.Check1.Checked = True Then totYes = 1 Else totYes = 0
+        ' The check box state is stored as -1 or 0, the worker's cbox values.
+        If SK_FrmCusparty.Check1.Checked = True Then totYes = -1 Else totYes = 0
 
 
         ' Cells(0) is the tick box and Cells(2) the company code; ticked codes are joined as

@@ -113,7 +113,7 @@ Partial Public Class ReportEssNet
             grpwise = 1
         End If
 
-        myform.lblGSTR.Text = "Product Wise Prescription Report From : " & Format(cddt1, "dd/MM/yy") & " To " & Format(cddt2, "dd/MM/yy")
+        myform.lblGSTR.Text = "Product Wise Prescription Report From : " & Strings.Format(cddt1, "dd/MM/yy") & " To " & Strings.Format(cddt2, "dd/MM/yy")
         myform.text = "Shedual H1 Register"
         Dim ro As Integer, sno As Integer = 1, srt As String
 
@@ -265,7 +265,7 @@ Partial Public Class ReportEssNet
             Else
                 datarow.Item(1) = cmh.Rows(ro)("invno")
             End If
-            datarow.Item(2) = Format(cmh.Rows(ro)("invdate"), "dd/MM/yy")
+            datarow.Item(2) = Strings.Format(cmh.Rows(ro)("invdate"), "dd/MM/yy")
             datarow.Item(3) = IIf(IsDBNull(cmh.Rows(ro)("DName")), "", cmh.Rows(ro)("DName"))
             datarow.Item(4) = cmh.Rows(ro)("DAddress") & "," & cmh.Rows(ro)("DCity")
             If datarow.Item(4).ToString.Trim = "," Then
@@ -283,7 +283,7 @@ Partial Public Class ReportEssNet
 
             datarow.Item(9) = cmh.Rows(ro)("batchno")
             datarow.Item(10) = cmh.Rows(ro)("mfg")
-            datarow.Item(11) = Format(cmh.Rows(ro)("expdate"), "MM/yyyy")
+            datarow.Item(11) = Strings.Format(cmh.Rows(ro)("expdate"), "MM/yyyy")
 
             'Changes
             Dim partyInvDatenew As DateTime = DateTime.ParseExact(datarow.Item(2), "dd/MM/yy", CultureInfo.InvariantCulture)
@@ -313,13 +313,13 @@ Partial Public Class ReportEssNet
                 datarow.Item(12) = cmh.Rows(ro)("groupname")
                 If cms.Rows.Count > 0 Then
                     If Not IsDBNull(cms.Rows(0).Item("pdate")) Then
-                        datarow.Item(13) = Format(cms.Rows(0).Item("pdate"), "dd/MM/yy")
+                        datarow.Item(13) = Strings.Format(cms.Rows(0).Item("pdate"), "dd/MM/yy")
                     End If
                 End If
             Else
                 If cms.Rows.Count > 0 Then
                     If Not IsDBNull(cms.Rows(0).Item("pdate")) Then
-                        datarow.Item(12) = Format(cms.Rows(0).Item("pdate"), "dd/MM/yy")
+                        datarow.Item(12) = Strings.Format(cms.Rows(0).Item("pdate"), "dd/MM/yy")
                     End If
                 End If
             End If

@@ -55,7 +55,7 @@ Partial Public Class ReportEssNet
         ' the edited text is read back into MOrder.
         SK_FrmCusparty.Text1.Text = 5
         xPcode = "Invoice Type Party Wise Selection"
-        Call JK_LoadCusparty(mcon, 0, vitel, vpcent, vAData, 1, dbconobj, 0, "No. of Best Supplier", "", vbColun, 1, vbcap, vbcolsz, vbcoln, 1, dbconobj, "", 0, "", "", "", 0, vbNullString, "", 0, "", "", "", 0, vbNullString, "", 0, 0, 0, 0, 0, 0, 0, "", xPcode)
+        Call JK_LoadCusparty(mcon, 0, vitel, vpcent, vAData, 1, dbconobj, 0, "No. of Best Supplier", "", vbColun, 1, vbcap, vbcolsz, vbcoln, 1, dbconobj, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", xPcode)
         ' Closing the selection form ends the report before any output is built.
         If SK_FrmCusparty.JK_Close = True Then Exit Sub
 

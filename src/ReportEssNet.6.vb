@@ -348,7 +348,7 @@ Partial Public Class ReportEssNet
 
         ' The history entry is written before the report is built, so it is recorded even if
         ' building the report fails.
-        StockLedgerProduct_WithFormat10122020(myform, constring, DateFrom, DateTo, cdt1, cdt2, strPartyCode, strCompanyCode, ProductName, mybatch, shoowbatch, LoginOperator, RptMenuPath, RptLegend, letterformat)
+        StockLedgerProduct(myform, constring, DateFrom, DateTo, cdt1, cdt2, strPartyCode, strCompanyCode, ProductName, mybatch, shoowbatch, LoginOperator, RptMenuPath, RptLegend, letterformat)
 
         ' The same dictionary instance is cleared and refilled on every call, so a caller holding
         ' an earlier result sees it overwritten.

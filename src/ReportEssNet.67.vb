@@ -3,6 +3,32 @@ Imports System.Data.OleDb
 Imports System.Data
 Partial Public Class ReportEssNet
 
+    Function SK_ProductBatchAnalysisReport(ByVal myform As Object, ByVal constring As String, ByVal UseReportDateUniv As Object, ByVal cddt1 As Date, ByVal cddt2 As Date, ByVal DispStack As Object, ByVal DispRecord As Object(,), ByVal LoginOperator As String, Optional ByVal RptMenuPath As String = "", Optional ByVal RptLegend As String = "") As Object
+        On Error Resume Next
+        pmsConnectionString = constring
+        Dim col As New System.Collections.Specialized.ListDictionary
+        myform.dg.Rows.Clear()
+        myform.dg.Columns.Clear()
+        myform.lblGSTR.text = ""
+        Dim Cancel As Boolean = False
+        Sk_CallDateDialog(Cancel)
+        If Cancel = True Then Return Nothing
+        P_Dt1 = Format(cdt1, "yyyy/MM/dd")
+        P_Dt2 = Format(cdt2, "yyyy/MM/dd")
+        DispStack = DispStack + 1
+        DispRecord(DispStack, 0) = "Product Analysis Report|PMS|" & 5
+        DispRecord(DispStack, 1) = myform
+        DispRecord(DispStack, 2) = constring
+        DispRecord(DispStack, 3) = CStr(P_Dt1)
+        DispRecord(DispStack, 4) = CStr(P_Dt2)
+        DispRecord(DispStack, 5) = CStr(cdt1)
+        DispRecord(DispStack, 6) = CStr(cdt2)
+        ar_ProductBatchAnalysisReport_200320_g(myform, constring, CStr(P_Dt1), CStr(P_Dt2), cdt1, cdt2, dtMain, LoginOperator, "", "", 0)
+        col.Add("1", DispStack)
+        col.Add("2", DispRecord)
+        Return col
+    End Function
+
     Public Sub ar_ProductBatchAnalysisReport_200320_g(ByVal myform As Object, ByVal constring As String, ByVal P_Dt1 As String, ByVal P_Dt2 As String, ByVal cddt1 As Date, ByVal cddt2 As Date, ByVal dtMain As DataTable, ByVal LoginOperator As String, Optional ByVal RptMenuPath As String = "", Optional ByVal RptLegend As String = "", Optional ByVal letterformat As Integer = 0)
         ' Any statement that raises an error is skipped and the next one runs, so a failing query
         ' or a missing cell leaves its value unset instead of stopping the report.

@@ -1,6 +1,33 @@
 Imports System.Data.OleDb
 
 Partial Public Class ReportEssNet
+    Function SK_RegularCustomerDetailAll(ByVal myform As Object, ByVal constring As String, ByVal UseReportDateUniv As Object, ByVal cddt1 As Date, ByVal cddt2 As Date, ByVal Dispstack As Object, ByVal Disprecord(,) As Object, ByVal LoginOperator As String, Optional ByVal RptMenuPath As String = "", Optional ByVal RptLegend As String = "") As Object
+        On Error Resume Next
+        pmsConnectionString = constring
+        Dim hash_dgcl As New Collections.Specialized.ListDictionary
+        myform.dg.Rows.Clear()
+        myform.dg.Columns.Clear()
+        myform.lblGSTR.text = ""
+        Dim Cancel As Boolean = False
+        Sk_CallDateDialog(Cancel)
+        If Cancel Then Return Nothing
+        P_Dt1 = Format(cdt1, "yyyy/MM/dd")
+        P_Dt2 = Format(cdt2, "yyyy/MM/dd")
+        Dispstack = Dispstack + 1
+        Disprecord(Dispstack, 0) = "Regular Customer Detail All|PMS|" & 5
+        Disprecord(Dispstack, 1) = myform
+        Disprecord(Dispstack, 2) = constring
+        Disprecord(Dispstack, 3) = CStr(P_Dt1)
+        Disprecord(Dispstack, 4) = CStr(P_Dt2)
+        Disprecord(Dispstack, 5) = CStr(cdt1)
+        Disprecord(Dispstack, 6) = CStr(cdt2)
+        Disprecord(Dispstack, 7) = ""
+        ar_DoctorWiseRegCustProdDetail(myform, constring, P_Dt1, P_Dt2, cdt1, cdt2, "", dtMain, LoginOperator, "", "", 0)
+        hash_dgcl.Add("1", Dispstack)
+        hash_dgcl.Add("2", Disprecord)
+        Return hash_dgcl
+    End Function
+
     Sub ar_DoctorWiseRegCustProdDetail(ByVal myform As Object, ByVal constring As String, ByVal P_Dt1 As String, ByVal P_Dt2 As String, ByVal cddt1 As Date, ByVal cddt2 As Date, ByVal P_TDoctor As String, ByVal dtmain As DataTable, ByVal LoginOperator As String, Optional ByVal RptMenuPath As String = "", Optional ByVal RptLegend As String = "", Optional ByVal letterformat As Integer = 0)
         On Error Resume Next
         Dim OpenCn As New OleDbConnection
