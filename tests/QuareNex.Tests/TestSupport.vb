@@ -11,11 +11,7 @@ Module TestSupport
     Public Function NewDatabase(ParamArray Rows() As String) As String
         Dim dir As String = Path.Combine(Path.GetTempPath(), "quarenex-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
-        Dim root As String = AppDomain.CurrentDomain.BaseDirectory
-        While Not File.Exists(Path.Combine(root, "src", "Database", "pms.sql"))
-            root = Path.GetDirectoryName(root)
-        End While
-        Dim schema As String = File.ReadAllText(Path.Combine(root, "src", "Database", "pms.sql"))
+        Dim schema As String = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "pms.sql"))
         For Each name As String In {"pms4.accdb", "pmsur4.accdb"}
             Using cn As New SqliteConnection("Data Source=" & Path.Combine(dir, name))
                 cn.Open()
@@ -53,6 +49,34 @@ Public Class DialogAnswers
         Poll.Start()
         Return Me
     End Function
+
+    ''' <summary>Types the period into the date dialog and presses OK.</summary>
+    Public Function Dates(ByVal FromText As String, ByVal ToText As String) As DialogAnswers
+        Return Answer(Of QuareNex.SK_FrmDateDialog)(
+            Sub(d)
+                d.MaskedTextBox1.Text = FromText
+                d.MaskedTextBox2.Text = ToText
+                d.OK_Button.PerformClick()
+            End Sub)
+    End Function
+
+    ''' <summary>Lets act tick rows in the selection dialog, then presses OK.</summary>
+    Public Function Selection(Optional ByVal act As Action(Of QuareNex.JK_FrmCusparty) = Nothing) As DialogAnswers
+        Return Answer(Of QuareNex.JK_FrmCusparty)(
+            Sub(f)
+                If act IsNot Nothing Then act(f)
+                f.OK_Button.PerformClick()
+            End Sub)
+    End Function
+
+    ''' <summary>Ticks (column 0) each row of the grid that has a cell showing one of the texts.</summary>
+    Public Shared Sub TickRows(ByVal grid As DataGridView, ParamArray Texts() As String)
+        For Each r As DataGridViewRow In grid.Rows
+            For Each c As DataGridViewCell In r.Cells
+                If Texts.Contains(Trim(CStr(If(c.Value, "")))) Then r.Cells(0).Value = True
+            Next
+        Next
+    End Sub
 
     Public ReadOnly Property Pending As Integer
         Get
