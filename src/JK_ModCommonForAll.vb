@@ -11,21 +11,23 @@ Module JK_ModCommonForAll
     ''' company's financial year bound instead.
     ''' </summary>
     Public Sub Sk_CallDateDialog(ByRef Cancel As Boolean)
-        SK_FrmDateDialog = New SK_FrmDateDialog()
-        Cancel = SK_FrmDateDialog.ShowDialog() <> DialogResult.OK
-        If Cancel = False Then
-            Dim Company As New DataTable
-            If Not (IsDate(SK_FrmDateDialog.MaskedTextBox1.Text) And IsDate(SK_FrmDateDialog.MaskedTextBox2.Text)) Then
-                Dim cn As New OleDbConnection
-                pmsOpenConnection(cn)
-                Dim da As New OleDbDataAdapter("Select * From Company", cn)
-                da.Fill(Company)
-                cn.Close()
+        SK_ModGlobal.SK_FrmDateDialog = New SK_FrmDateDialog()
+        With SK_ModGlobal.SK_FrmDateDialog
+            Cancel = .ShowDialog() <> DialogResult.OK
+            If Cancel = False Then
+                Dim Company As New DataTable
+                If Not (IsDate(.MaskedTextBox1.Text) And IsDate(.MaskedTextBox2.Text)) Then
+                    Dim cn As New OleDbConnection
+                    pmsOpenConnection(cn)
+                    Dim da As New OleDbDataAdapter("Select * From Company", cn)
+                    da.Fill(Company)
+                    cn.Close()
+                End If
+                cdt1 = SK_DialogDate(.MaskedTextBox1.Text, Company, "YearFrom")
+                cdt2 = SK_DialogDate(.MaskedTextBox2.Text, Company, "YearTo")
             End If
-            cdt1 = SK_DialogDate(SK_FrmDateDialog.MaskedTextBox1.Text, Company, "YearFrom")
-            cdt2 = SK_DialogDate(SK_FrmDateDialog.MaskedTextBox2.Text, Company, "YearTo")
-        End If
-        SK_FrmDateDialog.Dispose()
+            .Dispose()
+        End With
     End Sub
 
     Private Function SK_DialogDate(ByVal P_Text As String, ByVal P_Company As DataTable, ByVal P_YearColumn As String) As Date
