@@ -96,7 +96,7 @@ Partial Friend Class pmsdisplayRNew
     End Sub
 
 
-    Private Sub ToolStripBtnClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ToolStripBtnClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripBtnClose.Click
 
         ' Close the tool-window.
 
@@ -115,16 +115,18 @@ Partial Friend Class pmsdisplayRNew
 
         Dim BolHeaderLine, CommaSaperateNumber As Object
 
-        Dim Adox As ADODB.Connection
+        Dim Adox As New ADODB.Connection
 
         Dim ToolItem As ToolStripMenuItem = CType(sender, ToolStripMenuItem)
         ' The Tag of the clicked menu item selects the action.
         Select Case ToolItem.Tag
             Case "sdefcp"
+                Adox.Open(ADOStrcnn)
                 ' Layouts are keyed by the text of the grid's third ancestor. Nesting the grid in
                 ' a different container depth changes which saved layout is read or written.
                 JK_ModExcelForGridView.Sk_SaveReportDefColPosOnDgv(dg.Parent.Parent.Parent.Text, dg, Adox, "", False)
             Case "gdefcp"
+                Adox.Open(ADOStrcnn)
                 JK_ModExcelForGridView.Sk_GetReportDefColPosOnDgv(dg.Parent.Parent.Parent.Text, dg, Adox)
 
             Case "EditGrid"
