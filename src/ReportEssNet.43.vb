@@ -40,7 +40,7 @@ Partial Public Class ReportEssNet
         DispRecord(DispStack, 4) = CStr(P_Dt2)
         DispRecord(DispStack, 5) = CStr(cdt1)
         DispRecord(DispStack, 6) = CStr(cdt2)
-        ar_SupplierWiseCompanyList(myform, constring, CStr(P_Dt1), CStr(P_Dt2), cddt1, cddt2, dtMain, LoginOperator, "", "", 0)
+        ar_SupplierWiseCompanyList(myform, constring, CStr(P_Dt1), CStr(P_Dt2), cdt1, cdt2, dtMain, LoginOperator, "", "", 0)
         DispCriteria.Clear()
         DispCriteria.Add("1", DispStack)
         DispCriteria.Add("2", DispRecord)

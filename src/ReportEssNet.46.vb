@@ -232,8 +232,6 @@ Partial Public Class ReportEssNet
             Next
         End If
 
-        dtMain.Rows.RemoveAt(dtMain.Rows.Count - 1)
-
         ' Adds a trailing blank row after the data.
         dr = dtMain.NewRow
         dtMain.Rows.Add(dr)

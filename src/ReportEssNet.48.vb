@@ -273,8 +273,6 @@ Partial Public Class ReportEssNet
                     ' are listed. With 0, only the product line's supplier appears, because the
                     ' product branch never checks MOrder.
                     If Val(Flag) < Val(MOrder) Then
-                        dRow = dtMain.NewRow
-                        dtMain.Rows.Add(dRow)
                         dRow(1) = dtCust1.Rows(mRow).Item("Supplier")
 
                         dRow(2) = Format(dtCust1.Rows(mRow).Item("Pnet"), "########0.00")
@@ -299,6 +297,8 @@ Partial Public Class ReportEssNet
                             dRow(11) = Format(dtCust1.Rows(mRow).Item("Lot"), "########0.00")
                         End If
                         Flag += 1
+                        dRow = dtMain.NewRow
+                        dtMain.Rows.Add(dRow)
                     End If
                 End If
 labl2:

@@ -167,7 +167,7 @@ Partial Public Class ReportEssNet
         Disprecord(Dispstack, 8) = PCode
         Disprecord(Dispstack, 9) = CompCode
         Disprecord(Dispstack, 10) = DoctorNo
-        ar_ContPERParty(myform, constring, P_Dt1, P_Dt2, cddt1, cddt2, Invoicetype, PCode, CompCode, DoctorNo, dtMain, LoginOperator, "", "", 0)
+        ar_ContPERParty(myform, constring, P_Dt1, P_Dt2, cdt1, cdt2, Invoicetype, PCode, CompCode, DoctorNo, dtMain, LoginOperator, "", "", 0)
         mycurform.Clear()
         ' Key "1" holds the stack depth and key "2" holds the record array.
         mycurform.Add("1", Dispstack)

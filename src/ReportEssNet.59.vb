@@ -163,7 +163,7 @@ Partial Public Class ReportEssNet
         DispRecord(DispStack, 6) = CStr(cdt2)
 
 
-        SK_SupplierWisePurNetSummarySub(myform, constring, CStr(P_Dt1), CStr(P_Dt2), cddt1, cddt2, maxno, Type, CheckAllParty, rData, dtMain, LoginOperator, "", "", 0)
+        SK_SupplierWisePurNetSummarySub(myform, constring, CStr(P_Dt1), CStr(P_Dt2), cdt1, cdt2, maxno, Type, CheckAllParty, rData, dtMain, LoginOperator, "", "", 0)
 
         RptBil.Clear()
         RptBil.Add("1", DispStack)

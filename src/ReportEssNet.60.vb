@@ -119,7 +119,7 @@ Partial Public Class ReportEssNet
                     ocomp = dsub("Company")
                     oprd = dsub("Product")
                     If oprd <> sup Then
-                        If hitm > 1 Then
+                        If hitm > 0 Then
                             Rws = dtMain.Rows.Count
                             dsubtot = dtMain.NewRow
                             dtMain.Rows.Add(dsubtot)
