@@ -29,15 +29,17 @@ Partial Public Class ReportEssNet
         Dim irowcomany As Integer
         Dim irowbatch As Integer
         Dim bname As String = String.Empty
-        ' Both bounds are written as yyyy/MM/dd text for the #...# date literals in every movement
-        ' query. BETWEEN includes both ends.
-        P_Dt1 = Format(fromdate, "yyyy/MM/dd")
-        P_Dt2 = Format(toPreviousdate, "yyyy/MM/dd")
 
         qrystr = "SELECT yearfrom, yearto,prefix From company"
         toadp.SelectCommand = New OleDbCommand(qrystr, con)
         toadp.Fill(odt_comp)
         irowbatch = odt_comp.Rows.Count
+        fromdate = odt_comp.Rows(0)("yearfrom")
+        toPreviousdate = todate.AddDays(-1)
+        ' Both bounds are written as yyyy/MM/dd text for the #...# date literals in every movement
+        ' query. BETWEEN includes both ends.
+        P_Dt1 = Format(fromdate, "yyyy/MM/dd")
+        P_Dt2 = Format(toPreviousdate, "yyyy/MM/dd")
 
         ' The recorded opening includes free quantity. Leading spaces of the product key are
         ' trimmed before it is placed unquoted in the query.
@@ -64,7 +66,7 @@ Partial Public Class ReportEssNet
             ' count billed, free and replacement quantities together.
             qrystr = "select sum(qtybilled+qtyfree+qtyrepl) as temp,'1' as qtype from  purchasedetail left join purchase on purchase.sno=purchasedetail.sno where sdate between # " & P_Dt1 & "# and # " & P_Dt2 & "#  and pno1 = " & RTrim(LTrim(DarrlGrPName(pco)))
             toadp.SelectCommand = New OleDbCommand(qrystr, con)
-            toadp.Fill(odt1)
+            odt1.Clear() : toadp.Fill(odt1)
             irowbatch = odt1.Rows.Count
             If Not IsDBNull(odt1.Rows(irowcomany)("temp")) Then
                 tempqty = tempqty + odt1.Rows(irowcomany)("temp")
@@ -74,7 +76,7 @@ Partial Public Class ReportEssNet
             ' replace-in and return documents count only when status is 'F'.
             qrystr = "select sum(quantity+quantityfree) as temp,'1' as qtype from  creditdetail left join credit on credit.creditno=creditdetail.creditno where creditdate between # " & P_Dt1 & "# and # " & P_Dt2 & "#  and status='F' and pno1=" & RTrim(LTrim(DarrlGrPName(pco))) & QryGr
             toadp.SelectCommand = New OleDbCommand(qrystr, con)
-            toadp.Fill(odt1)
+            odt1.Clear() : toadp.Fill(odt1)
             irowbatch = odt1.Rows.Count
             If Not IsDBNull(odt1.Rows(irowcomany)("temp")) Then
                 tempqty = tempqty + odt1.Rows(irowcomany)("temp")
@@ -82,7 +84,7 @@ Partial Public Class ReportEssNet
             ' Transfers in, samples and transfers out count only when postinginreport is true.
             qrystr = "select sum(qtybilled+qtyfree+qtyrepl) as temp,'1' as qtype from  transferindetail left join transferin on transferin.sno= transferindetail.sno where sdate between # " & P_Dt1 & "# and # " & P_Dt2 & "#  and postinginreport=true and pno1 = " & RTrim(LTrim(DarrlGrPName(pco))) & QryGr
             toadp.SelectCommand = New OleDbCommand(qrystr, con)
-            toadp.Fill(odt1)
+            odt1.Clear() : toadp.Fill(odt1)
             irowbatch = odt1.Rows.Count
             If Not IsDBNull(odt1.Rows(irowcomany)("temp")) Then
                 tempqty = tempqty + odt1.Rows(irowcomany)("temp")
@@ -90,42 +92,42 @@ Partial Public Class ReportEssNet
             ' Held invoices reduce stock in the same way as sales.
             qrystr = "select sum(quantity+freequantity) as temp,'2' as qtype from  holddetail left join hold on hold.invno=holddetail.invno where invdate between # " & P_Dt1 & "# and # " & P_Dt2 & "#  and pno1 = " & RTrim(LTrim(DarrlGrPName(pco)))
             toadp.SelectCommand = New OleDbCommand(qrystr, con)
-            toadp.Fill(odt1)
+            odt1.Clear() : toadp.Fill(odt1)
             irowbatch = odt1.Rows.Count
             If Not IsDBNull(odt1.Rows(irowcomany)("temp")) Then
                 tempqty = tempqty - odt1.Rows(irowcomany)("temp")
             End If
             qrystr = "select sum(quantity+freequantity) as temp,'1' as qtype from  surplusdetail left join surplus on surplus.invno=surplusdetail.invno where invdate between # " & P_Dt1 & "# and # " & P_Dt2 & "#  and pno1 = " & RTrim(LTrim(DarrlGrPName(pco)))
             toadp.SelectCommand = New OleDbCommand(qrystr, con)
-            toadp.Fill(odt1)
+            odt1.Clear() : toadp.Fill(odt1)
             irowbatch = odt1.Rows.Count
             If Not IsDBNull(odt1.Rows(irowcomany)("temp")) Then
                 tempqty = tempqty + odt1.Rows(irowcomany)("temp")
             End If
             qrystr = "select sum(quantity+freequantity+repqty) as temp,'2' as qtype from  saledetail left join sale on sale.invno=saledetail.invno where invdate between # " & P_Dt1 & "# and # " & P_Dt2 & "#  and pno1 = " & RTrim(LTrim(DarrlGrPName(pco)))
             toadp.SelectCommand = New OleDbCommand(qrystr, con)
-            toadp.Fill(odt1)
+            odt1.Clear() : toadp.Fill(odt1)
             irowbatch = odt1.Rows.Count
             If Not IsDBNull(odt1.Rows(irowcomany)("temp")) Then
                 tempqty = tempqty - odt1.Rows(irowcomany)("temp")
             End If
             qrystr = "select sum(quantity+freequantity+repqty) as temp,'2' as qtype from  sampledetail left join sample on sample.invno=sampledetail.invno  where invdate between # " & P_Dt1 & "# and # " & P_Dt2 & "#  and postinginreport=true and pno1 = " & RTrim(LTrim(DarrlGrPName(pco))) & QryGr
             toadp.SelectCommand = New OleDbCommand(qrystr, con)
-            toadp.Fill(odt1)
+            odt1.Clear() : toadp.Fill(odt1)
             irowbatch = odt1.Rows.Count
             If Not IsDBNull(odt1.Rows(irowcomany)("temp")) Then
                 tempqty = tempqty - odt1.Rows(irowcomany)("temp")
             End If
             qrystr = "select sum(quantity+freequantity+repqty) as temp,'2' as qtype from  transferoutdetail left join transferout on transferout.invno=transferoutdetail.invno where invdate between # " & P_Dt1 & "# and # " & P_Dt2 & "#  and postinginreport=true and pno1 = " & RTrim(LTrim(DarrlGrPName(pco))) & QryGr
             toadp.SelectCommand = New OleDbCommand(qrystr, con)
-            toadp.Fill(odt1)
+            odt1.Clear() : toadp.Fill(odt1)
             irowbatch = odt1.Rows.Count
             If Not IsDBNull(odt1.Rows(irowcomany)("temp")) Then
                 tempqty = tempqty - odt1.Rows(irowcomany)("temp")
             End If
             qrystr = "select sum(quantity+quantityfree) as temp,'2' as qtype from  debitdetail left join debit on debit.creditno=debitdetail.creditno  where creditdate between # " & P_Dt1 & "# and # " & P_Dt2 & "#  and status='F' and pno1=" & RTrim(LTrim(DarrlGrPName(pco))) & QryGr
             toadp.SelectCommand = New OleDbCommand(qrystr, con)
-            toadp.Fill(odt1)
+            odt1.Clear() : toadp.Fill(odt1)
             irowbatch = odt1.Rows.Count
             If Not IsDBNull(odt1.Rows(irowcomany)("temp")) Then
                 tempqty = tempqty - odt1.Rows(irowcomany)("temp")
@@ -133,35 +135,35 @@ Partial Public Class ReportEssNet
 
             qrystr = "select sum(quantity+freequantity) as temp,'2' as qtype from  breakagedetail left join breakage on breakage.invno=breakagedetail.invno where invdate between # " & P_Dt1 & "# and # " & P_Dt2 & "#  and pno1 = " & RTrim(LTrim(DarrlGrPName(pco))) & QryGr
             toadp.SelectCommand = New OleDbCommand(qrystr, con)
-            toadp.Fill(odt1)
+            odt1.Clear() : toadp.Fill(odt1)
             irowbatch = odt1.Rows.Count
             If Not IsDBNull(odt1.Rows(irowcomany)("temp")) Then
                 tempqty = tempqty - odt1.Rows(irowcomany)("temp")
             End If
             qrystr = "select sum(quantity+freequantity) as temp,'2' as qtype from  shortagedetail left join shortage on shortage.invno=shortagedetail.invno where invdate between # " & P_Dt1 & "# and # " & P_Dt2 & "#  and pno1 = " & RTrim(LTrim(DarrlGrPName(pco))) & QryGr
             toadp.SelectCommand = New OleDbCommand(qrystr, con)
-            toadp.Fill(odt1)
+            odt1.Clear() : toadp.Fill(odt1)
             irowbatch = odt1.Rows.Count
             If Not IsDBNull(odt1.Rows(irowcomany)("temp")) Then
                 tempqty = tempqty - odt1.Rows(irowcomany)("temp")
             End If
             qrystr = "select sum(quantity+quantityfree) as temp,'1' as qtype from  replaceindetail left join replacein on replacein.creditno=replaceindetail.creditno where creditdate between # " & P_Dt1 & "# and # " & P_Dt2 & "#  and status='F' and pno1=" & RTrim(LTrim(DarrlGrPName(pco))) & QryGr
             toadp.SelectCommand = New OleDbCommand(qrystr, con)
-            toadp.Fill(odt1)
+            odt1.Clear() : toadp.Fill(odt1)
             irowbatch = odt1.Rows.Count
             If Not IsDBNull(odt1.Rows(irowcomany)("temp")) Then
                 tempqty = tempqty + odt1.Rows(irowcomany)("temp")
             End If
             qrystr = "select sum(quantity+freequantity) as temp,'2' as qtype from  replaceoutdetail left join replaceout on replaceout.invno=replaceoutdetail.invno where invdate between # " & P_Dt1 & "# and # " & P_Dt2 & "#  and pno1 = " & RTrim(LTrim(DarrlGrPName(pco)))
             toadp.SelectCommand = New OleDbCommand(qrystr, con)
-            toadp.Fill(odt1)
+            odt1.Clear() : toadp.Fill(odt1)
             irowbatch = odt1.Rows.Count
             If Not IsDBNull(odt1.Rows(irowcomany)("temp")) Then
                 tempqty = tempqty - odt1.Rows(irowcomany)("temp")
             End If
             qrystr = "select sum(quantity+freequantity) as temp ,'1' as qtype from  releasedetail left join release on release.invno=releasedetail.invno where invdate between # " & P_Dt1 & "# and # " & P_Dt2 & "#  and pno1 = " & RTrim(LTrim(DarrlGrPName(pco)))
             toadp.SelectCommand = New OleDbCommand(qrystr, con)
-            toadp.Fill(odt1)
+            odt1.Clear() : toadp.Fill(odt1)
             irowbatch = odt1.Rows.Count
             If Not IsDBNull(odt1.Rows(irowcomany)("temp")) Then
                 tempqty = tempqty + odt1.Rows(irowcomany)("temp")
@@ -171,7 +173,7 @@ Partial Public Class ReportEssNet
             ' freequantity 2 and repqty 1, 13 is subtracted.
             qrystr = "select sum(quantity+freequantity+repqty-convqty) as temp,'2' as qtype from  packdetail left join pack on pack.invno=packdetail.invno where invdate between # " & P_Dt1 & "# and # " & P_Dt2 & "# and packdetail.convqty=0 and (packdetail.conv_inv IS NULL OR packdetail.conv_inv='') and pno1 = " & RTrim(LTrim(DarrlGrPName(pco)))
             toadp.SelectCommand = New OleDbCommand(qrystr, con)
-            toadp.Fill(odt1)
+            odt1.Clear() : toadp.Fill(odt1)
             irowbatch = odt1.Rows.Count
             If Not IsDBNull(odt1.Rows(irowcomany)("temp")) Then
                 tempqty = tempqty - odt1.Rows(irowcomany)("temp")
@@ -180,7 +182,7 @@ Partial Public Class ReportEssNet
             ' 20 with convqty 5 adds 15. Free and replacement quantities are not counted here.
             qrystr = "select sum(qtybilled-convqty) as temp,'1' as qtype from  challandetail left join challan on challan.sno=challandetail.sno where sdate between # " & P_Dt1 & "# and # " & P_Dt2 & "# and challan.convert=0  and pno1 = " & RTrim(LTrim(DarrlGrPName(pco)))
             toadp.SelectCommand = New OleDbCommand(qrystr, con)
-            toadp.Fill(odt1)
+            odt1.Clear() : toadp.Fill(odt1)
             irowbatch = odt1.Rows.Count
             If Not IsDBNull(odt1.Rows(irowcomany)("temp")) Then
                 tempqty = tempqty + odt1.Rows(irowcomany)("temp")
@@ -191,28 +193,28 @@ Partial Public Class ReportEssNet
             qrystr = "select sum(quantity+quantityfree) as temp ,'1' as qtype from  salesreturndetail left join sale on sale.invno=salesreturndetail.creditno  where invdate between # " & P_Dt1 & "# and # " & P_Dt2 & "#  and status='F' and pno1=" & RTrim(LTrim(DarrlGrPName(pco))) & QryGr
 
             toadp.SelectCommand = New OleDbCommand(qrystr, con)
-            toadp.Fill(odt1)
+            odt1.Clear() : toadp.Fill(odt1)
             irowbatch = odt1.Rows.Count
             If Not IsDBNull(odt1.Rows(irowcomany)("temp")) Then
                 tempqty = tempqty + odt1.Rows(irowcomany)("temp")
             End If
             qrystr = "select sum(quantity+quantityfree) as temp ,'1' as qtype from  toutreturndetail left join transferout on transferout.invno=toutreturndetail.creditno where invdate between # " & P_Dt1 & "# and # " & P_Dt2 & "#  and status='F' and pno1=" & RTrim(LTrim(DarrlGrPName(pco))) & QryGr
             toadp.SelectCommand = New OleDbCommand(qrystr, con)
-            toadp.Fill(odt1)
+            odt1.Clear() : toadp.Fill(odt1)
             irowbatch = odt1.Rows.Count
             If Not IsDBNull(odt1.Rows(irowcomany)("temp")) Then
                 tempqty = tempqty + odt1.Rows(irowcomany)("temp")
             End If
             qrystr = "select sum(quantity+quantityfree) as temp ,'2' as qtype from  PurReturnDetail left join purchase on purchase.sno=PurReturnDetail.creditno where sdate between # " & P_Dt1 & "# and # " & P_Dt2 & "#  and status='F' and pno1=" & RTrim(LTrim(DarrlGrPName(pco)))
             toadp.SelectCommand = New OleDbCommand(qrystr, con)
-            toadp.Fill(odt1)
+            odt1.Clear() : toadp.Fill(odt1)
             irowbatch = odt1.Rows.Count
             If Not IsDBNull(odt1.Rows(irowcomany)("temp")) Then
                 tempqty = tempqty - odt1.Rows(irowcomany)("temp")
             End If
             qrystr = "select sum(quantity+quantityfree) as temp ,'2' as qtype from  TinReturnDetail left join transferin on transferin.sno=TinReturnDetail.creditno where sdate between # " & P_Dt1 & "# and # " & P_Dt2 & "#  and status='F' and pno1=" & RTrim(LTrim(DarrlGrPName(pco)))
             toadp.SelectCommand = New OleDbCommand(qrystr, con)
-            toadp.Fill(odt1)
+            odt1.Clear() : toadp.Fill(odt1)
             irowbatch = odt1.Rows.Count
             If Not IsDBNull(odt1.Rows(irowcomany)("temp")) Then
                 tempqty = tempqty - odt1.Rows(irowcomany)("temp")

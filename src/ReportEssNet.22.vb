@@ -86,7 +86,7 @@ Partial Public Class ReportEssNet
 
         Dim ChkOrdGRec As Integer
         Dim OrdGRecord() As String
-        Dim OrderGenRecord As Integer
+        Dim OrderGenRecord As String
         Dim OrderGenSelStr As String
         Dim ChkOrdGRecQty As Integer
         Dim ChkOrdGRemrks As String
@@ -224,11 +224,11 @@ Partial Public Class ReportEssNet
         myform.dg.Columns(1).Width = 250
         myform.dg.Columns(0).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
         myform.dg.Columns(1).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
-        ' The daily wanting window reuses the selected range, formatted dd/MM/yy, for the
+        ' The daily wanting window reuses the selected range, formatted MM/dd/yyyy, for the
         ' OrderGenTemp date filter.
         If Val(ChkGrp1) > 0 Then
-            CompLastBillDate = Format(cdt1, "dd/MM/yy")
-            LastPurchasedate = Format(cdt2, "dd/MM/yy")
+            CompLastBillDate = Format(cdt1, "MM/dd/yyyy")
+            LastPurchasedate = Format(cdt2, "MM/dd/yyyy")
         End If
         If Val(ChkGrp) > 0 Then
             P_Dt1 = Format(cdt1, "dd/MM/yy")
@@ -527,7 +527,7 @@ Partial Public Class ReportEssNet
                         Else
                             OrderGenRecord = 0
                         End If
-                        If OrderGenRecord = 0 Then
+                        If Val(OrderGenRecord) = 0 Then
                             ChkOrdGRecQty = 0
                             ChkOrdGRemrks = ""
                         Else

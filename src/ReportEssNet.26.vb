@@ -83,7 +83,6 @@ Partial Public Class ReportEssNet
         If cbox = -1 Then
             s2 = "select batchprintname from parameter"
             da1.SelectCommand = New OleDbCommand(s2, cn)
-            dtMain = New DataTable
             da1.Fill(dt3)
             Obj = dt3.Rows.Count
             If IsDBNull(dt3.Rows(si)("batchprintname")) = False Then
@@ -202,10 +201,10 @@ Partial Public Class ReportEssNet
                 ' A company with a single listed product gets no subtotal line. Every group's
                 ' count still goes into mrtot1.
                 If mystk2 > 1 Then
-                    dr(1) = "Total : " & Trim(mystk2.ToString)
-                    arr.Add(CStr(dtMain.Rows.Count - 1).ToString & ":" & 1 & ":B")
                     dr = dtMain.NewRow()
                     dtMain.Rows.Add(dr)
+                    dr(1) = "Total : " & Trim(mystk2.ToString)
+                    arr.Add(CStr(dtMain.Rows.Count - 1).ToString & ":" & 1 & ":B")
                 End If
                 mrtot1 = mrtot1 + mystk2
                 mystk2 = 0
@@ -268,8 +267,8 @@ Partial Public Class ReportEssNet
                 Obj2 = CInt(0)
             End If
 
-            dr(2) = Val(Obj1) & "X" & Val(Obj2) & " " & obj3
-            dr(3) = t1.Rows(I)("pnme")
+            dr("PACKING") = Val(Obj1) & "X" & Val(Obj2) & " " & obj3
+            dr("COMPANY") = t1.Rows(I)("pnme")
 
             ' Receipts are purchases plus transfer-ins flagged postinginreport. They are sorted
             ' ascending by sdate, and only row 0 is shown.
@@ -286,11 +285,11 @@ Partial Public Class ReportEssNet
             t2 = New DataTable
             da1.Fill(t2)
             If t2.Rows.Count > 0 Then
-                dr(4) = t2.Rows(0)("Pname")
-                dr(5) = t2.Rows(0)("type")
-                dr(6) = Format(CDate(t2.Rows(0)("sdate")), "dd/MM/yy")
-                dr(7) = t2.Rows(0)("invno")
-                dr(8) = Format(CDate(t2.Rows(0)("invdate")), "dd/MM/yy")
+                dr("SUPPLIER") = t2.Rows(0)("Pname")
+                dr("REC NO") = t2.Rows(0)("type")
+                dr("REC DATE") = Format(CDate(t2.Rows(0)("sdate")), "dd/MM/yy")
+                dr("P INVNO") = t2.Rows(0)("invno")
+                dr("P INVDATE") = Format(CDate(t2.Rows(0)("invdate")), "dd/MM/yy")
             End If
 
             ' Sales and transfer-outs are sorted ascending by invdate, and only row 0 is used.
@@ -305,9 +304,9 @@ Partial Public Class ReportEssNet
             t3 = New DataTable
             da1.Fill(t3)
             If t3.Rows.Count > 0 Then
-                dr(9) = t3.Rows(0)("type") + "-" + t3.Rows(0)("invno")
+                dr("S INVNO") = t3.Rows(0)("type") + "-" + t3.Rows(0)("invno")
 
-                dr(10) = Format(CDate(t3.Rows(0)("invdate")), "dd/MM/yy")
+                dr("S INVDATE") = Format(CDate(t3.Rows(0)("invdate")), "dd/MM/yy")
 
                 ' Sorting pno2 descending makes row 0 the stock row with the highest pno2.
                 selectstr = "select stock.mrp,stock.salerate,stock.purchaserate,stock.scheme,stock.discount from stock" & _
@@ -318,11 +317,11 @@ Partial Public Class ReportEssNet
                 If t4.Rows.Count > 0 Then
 
                     ' For example, an mrp of 45.5 shows as "45.50".
-                    dr(11) = Format(t4.Rows(0)("mrp"), "#######0.00")
-                    dr(12) = DecimalUpto24Num(t4.Rows(0)("salerate"))
-                    dr(13) = DecimalUpto24Num(t4.Rows(0)("purchaserate"))
-                    dr(14) = t4.Rows(0)("scheme")
-                    dr(15) = t4.Rows(0)("discount")
+                    dr("MRP") = Format(t4.Rows(0)("mrp"), "#######0.00")
+                    dr("S RATE") = DecimalUpto24Num(t4.Rows(0)("salerate"))
+                    dr("P RATE") = DecimalUpto24Num(t4.Rows(0)("purchaserate"))
+                    dr("SCHEME") = t4.Rows(0)("scheme")
+                    dr("DISC") = t4.Rows(0)("discount")
 
                 End If
             End If

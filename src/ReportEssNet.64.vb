@@ -12,7 +12,7 @@ Imports QuareNex.clspreviewasrtf
 Partial Public Class ReportEssNet
 
   
-    Function ar_ShortListProdAllUptoDate(ByVal myform As Object, ByVal constring As String, ByVal UseReportDateUniv As Object, ByVal cdt1 As Date, ByVal cdt2 As Date, ByVal DispStack As Object, ByVal disprecord(,) As Object, ByVal loginoperator As String, Optional ByVal RptMenuPath As String = "", Optional ByVal RptLegend As String = "")
+    Function ar_ShortListProdAllUptoDate(ByVal myform As Object, ByVal constring As String, ByVal UseReportDateUniv As Object, ByVal cddt1 As Date, ByVal cddt2 As Date, ByVal DispStack As Object, ByVal disprecord(,) As Object, ByVal loginoperator As String, Optional ByVal RptMenuPath As String = "", Optional ByVal RptLegend As String = "")
         On Error Resume Next
         pmsConnectionString = constring
         Dim con As New OleDbConnection
@@ -171,7 +171,7 @@ Partial Public Class ReportEssNet
                     dr(11) = Format(t2.Rows(0)("mrp"), "#######0.00")
                     dr(12) = DecimalUpto24Num(t2.Rows(0)("salerate"))
                     dr(13) = DecimalUpto24Num(t2.Rows(0)("purchaserate"))
-                    dr(14) = DecimalUpto24Num(t2.Rows(0)("scheme"))
+                    dr(14) = t2.Rows(0)("scheme")
                     dr(15) = Format(t2.Rows(0)("discount"), "##0.00")
                 End If
             End If

@@ -4,7 +4,7 @@ Imports Microsoft.Office.Interop
 
 Partial Public Class ReportEssNet
 
-    Public Function ar_ShortListProdAllUptoDate_G150221(ByVal myform As Object, ByVal constring As String, ByVal UseReportDateUniv As Object, ByVal cdt1 As Date, ByVal cdt2 As Date, ByVal DispStack As Object, ByVal disprecord(,) As Object, ByVal loginoperator As String, Optional ByVal RptMenuPath As String = "", Optional ByVal RptLegend As String = "") As Object
+    Public Function ar_ShortListProdAllUptoDate_G150221(ByVal myform As Object, ByVal constring As String, ByVal UseReportDateUniv As Object, ByVal cddt1 As Date, ByVal cddt2 As Date, ByVal DispStack As Object, ByVal disprecord(,) As Object, ByVal loginoperator As String, Optional ByVal RptMenuPath As String = "", Optional ByVal RptLegend As String = "") As Object
         ' Errors do not stop this routine; a failing step is skipped and the next one runs.
         On Error Resume Next
         pmsConnectionString = constring

@@ -82,10 +82,9 @@ Partial Public Class ReportEssNet
             End If
         End If
         iType = 0
-        ' The loop starts at 1, so row 0 of DataGridView2 is never read. Cells(2) holds the code.
-        ' Single quotes are doubled before each value is quoted, giving a list such as 'A','B' for
-        ' the IN clause.
-        For i As Integer = 1 To SK_FrmCusparty.DataGridView2.Rows.Count - 1
+        ' Cells(2) holds the code. Single quotes are doubled before each value is quoted, giving a
+        ' list such as 'A','B' for the IN clause.
+        For i As Integer = 0 To SK_FrmCusparty.DataGridView2.Rows.Count - 1
             If SK_FrmCusparty.DataGridView2.Rows(i).Cells(0).Value = True Then
                 If variab = "" Then
                     variab = "'" & Replace(SK_FrmCusparty.DataGridView2.Rows(i).Cells(2).Value & "", "'", "''") & "'"
@@ -95,9 +94,9 @@ Partial Public Class ReportEssNet
                 iType = 1
             End If
         Next
-        ' When no product is ticked, every listed product from row 1 onward goes into the list.
+        ' When no product is ticked, every listed product goes into the list.
         If iType = 0 Then
-            For i As Integer = 1 To SK_FrmCusparty.DataGridView2.Rows.Count - 1
+            For i As Integer = 0 To SK_FrmCusparty.DataGridView2.Rows.Count - 1
                 If variab = "" Then
                     variab = "'" & Replace(SK_FrmCusparty.DataGridView2.Rows(i).Cells(2).Value & "", "'", "''") & "'"
                 Else
@@ -121,7 +120,7 @@ Partial Public Class ReportEssNet
             If SK_FrmCusparty.JK_Close = True Then
                 Exit Sub
             End If
-            For i As Integer = 1 To SK_FrmCusparty.DataGridView1.Rows.Count - 1
+            For i As Integer = 0 To SK_FrmCusparty.DataGridView1.Rows.Count - 1
                 If SK_FrmCusparty.DataGridView1.Rows(i).Cells(0).Value = True Then
                     If variab2 = "" Then
                         variab2 = "'" & Replace(SK_FrmCusparty.DataGridView1.Rows(i).Cells(1).Value & "", "'", "''") & "'"

@@ -35,6 +35,7 @@ Namespace Global.System.Data.OleDb
                         If Is1(t(k), "delete") AndAlso k + 1 < t.Count AndAlso t(k + 1).Text = "*" Then t.RemoveAt(k + 1)
                     Case "o"c
                         If t(k).Text = "&" Then t(k) = New Tok("o"c, "||")
+                        If t(k).Text = "<>" AndAlso k + 1 < t.Count AndAlso Is1(t(k + 1), "null") Then t(k) = New Tok("o"c, "IS NOT")
                 End Select
             Next
             UnwrapUnionSelects(t)
