@@ -83,7 +83,7 @@ Partial Public Class ReportEssNet
         Disprecord(Dispstack, 5) = CStr(cdt1)
         Disprecord(Dispstack, 6) = CStr(cdt2)
         Disprecord(Dispstack, 7) = PartyName
-        ar_DoctorWiseRegCustProdDetail(myform, constring, P_Dt1, P_Dt2, cddt1, cddt2, PartyName, dtMain, LoginOperator, "", "", 0)
+        ar_DoctorWiseRegCustProdDetail(myform, constring, P_Dt1, P_Dt2, cdt1, cdt2, PartyName, dtMain, LoginOperator, "", "", 0)
 
         ' Dispstack is ByVal, so the raised level reaches the caller only through key "1".
         hash_dgcl.Clear()

@@ -129,6 +129,7 @@ Partial Public Class ReportEssNet
                         ro(0) = tempcust
                         alst.Add((dtMain.Rows.Count - 1).ToString & ":" & 0 & ":Y")
                         totalcustrec = 0
+                        lastSdate = ""
                     End If
                     If ds.Rows(i)("Doctor") <> "" Then
                         strCAT = ds.Rows(i)("Doctor")

@@ -46,7 +46,7 @@ Partial Public Class ReportEssNet
 
         Disprecord(Dispstack, 5) = CStr(cdt1)
         Disprecord(Dispstack, 6) = CStr(cdt2)
-        ar_DoctorWiseRegCustDetail(myform, constring, P_Dt1, P_Dt2, cddt1, cddt2, dtmain, LoginOperator, "", "", 0)
+        ar_DoctorWiseRegCustDetail(myform, constring, P_Dt1, P_Dt2, cdt1, cdt2, dtmain, LoginOperator, "", "", 0)
         SendList.Clear()
         ' Dispstack is passed ByVal, so the caller only sees the new history depth through key
         ' "1".

@@ -42,7 +42,7 @@ Partial Public Class ReportEssNet
         DispRecord(DispStack, 5) = CStr(cdt1)
         DispRecord(DispStack, 6) = CStr(cdt2)
 
-        ar_DoctorSalePartyBillWise_200320(myform, constring, P_Dt1, P_Dt2, cddt1, cddt2, dtMain, LoginOperator, "", "", 0)
+        ar_DoctorSalePartyBillWise_200320(myform, constring, P_Dt1, P_Dt2, cdt1, cdt2, dtMain, LoginOperator, "", "", 0)
 
         RetData.Clear()
         RetData.Add("1", DispStack)

@@ -91,13 +91,11 @@ Partial Public Class ReportEssNet
             ' P_Rtype picks the combination. Any value other than 1, 2 or 3 leaves strsqlM as
             ' it was on the previous pass, or empty on the first.
             If P_Rtype = 1 Then
-                ' UNION drops duplicate rows, so identical detail lines show once, and the
-                ' repeated sale part in types 2 and 3 adds no extra rows.
-                strsqlM = strsql1 & " UNION " & strsql2 & " "
+                strsqlM = strsql1 & " "
             ElseIf P_Rtype = 2 Then
-                strsqlM = strsql1 & " UNION " & strsql3 & " "
+                strsqlM = strsql2 & " "
             ElseIf P_Rtype = 3 Then
-                strsqlM = strsql1 & " UNION " & strsql2 & " UNION " & strsql3 & " "
+                strsqlM = strsql3 & " "
             End If
 
             da2.SelectCommand = New OleDb.OleDbCommand(strsqlM, objConnection)

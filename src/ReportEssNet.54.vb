@@ -83,7 +83,7 @@ Partial Public Class ReportEssNet
         DispRecord(DispStack, 5) = CStr(cdt1)
         DispRecord(DispStack, 6) = CStr(cdt2)
 
-        ar_DoctorSalesCommissionGComp(myform, constring, P_Dt1, P_Dt2, cddt1, cddt2, dtMain, LoginOperator, "", "", 0)
+        ar_DoctorSalesCommissionGComp(myform, constring, P_Dt1, P_Dt2, cdt1, cdt2, dtMain, LoginOperator, "", "", 0)
 
 
         RECORDINPUT.Clear()

@@ -45,7 +45,7 @@ Partial Public Class ReportEssNet
         DispRecord(DispStack, 5) = CStr(cdt1)
         DispRecord(DispStack, 6) = CStr(cdt2)
 
-        Call ar_DoctorSaleProductWise_210320(myform, constring, CStr(P_Dt1), CStr(P_Dt2), cddt1, cddt2, dtMain, LoginOperator, "", "", 0)
+        Call ar_DoctorSaleProductWise_210320(myform, constring, CStr(P_Dt1), CStr(P_Dt2), cdt1, cdt2, dtMain, LoginOperator, "", "", 0)
         lstParam.Clear()
         lstParam.Add("1", DispStack)
         lstParam.Add("2", DispRecord)

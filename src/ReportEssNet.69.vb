@@ -67,7 +67,7 @@ Partial Public Class ReportEssNet
         ' Opens the picker for doctors, companies and invoice type. Its grids are read below.
         JK_ModCusparty.JK_LoadCusparty(CStr(iParti), 0, CStr(iCol), CStr(iwidth), CStr(iformat), 1, cn, 0, "", "", CStr(iParti1), 0, CStr(iCol1), CStr(iwidth1), CStr(iformat1), 1, cn, CStr(Xtrfld), 1, CStr(Xtrcol), CStr(Xtrwidth), CStr(Xtralign), 1, cn, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", CStr(sSql))
         If SK_FrmCusparty.JK_Close Then Exit Sub
-        ' Row 0 with row 1 ticked gives 3, and row 0 alone gives 1. With row 0 clear, row 2 ticked
+        ' Row 0 with row 1 ticked gives 3, and row 0 alone gives 1. With row 0 clear, row 1 ticked
         ' gives 2, and anything else gives 3.
         If SK_FrmCusparty.DataGridView3.Rows(0).Cells(0).Value = True Then
             If SK_FrmCusparty.DataGridView3.Rows(1).Cells(0).Value = True Then
@@ -76,7 +76,7 @@ Partial Public Class ReportEssNet
                 po = 1
             End If
         Else
-            If SK_FrmCusparty.DataGridView3.Rows(2).Cells(0).Value = True Then
+            If SK_FrmCusparty.DataGridView3.Rows(1).Cells(0).Value = True Then
                 po = 2
             Else
                 po = 3
