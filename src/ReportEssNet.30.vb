@@ -38,21 +38,20 @@ Partial Public Class ReportEssNet
         If SK_FrmCusparty.JK_Close = True Then
             Exit Sub
         End If
-        ' Grid rows 1, 2 and 3 are read as the sale, transfer-out and pack choices, in that order;
-        ' row 0 is not read.
-        If SK_FrmCusparty.DataGridView1.Rows(1).Cells(1).Value = True Then
+        ' Grid rows 0, 1 and 2 are read as the sale, transfer-out and pack choices, in that order.
+        If SK_FrmCusparty.DataGridView1.Rows(0).Cells(0).Value = True Then
             chk1 = 1
         Else
             chk1 = 0
         End If
 
-        If SK_FrmCusparty.DataGridView1.Rows(2).Cells(1).Value = True Then
+        If SK_FrmCusparty.DataGridView1.Rows(1).Cells(0).Value = True Then
             chk2 = 1
         Else
             chk2 = 0
         End If
 
-        If SK_FrmCusparty.DataGridView1.Rows(3).Cells(1).Value = True Then
+        If SK_FrmCusparty.DataGridView1.Rows(2).Cells(0).Value = True Then
             chk3 = 1
         Else
             chk3 = 0
@@ -156,9 +155,9 @@ Partial Public Class ReportEssNet
 
         dr = dtmain.NewRow
         dtmain.Rows.Add(dr)
-        ' The count is taken after this row is added, so it includes the leading blank row, the
+        ' The count is taken after this row is added, so it leaves out the leading blank row, the
         ' blank row after the data and this total row.
-        dr(1) = "G TOTAL : " & Val(dtmain.Rows.Count - 2)
+        dr(1) = "G TOTAL : " & Val(dtmain.Rows.Count - 3)
         ' Entries are "row:column:style"; this one marks column 1 of the total row with a yellow
         ' background.
         arl.Add((dtmain.Rows.Count - 1).ToString & ":1" & ":Y")

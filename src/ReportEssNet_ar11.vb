@@ -118,6 +118,7 @@ Partial Public Class ReportEssNet
                     alShade.Add(CStr(dtmain.Rows.Count - 1) + ":" + "0" + ":" + "Y")
 
                     tcnt = 0
+                    PrevPartyName = ""
                 End If
 
                 If Not IsDBNull(dt.Rows(cnt).Item("Doctor")) Then

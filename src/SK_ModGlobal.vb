@@ -210,7 +210,7 @@ Module SK_ModGlobal
             cn.Open()
             Dim avrString As String = ""
             ' A blank operator is logged as "NA".
-            If LoginOperator.Trim = "" Then
+            If Trim(LoginOperator) = "" Then
                 LoginOperator = "NA"
             End If
             ' Date and time are inlined as # literals. The remaining four ? placeholders, plus the

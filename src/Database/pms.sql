@@ -12,7 +12,7 @@ CREATE TABLE temp1 (dlong INTEGER, dlong1 DOUBLE);
 CREATE TABLE state (stateno INTEGER, statename TEXT);
 CREATE TABLE area (areano INTEGER, areaname TEXT, stateno INTEGER);
 CREATE TABLE district (districtno INTEGER, districtname TEXT, areano INTEGER);
-CREATE TABLE party (pcode INTEGER, pname TEXT, address1 TEXT, address2 TEXT, city TEXT, phone1 TEXT, phone2 TEXT, bstno TEXT, accounttype INTEGER, supplier BOOLEAN, partydistrict INTEGER);
+CREATE TABLE party (pcode INTEGER, pname TEXT, address1 TEXT, address2 TEXT, city TEXT, phone1 TEXT, phone2 TEXT, bstno TEXT, accounttype INTEGER, supplier BOOLEAN, partydistrict INTEGER, P_LastInvno TEXT, P_LastInvdate DATETIME);
 CREATE TABLE [group] (gno INTEGER, groupname TEXT, SpecialRemarks TEXT);
 CREATE TABLE unit (unitno INTEGER, subhead1 TEXT);
 CREATE TABLE product (pno1 INTEGER, pno INTEGER, pname TEXT, company INTEGER, groupname TEXT, unit INTEGER, pack1 DOUBLE, pack2 DOUBLE, mfg TEXT, mrp DOUBLE, minimum DOUBLE, maximum DOUBLE, purchasetax DOUBLE, ScheduleH BOOLEAN);
