@@ -393,14 +393,14 @@ Partial Public Class ReportEssNet
                 If JK_ReSetProgressbar("Breakage / Expired / Purchase Return", "Preparing...", 0, 0, "", -1) Then Exit Sub
                 utilstr1 = "select sum(PurReturnDetail.quantity+PurReturnDetail.quantityfree) as m4ss1,sum(PurReturnDetail.amount) as m4ss2 from  (PurReturnDetail left join purchase on PurReturnDetail.creditno=purchase.sno)  where purchase.sdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and purchase.pcode in (" & mstr & ") and PurReturnDetail.pno1=" & LTrim(Str(pno)) & " and PurReturnDetail.status = 'E'"
                 adp.SelectCommand = New OleDb.OleDbCommand(utilstr1, con1)
-                adp.Fill(Dt_Par4)
-                If Not IsDBNull(Dt_Par4.Rows(i1).Item("m4ss1")) Then
-                    satbalqty = satbalqty + Dt_Par4.Rows(i1).Item("m4ss1")
-                    satbalamt = satbalamt + Dt_Par4.Rows(i1).Item("m4ss2")
-                    grandEXPQty = grandEXPQty + Dt_Par4.Rows(i1).Item("m4ss1")
-                    grandEXPAmt = grandEXPAmt + Dt_Par4.Rows(i1).Item("m4ss2")
-                    detstkqty = detstkqty + Dt_Par4.Rows(i1).Item("m4ss1")
-                    detstkamt = detstkamt + Dt_Par4.Rows(i1).Item("m4ss2")
+                adp.Fill(Dt_Par5)
+                If Not IsDBNull(Dt_Par5.Rows(i1).Item("m4ss1")) Then
+                    satbalqty = satbalqty + Dt_Par5.Rows(i1).Item("m4ss1")
+                    satbalamt = satbalamt + Dt_Par5.Rows(i1).Item("m4ss2")
+                    grandEXPQty = grandEXPQty + Dt_Par5.Rows(i1).Item("m4ss1")
+                    grandEXPAmt = grandEXPAmt + Dt_Par5.Rows(i1).Item("m4ss2")
+                    detstkqty = detstkqty + Dt_Par5.Rows(i1).Item("m4ss1")
+                    detstkamt = detstkamt + Dt_Par5.Rows(i1).Item("m4ss2")
                     qtyfreeFlag = 1
                 End If
             End If
@@ -467,14 +467,14 @@ Partial Public Class ReportEssNet
                 If JK_ReSetProgressbar("Breakage / Expired / Purchase Return", "Preparing...", 0, 0, "", -1) Then Exit Sub
                 utilstr1 = "select sum(PurReturnDetail.quantity+PurReturnDetail.quantityfree) as m4ss1,sum(PurReturnDetail.amount) as m4ss2 from  (PurReturnDetail left join purchase on PurReturnDetail.creditno=purchase.sno)  where purchase.sdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and purchase.pcode in (" & mstr & ") and PurReturnDetail.pno1=" & pno.ToString.Trim & " and PurReturnDetail.status = 'F'"
                 adp.SelectCommand = New OleDb.OleDbCommand(utilstr1, con1)
-                adp.Fill(Dt_Par6)
-                If Not IsDBNull(Dt_Par6.Rows(i1).Item("m4ss1")) Then
-                    satbalqty = satbalqty + Dt_Par6.Rows(i1).Item("m4ss1")
-                    satbalamt = satbalamt + Dt_Par6.Rows(i1).Item("m4ss2")
-                    grandSRETQty = grandSRETQty + Dt_Par6.Rows(i1).Item("m4ss1")
-                    grandSRETAmt = grandSRETAmt + Dt_Par6.Rows(i1).Item("m4ss2")
-                    detstkqty = detstkqty + Dt_Par6.Rows(i1).Item("m4ss1")
-                    detstkamt = detstkamt + Dt_Par6.Rows(i1).Item("m4ss2")
+                adp.Fill(dt_Det2)
+                If Not IsDBNull(dt_Det2.Rows(i1).Item("m4ss1")) Then
+                    satbalqty = satbalqty + dt_Det2.Rows(i1).Item("m4ss1")
+                    satbalamt = satbalamt + dt_Det2.Rows(i1).Item("m4ss2")
+                    grandSRETQty = grandSRETQty + dt_Det2.Rows(i1).Item("m4ss1")
+                    grandSRETAmt = grandSRETAmt + dt_Det2.Rows(i1).Item("m4ss2")
+                    detstkqty = detstkqty + dt_Det2.Rows(i1).Item("m4ss1")
+                    detstkamt = detstkamt + dt_Det2.Rows(i1).Item("m4ss2")
                     qtyfreeFlag = 1
                 End If
             End If
@@ -485,14 +485,14 @@ Partial Public Class ReportEssNet
                 If JK_ReSetProgressbar("Breakage / Expired / Purchase Return", "Preparing...", 0, 0, "", -1) Then Exit Sub
                 utilstr1 = "select sum(TinReturnDetail.quantity+TinReturnDetail.quantityfree) as m4ss1,sum(TinReturnDetail.amount) as m4ss2 from  (TinReturnDetail left join transferin on TinReturnDetail.creditno=transferin.sno) where transferin.sdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and transferin.pcode in (" & mstr & ") and TinReturnDetail.pno1 = " & pno.ToString.Trim & " and TinReturnDetail.status = 'F'"
                 adp.SelectCommand = New OleDb.OleDbCommand(utilstr1, con1)
-                adp.Fill(Dt_Par6)
-                If Not IsDBNull(Dt_Par6.Rows(i1).Item("m4ss1")) Then
-                    satbalqty = satbalqty + Dt_Par6.Rows(i1).Item("m4ss1")
-                    satbalamt = satbalamt + Dt_Par6.Rows(i1).Item("m4ss2")
-                    grandSRETQty = grandSRETQty + Dt_Par6.Rows(i1).Item("m4ss1")
-                    grandSRETAmt = grandSRETAmt + Dt_Par6.Rows(i1).Item("m4ss2")
-                    detstkqty = detstkqty + Dt_Par6.Rows(i1).Item("m4ss1")
-                    detstkamt = detstkamt + Dt_Par6.Rows(i1).Item("m4ss2")
+                adp.Fill(Dt_Par7)
+                If Not IsDBNull(Dt_Par7.Rows(i1).Item("m4ss1")) Then
+                    satbalqty = satbalqty + Dt_Par7.Rows(i1).Item("m4ss1")
+                    satbalamt = satbalamt + Dt_Par7.Rows(i1).Item("m4ss2")
+                    grandSRETQty = grandSRETQty + Dt_Par7.Rows(i1).Item("m4ss1")
+                    grandSRETAmt = grandSRETAmt + Dt_Par7.Rows(i1).Item("m4ss2")
+                    detstkqty = detstkqty + Dt_Par7.Rows(i1).Item("m4ss1")
+                    detstkamt = detstkamt + Dt_Par7.Rows(i1).Item("m4ss2")
                     qtyfreeFlag = 1
                 End If
             End If

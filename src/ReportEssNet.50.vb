@@ -35,6 +35,8 @@ Partial Public Class ReportEssNet
             Exit Sub
         End If
         Dim salepur As Integer
+        If SK_FrmCusparty.DataGridView1.Rows(2).Cells(0).Value = True Then salepur = 1
+        If SK_FrmCusparty.DataGridView1.Rows(3).Cells(0).Value = True Then salepur = salepur + 2
         Dim fontbold As Font
         Dim neglist As New ArrayList
 

@@ -64,8 +64,8 @@ Partial Public Class ReportEssNet
         Dim mStrM As String = ""
         Dim Db As String
         Dim Pd As String
-        Dim NP1 As Integer
-        Dim NP2 As Integer
+        Dim NP1 As Double
+        Dim NP2 As Double
         Dim GR1 As Integer
         Dim GR2 As Integer
         Dim NOP As Integer
@@ -77,7 +77,7 @@ Partial Public Class ReportEssNet
         Dim Mrp As Double
         Dim Pnet As Double
         Dim iRow As Integer
-        Dim iDiff As Integer
+        Dim iDiff As Double
         Dim StrDiff As String = Nothing
         Dim Pparam As String = String.Empty
         Dim iCnt As Integer = 0
@@ -105,7 +105,7 @@ Partial Public Class ReportEssNet
         ' Closing the dialog ends the report before the form is shown.
         If SK_FrmCusparty.JK_Close = True Then Exit Sub
         ' PrFlag drives every later choice: 1 uses only the Purchase tables, 2 only Transferin, 3
-        ' both. Row 0 ticked with row 1 unticked gives 1; every other combination ends as 3.
+        ' both. Row 0 alone gives 1, row 1 alone gives 2, both or neither give 3.
         If SK_FrmCusparty.DataGridView1.Rows(0).Cells(0).Value = True Then
             If SK_FrmCusparty.DataGridView1.Rows(1).Cells(0).Value = True Then
                 PrFlag = 3
@@ -113,7 +113,7 @@ Partial Public Class ReportEssNet
                 PrFlag = 1
             End If
         Else
-            If SK_FrmCusparty.DataGridView1.Rows(0).Cells(0).Value = True Then
+            If SK_FrmCusparty.DataGridView1.Rows(1).Cells(0).Value = True Then
                 PrFlag = 2
             Else
                 PrFlag = 3
@@ -123,9 +123,9 @@ Partial Public Class ReportEssNet
 
         ' sCount1 is used as a flag here. It stays 0 when no supplier is ticked, so the next loop
         ' takes every supplier. It becomes 5 when at least one is ticked, so only ticked ones are
-        ' taken. Both loops start at row 1, so row 0 of DataGridView2 is never read.
+        ' taken.
         sCount1 = 0
-        For I1 = 1 To SK_FrmCusparty.DataGridView2.Rows.Count - 1
+        For I1 = 0 To SK_FrmCusparty.DataGridView2.Rows.Count - 1
             If SK_FrmCusparty.DataGridView2.Rows(I1).Cells(0).Value = True Then
                 sCount1 = 5
                 Exit For
@@ -133,7 +133,7 @@ Partial Public Class ReportEssNet
         Next
         ' Builds a quoted, comma-separated list of codes from column 2, e.g. '12','40'. The
         ' supplier query matches it against Val(Party.Pcode).
-        For I1 = 1 To SK_FrmCusparty.DataGridView2.Rows.Count - 1
+        For I1 = 0 To SK_FrmCusparty.DataGridView2.Rows.Count - 1
             If sCount1 = 0 Or SK_FrmCusparty.DataGridView2.Rows(I1).Cells(0).Value = True Then
                 If str_In = "" Then
                     str_In = "'" & SK_FrmCusparty.DataGridView2.Rows(I1).Cells(2).Value & "'"
@@ -381,11 +381,11 @@ Partial Public Class ReportEssNet
                         da.Fill(dt_A)
                     End If
                     NopUnq = dt_A.Rows.Count
-                    dt_A.Dispose()
+                    dt_A.Clear()
 
                     '************************************************************UNIQUE PRODUCTS
                     StrDiff = ""
-                    Dim NopAry(NopIdx) As String
+                    Dim NopAry(4) As String
 
                     For NopIdx = LBound(NopAry) To UBound(NopAry)
                         NopAry(NopIdx) = 0
@@ -395,9 +395,9 @@ Partial Public Class ReportEssNet
 
                     ' Ranking pass over dt_C. SrNo1 is the row's position inside its Pno1 group
                     ' and goes back to 0 when Pno1 changes, so position 0 is the largest discount.
-                    ' For the current supplier, a hit at position p (1 to 4) adds one to NopAry(p
-                    ' - 1). Example: Pno1 7 has rows for suppliers 3 (25%), 5 (20%) and 9 (10%);
-                    ' for supplier 5 the hit is at position 1, so NopAry(0) rises by 1.
+                    ' For the current supplier, a hit at position p (1 to 4) adds one to NopAry(p).
+                    ' Example: Pno1 7 has rows for suppliers 3 (25%), 5 (20%) and 9 (10%);
+                    ' for supplier 5 the hit is at position 1, so NopAry(1) rises by 1.
                     For I3 = 0 To dt_C.Rows.Count - 1
                         SrNo2 = dt_C.Rows(I3)("Pno1")
                         If Not SrNo2 = SrNo3 Then SrNo1 = 0
@@ -407,7 +407,7 @@ Partial Public Class ReportEssNet
                                 ' StrDiff collects the products already seen for this supplier,
                                 ' including its position-0 hits. The InStr test lets each product
                                 ' count at most once across both the dt_C and dt_P passes.
-                                If InStr(StrDiff, SrNo2) = 0 Then NopAry(SrNo1 - 1) = Val(NopAry(SrNo1 - 1)) + 1
+                                If InStr(StrDiff, SrNo2) = 0 Then NopAry(SrNo1) = Val(NopAry(SrNo1)) + 1
                             End If
                             If Val(SrNo1) < 5 Then StrDiff = StrDiff & "," & SrNo2
                         End If
@@ -429,7 +429,7 @@ Partial Public Class ReportEssNet
                         SrNo3 = dt_P.Rows(I3)("Pno1")
                         If dt_P.Rows(I3)("Pcode") = Val(I2) Then
                             If Val(SrNo1) > 0 And Val(SrNo1) < 5 Then
-                                If InStr(StrDiff, SrNo2) = 0 Then NopAry(SrNo1 - 1) = Val(NopAry(SrNo1 - 1)) + 1
+                                If InStr(StrDiff, SrNo2) = 0 Then NopAry(SrNo1) = Val(NopAry(SrNo1)) + 1
                             End If
                             If Val(SrNo1) < 5 Then StrDiff = StrDiff & "," & SrNo2
                         End If
@@ -437,11 +437,6 @@ Partial Public Class ReportEssNet
                         iCnt = iCnt + 1
                     Next
 
-
-                    dtMain.Rows(Nop1)(1) = Val(NopAry(1))
-                    dtMain.Rows(Nop2)(1) = Val(NopAry(2))
-                    dtMain.Rows(Nop3)(1) = Val(NopAry(3))
-                    dtMain.Rows(Nop4)(1) = Val(NopAry(4))
 
                     dr = dtMain.NewRow
                     dtMain.Rows.Add(dr)
@@ -491,7 +486,7 @@ Partial Public Class ReportEssNet
                     dtMain.Rows.Add(dr)
                     dr(0) = "NO OF PRODUCTS OF BEST SUPPLIER"
 
-                    BestRow = iCnt
+                    BestRow = dtMain.Rows.Count - 1
                     ' The 2nd to 5th best lines appear only when their count is above zero, so a
                     ' block's row count varies from one supplier to the next.
                     If Val(NopAry(1)) > 0 Then
@@ -525,7 +520,7 @@ Partial Public Class ReportEssNet
                     dr = dtMain.NewRow
                     dtMain.Rows.Add(dr)
                     dr(0) = "NO OF PRODUCTS FOR UNIQUE SUPPLIER"
-                    UnqRow = iCnt
+                    UnqRow = dtMain.Rows.Count - 1
 
                     ' Param0str1 counts other suppliers linked to the same product in
                     ' ProdSupplier. Param4 counts other suppliers linked through the same Company.
@@ -552,7 +547,7 @@ Partial Public Class ReportEssNet
                     da.SelectCommand = New Data.OleDb.OleDbCommand(strm, cn)
                     da.Fill(dt_A)
                     Frstr = dt_A.Rows.Count
-                    dt_A.Dispose()
+                    dt_A.Clear()
 
                     If JK_ReSetProgressbar("Supplier Summary Report", "Preparing...") = True Then Exit Sub
 
@@ -652,7 +647,7 @@ Partial Public Class ReportEssNet
                     Frstr = dt_A.Rows.Count
 
                     dtMain.Rows(BestRow)(1) = Val(Frstr)
-                    iRow = dtMain.Rows(0)(0)
+                    iRow = dtMain.Rows.Count
                     If Val(Frstr) > 0 Then
                         For I4 = 0 To dt_A.Rows.Count - 1
                             Param2 = dt_A.Rows(I4)("Product")
@@ -668,6 +663,7 @@ Partial Public Class ReportEssNet
                             iCnt = iCnt + 1
                         Next
                     End If
+                    dt_A.Clear()
                     '****************************************************MINIMUM MRP-PNET
                     sCount1 = "Select Count(Purchase.Sno) From Purchase INNER JOIN Purchasedetail On Purchase.Sno = Purchasedetail.Sno" _
                         & " Where Purchasedetail.Pno1 = Product.Pno1 And Val(Purchase.Pcode) <> '" & I2 & "' And Purchase.Sdate Between #" & P_Dt1 & "# And #" & P_Dt2 & "#"
@@ -708,7 +704,7 @@ Partial Public Class ReportEssNet
                         da.Fill(dt_A)
                     End If
                     Frstr = dt_A.Rows.Count
-                    dr(1) = Val(Frstr)
+                    dtMain.Rows(UnqRow)(1) = Val(Frstr)
 
                     If Val(Frstr) > 0 Then
                         For I4 = 0 To dt_A.Rows.Count - 1
@@ -717,8 +713,7 @@ Partial Public Class ReportEssNet
                             Param2 = dt_A.Rows(I4)("Product")
                             Mrp = Format(dt_A.Rows(I4)("Mrp"), "########0.00")
                             Pnet = Format(dt_A.Rows(I4)("Pnet"), "########0.00")
-                            ' iDiff is an Integer, so the MRP-to-rate gap is rounded to a whole
-                            ' number before the margin is worked out. Example: Mrp 120, Pnet 90
+                            ' The margin is the MRP-to-rate gap over the MRP. Example: Mrp 120, Pnet 90
                             ' gives iDiff 30 and a margin of 30 / 120 * 100 = 25.00. The cell then
                             ' reads "Name [ 120-90-25.00 ]". A gap of zero or less shows 0.00.
                             iDiff = Val(Mrp) - Val(Pnet)
@@ -737,7 +732,7 @@ Partial Public Class ReportEssNet
                                 dr = dtMain.NewRow
                                 dtMain.Rows.Add(dr)
                             Else
-                                I4 = iRow
+                                dr = dtMain.Rows(iRow)
                             End If
                             dr(1) = Param2 & " [ " & Mrp & "-" & Pnet & "-" & StrDiff & " ]"
                             iRow = iRow + 1
@@ -745,7 +740,7 @@ Partial Public Class ReportEssNet
                         Next
                     End If
 
-                    dt_A.Dispose()
+                    dt_A.Clear()
                     ' Blank separator row between supplier blocks.
                     dr = dtMain.NewRow
                     dtMain.Rows.Add(dr)
