@@ -397,9 +397,9 @@ SkError:
 
         Dim sc
         sc = 0
-        ' The table has RowCount rows: the header plus grid rows 0 to RowCount-2, filled by the
-        ' loop below. For 10 grid rows that is a header and 9 data rows.
-        wDoc.Tables.Add(wDoc.Range(0, 0), L_RowTD + firstCol, LCol)
+        ' The table has RowCount + 1 rows: the header plus grid rows 0 to RowCount-1, filled by
+        ' the loop below. For 10 grid rows that is a header and 10 data rows.
+        wDoc.Tables.Add(wDoc.Range(0, 0), L_RowTD + 1 + firstCol, LCol)
 
         'Loop through the grid and store the values in the cells of the word document
         wDoc.Tables(1).Borders(Word.WdBorderType.wdBorderBottom).LineStyle = Word.WdLineStyle.wdLineStyleNone
@@ -489,7 +489,7 @@ SkError:
 
         Dim sc
         sc = 0
-        wDoc.Tables.Add(wDoc.Range(0, 0), L_RowTD + firstCol, LCol)
+        wDoc.Tables.Add(wDoc.Range(0, 0), L_RowTD + 1 + firstCol, LCol)
 
         'Loop through the grid and store the values in the cells of the word document
         wDoc.Tables(1).Borders(Word.WdBorderType.wdBorderBottom).LineStyle = Word.WdLineStyle.wdLineStyleNone
@@ -581,9 +581,9 @@ SkError:
                 Dim tArr() As Object
                 Dim sr, sc As Integer
                 Dim j, jj, j1, j2 As Object
-                ' tArr(0) is the header row, tArr(1) to tArr(RowCount-1) hold grid rows 0 to
-                ' RowCount-2, and indexes up to RowCount are printed. With RowCount 5, grid rows 0
-                ' to 3 go to tArr(1) to tArr(4).
+                ' tArr(0) is the header row, tArr(1) to tArr(RowCount) hold grid rows 0 to
+                ' RowCount-1, and indexes up to RowCount are printed. With RowCount 5, grid rows 0
+                ' to 4 go to tArr(1) to tArr(5).
                 ReDim tArr(SkRowCnt + 1)
                 j = -1 : jj = -1 : j1 = 0 : j2 = 0
                 jj = -1 : j1 = 0
@@ -597,7 +597,7 @@ SkError:
                 tArr(0) = tArr(0) & "</tr>"
 
                 j = 0 : jj = -1 : j1 = 0 : j2 = 1
-                For sr = 0 To SkRowCnt - (2 - sRow01)
+                For sr = 0 To SkRowCnt - (1 - sRow01)
                     j2 = sRow + j + sRow1
                     jj = -1
                     j = j + 1
@@ -703,7 +703,7 @@ OpenInExplorer_Error:
         tArr(0) = tArr(0) & "</tr>"
 
         j = 0 : jj = -1 : j1 = 0 : j2 = 1
-        For sr = 0 To SkRowCnt - (2 - sRow01)
+        For sr = 0 To SkRowCnt - (1 - sRow01)
             j2 = sRow + j + sRow1
             jj = -1
             j = j + 1
@@ -779,7 +779,7 @@ OpenInExplorer_Error:
         tArr(0) = tArr(0) & "</tr>"
 
         j = 0 : jj = -1 : j1 = 0 : j2 = 1
-        For sr = 0 To SkRowCnt - (2 - sRow01)
+        For sr = 0 To SkRowCnt - (1 - sRow01)
             j2 = sRow + j + sRow1
             jj = -1
             j = j + 1
@@ -829,9 +829,9 @@ OpenInExplorer_Error:
             tp_repcol = ""
             mystr1 = ""
             GetSno = ""
-            ' The column's ToString text is its key. The load functions compare it trimmed and
-            ' case-insensitively.
-            mystr1 = P_Tgt.Columns(p_cols).ToString
+            ' The column's ToString text is its key, listed in display order. The load functions
+            ' compare it trimmed and case-insensitively.
+            mystr1 = P_Tgt.Columns.Cast(Of DataGridViewColumn).OrderBy(Function(c) c.DisplayIndex).ElementAt(p_cols).ToString
             GetSno = P_Tgt.Columns(p_cols).Width
 
             If conDefColPos = "" Then
@@ -854,7 +854,7 @@ OpenInExplorer_Error:
         Next
         ' A red marker shows up as 255 in the colour list. Without one, the user is told how to
         ' mark a column and nothing is saved.
-        If InStr(p_repcol, "255,") = 0 Then
+        If InStr(p_repcol & ",", "255,") = 0 Then
             MsgBox("To Add Column On Report Customization Setting," + vbNewLine + "Press Enter Key On Any Cell To Save That Column On Current Setting That Will Be Reddish Top Cell. !!!", vbInformation, "PMS")
             Exit Function
         End If
@@ -970,15 +970,15 @@ BackXRpt:
             chk_colmast = Split(p_colmast, ",")
 
             Dim kl As Integer
-            ' The search for a saved key starts at its own position kl, and a match is moved by
-            ' DisplayIndex only. The Columns index stays unchanged.
+            ' The search for a saved key runs over all columns, and a match is moved to display
+            ' position kl by DisplayIndex only. The Columns index stays unchanged.
             For kl = LBound(chk_col) To UBound(chk_col)
                 p_col = chk_col(kl)
-                For p = kl To P_Tgt.ColumnCount - 1
+                For p = 0 To P_Tgt.ColumnCount - 1
                     tp_col = P_Tgt.Columns(p).ToString
                     If LTrim(RTrim(UCase(p_col))) = LTrim(RTrim(UCase(tp_col))) Then
 
-                        If p <> kl Then
+                        If P_Tgt.Columns(p).DisplayIndex <> kl Then
                             P_Tgt.Columns(p).DisplayIndex = kl
                         End If
                         Exit For

@@ -35,7 +35,7 @@ Partial Friend Class pmsdisplayRNew
             ' colour is left unchanged by Space.
             If dg.Item(StoreValue, 0).Style.BackColor.Equals(Color.Magenta) Then
                 dg.Item(StoreValue, 0).Style.BackColor = ColorTranslator.FromOle(&HFFFFFF)
-            ElseIf ColorTranslator.ToOle(dg.Item(StoreValue, 0).Style.BackColor) = &HFFFFFF Then
+            ElseIf ColorTranslator.ToOle(dg.Item(StoreValue, 0).InheritedStyle.BackColor) = &HFFFFFF Then
                 dg.Item(StoreValue, 0).Style.BackColor = Color.Magenta
             End If
         End If

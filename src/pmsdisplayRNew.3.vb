@@ -191,7 +191,7 @@ Partial Friend Class pmsdisplayRNew
     End Sub
     Public Sub PopupMenuUnfreeze_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles PopupMenuUnfreeze.Click
         On Error Resume Next
-        dg.Columns(0).Frozen = True
+        dg.Columns(0).Frozen = False
 
     End Sub
 

@@ -44,10 +44,23 @@ Partial Friend Class pmsdisplayRNew
         End If
     End Sub
 
+    Private Sub dg_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles dg.MouseDown
+        ' A press on a column header picks the column to drag; anywhere else picks none.
+        Dim ri As DataGridView.HitTestInfo = dg.HitTest(e.X, e.Y)
+        intDragColumn = If(ri.Type = DataGridViewHitTestType.ColumnHeader, ri.ColumnIndex, -1)
+    End Sub
+
+    Private Sub dg_OLEStartDrag(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles dg.MouseMove
+        ' Moving onto another column with the button held starts the drag that dg_OLEDragDrop ends.
+        If e.Button = MouseButtons.Left AndAlso intDragColumn >= 0 AndAlso dg.Cursor <> Cursors.SizeWE AndAlso dg.HitTest(e.X, e.Y).ColumnIndex <> intDragColumn Then
+            dg.DoDragDrop(intDragColumn, DragDropEffects.Copy)
+        End If
+    End Sub
+
     Private Sub dg_OLEDragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles dg.DragDrop
         On Error Resume Next
         Dim ri As DataGridView.HitTestInfo
-        ri = dg.HitTest(e.X, e.Y)
+        ri = dg.HitTest(dg.PointToClient(New Point(e.X, e.Y)).X, dg.PointToClient(New Point(e.X, e.Y)).Y)
         ' Moves the column whose index is in intDragColumn to the display position under the drop
         ' point. If the point is not over a column the index is -1, the assignment throws, and On
         ' Error Resume Next leaves the order as it was.
@@ -130,22 +143,19 @@ Partial Friend Class pmsdisplayRNew
                 JK_ModExcelForGridView.Sk_GetReportDefColPosOnDgv(dg.Parent.Parent.Parent.Text, dg, Adox)
 
             Case "EditGrid"
-                If ToolItem.Tag <> "" Then
+                ' As with Freeze, the caption carries the state, so the Tag keeps selecting this case.
+                If ToolItem.Text = "Editable" Then
                     ToolItem.Text = "Noneditable"
-                    ToolItem.Tag = 1
                     dg.BeginEdit(True)
                 Else
-                    ToolItem.Tag = ""
                     ToolItem.Text = "Editable"
                     dg.EndEdit()
                 End If
 
             Case "SplitGrid"
-                If ToolItem.Tag <> "" Then
-                    ToolItem.Tag = 1
+                If ToolItem.Text = "Split" Then
                     ToolItem.Text = "Unsplit"
                 Else
-                    ToolItem.Tag = ""
                     ToolItem.Text = "Split"
                 End If
 
@@ -154,7 +164,8 @@ Partial Friend Class pmsdisplayRNew
                 If ToolItem.Text = "Unfreeze" Then
                     ToolItem.Text = "Freeze"
                     Dim colIndex As Integer = dg.CurrentCell.ColumnIndex
-                    dg.Columns(dg.ColumnCount - 1).Frozen = False
+                    ' Unfreezing the first column unfreezes every column displayed to its right.
+                    dg.Columns(0).Frozen = False
                 Else
                     ToolItem.Text = "Unfreeze"
                     Dim colIndex As Integer = dg.CurrentCell.ColumnIndex
@@ -277,7 +288,7 @@ Partial Friend Class pmsdisplayRNew
         ' Capture right mouse clicks.
         If e.Button = System.Windows.Forms.MouseButtons.Right Then
             PopupMenuForm11.Visible = True
-            PopupMenuForm11.Show(e.Location)
+            PopupMenuForm11.Show(CType(sender, Control), e.Location)
         End If
     End Sub
 
@@ -336,7 +347,7 @@ Partial Friend Class pmsdisplayRNew
         If dg.Rows.Count > 1 Then
             ' Marks the current cell lime only while it is still white, so cells given another
             ' colour keep it.
-            If dg.CurrentCell.Style.BackColor.Equals(System.Drawing.Color.White) Then
+            If dg.CurrentCell.InheritedStyle.BackColor.Equals(System.Drawing.Color.White) Then
                 dg.CurrentCell.Style.BackColor = Color.Lime
             End If
         End If

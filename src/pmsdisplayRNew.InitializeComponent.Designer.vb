@@ -714,6 +714,7 @@ Partial Friend Class pmsdisplayRNew
         '
         Me.dg.AllowDrop = True
         Me.dg.AllowUserToAddRows = False
+        Me.dg.DefaultCellStyle.BackColor = System.Drawing.Color.White
         Me.dg.Anchor = CType(System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         Me.dg.Location = New System.Drawing.Point(3, 80)
         Me.dg.Name = "dg"
