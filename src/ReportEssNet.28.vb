@@ -236,6 +236,11 @@ Partial Public Class ReportEssNet
                     NoOfCustomers = NoOfCustomers + 1
                     NoOfCustomersTot = NoOfCustomersTot + 1
                 Next
+                If NoOfCustomers > 1 Then
+                    dR = dtMain.NewRow
+                    dtMain.Rows.Add(dR)
+                    dR(0) = "TOTAL NO OF CUSTOMERS : " & NoOfCustomers
+                End If
             End If
 
             ' Trailing blank row after the last customer.

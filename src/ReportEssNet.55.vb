@@ -35,7 +35,7 @@ Partial Public Class ReportEssNet
         Dim i_DrSno As Integer
         Dim i_InvCnt As Integer
         Dim o_DrTot As Object
-        Dim o_DrComm As Object
+        Dim o_DrComm() As Object
         Dim i_Cnt As Integer
         Dim s_Rpt As String = ""
         Dim s_col1, s_col2, s_col3, s_col4, s_col5 As String
@@ -50,14 +50,14 @@ Partial Public Class ReportEssNet
         Dim d_PAmt, d_PQty, d_SAmt, d_NAmt, sar_ComPer, sar_ComAmt As Double
         Dim sar_Date As Date
         Dim i_GRow As Integer
-        Dim o_GComm As Object
+        Dim o_GComm() As Object
         Dim o_GAmt As Object
         Dim s_Head As String
         Dim i_HeadCnt As Integer
         Dim s_Type As Integer
         Dim s_DocSql As String
         Dim s_PartySql As String
-        Dim ar_CseqNo As Integer
+        Dim ar_CseqNo As String
         Dim s_TrCol1, s_TrCol2, s_TrCol3 As String
         Dim i_DocRow As Integer
         Dim i_Col As Integer
@@ -78,7 +78,7 @@ Partial Public Class ReportEssNet
         Dim s_RunComm As String
         Dim d_DrGross, d_RunGross, d_RunAmt As Double
         Dim i_DtRow As Integer = 0
-        Dim o_GAmtArr As Object
+        Dim o_GAmtArr() As Object
         Dim o_GTotComm As Object
         Dim y_sar_Item(i_DtRow) As Object
         Dim d_DrAmt(i_DrCol) As Object
@@ -275,11 +275,12 @@ Partial Public Class ReportEssNet
                 If i_PFlag = 0 Or SK_FrmCusparty.DataGridView2.Rows(i_DtRow).Cells(0).Value = True Then
                     s_PartySql = "Select * from Party where Pname= ?"
                     da_CenterRep.SelectCommand = New OleDb.OleDbCommand(s_PartySql, pmsConnection)
-                    da_CenterRep.SelectCommand.Parameters.AddWithValue("?", Convert.ToString(SK_FrmCusparty.DataGridView2.Rows(i_DtRow).Cells(0).Value))
+                    da_CenterRep.SelectCommand.Parameters.AddWithValue("?", Convert.ToString(SK_FrmCusparty.DataGridView2.Rows(i_DtRow).Cells(1).Value))
+                    dt_Head = New DataTable
                     da_CenterRep.Fill(dt_Head)
                     i_Row = dt_Head.Rows.Count
-                    If i_DtRow < dt_Head.Rows.Count Then
-                        lst_TrDoc.Add(dt_Head.Rows(i_DtRow)("Pcode"))
+                    If i_RowIdx < dt_Head.Rows.Count Then
+                        lst_TrDoc.Add(dt_Head.Rows(i_RowIdx)("Pcode"))
                         If s_TrDoc = "" Then
                             s_TrDoc = "?"
                         Else
@@ -314,8 +315,10 @@ Partial Public Class ReportEssNet
 
                 da_CenterRep.SelectCommand = New OleDb.OleDbCommand(s_Rpt, pmsConnection)
                 AddDoctorCommListParameters(da_CenterRep.SelectCommand, lst_TrDoc, If(i_Prog = 3, 8, 4))
+                dt_Head = New DataTable
                 da_CenterRep.Fill(dt_Head)
                 i_Row = dt_Head.Rows.Count
+                ReDim y_sar_Item(i_Row - 1), d_DrAmt(i_Row - 1), o_GAmtArr(i_Row - 1), o_DrComm(i_Row - 1), o_GComm(i_Row - 1)
                 dtMain = Nothing
                 dtMain = New DataTable
 
@@ -325,6 +328,7 @@ Partial Public Class ReportEssNet
                 ar_GrpCol = dtMain.Columns.Count
 
                 JK_ShowProgressbar("Doctor Sales Commission", "Preparing...", myform, 0, 0, "")
+                i_DtRow = 0
                 For ar_GrpCol = 0 To dt_Head.Rows.Count - 1
                     If JK_ReSetProgressbar("Doctor Sales Commission ", "Preparing...", 0, 0, "", -1) Then Exit Sub
 
@@ -397,6 +401,7 @@ Partial Public Class ReportEssNet
                         d_RunGross = 0
 
                         For i_DrCol = LBound(y_sar_Item) To UBound(y_sar_Item)
+                            o_DrComm(i_DrCol) = 0
                             d_DrAmt(i_DrCol) = 0
                         Next
                         sar_DrStr = "Select * from Doctor Where Pname= ?"
@@ -429,12 +434,13 @@ Partial Public Class ReportEssNet
                             AddDoctorCommListParameters(da_CenterRep.SelectCommand, lst_TrDoc, 1)
                             AddDoctorCommListParameters(da_CenterRep.SelectCommand, lst_gPno, 1)
                         End If
-                        da_CenterRep.Fill(dt_Head)
-                        i_Cnt = dt_Head.Rows.Count
+                        dt_LastCol = New DataTable
+                        da_CenterRep.Fill(dt_LastCol)
+                        i_Cnt = dt_LastCol.Rows.Count
                         If i_Cnt > 0 Then
                             i_DocRow = 5
                             i_DocFlag = 0
-                            For i_Inv = 0 To SK_FrmCusparty.DataGridView1.Rows.Count - 1
+                            For i_Inv = 0 To dt_LastCol.Rows.Count - 1
                                 If JK_ReSetProgressbar("Doctor Sales Commission ", "Preparing...", 0, 0, "", -1) Then Exit Sub
                                 s_Comp = 0
                                 d_TAmt = 0
@@ -442,8 +448,8 @@ Partial Public Class ReportEssNet
                                 sar_ComPer = 0
                                 d_Comm = 0
                                 i_InvFlag = 5
-                                i_Invno = dt_LastCol.Rows(i_RowIdx)("InvNo")
-                                s_InvType = dt_LastCol.Rows(i_RowIdx)("Type")
+                                i_Invno = dt_LastCol.Rows(i_Inv)("InvNo")
+                                s_InvType = dt_LastCol.Rows(i_Inv)("Type")
                                 i_Col = 3
 
                                 For i_DrCol = LBound(y_sar_Item) To UBound(y_sar_Item)
@@ -452,20 +458,19 @@ Partial Public Class ReportEssNet
                                     d_NAmt = 0
                                     sar_ComPer = 0
                                     d_Comm = 0
-                                    If i_Prog = 1 Then
+                                    If i_Prog = 1 Or i_Prog = 3 Then
                                         sar_ProdStr = "Select Saledetail.Pno1 As Pno,Sum(Saledetail.quantity)  As Qty, Sum(Saledetail.Rate * Saledetail.quantity - Saledetail.discount)  As Amount ,Product.Groupname As Gno , Product.Company As Company From Sale,Saledetail,Product Where Sale.Invno = Saledetail.Invno And Saledetail.Pno1 = Product.Pno1 And Sale.Invno = '" & i_Invno & "' And Sale.Type = ? And Val(Product.Company) = ? Group By Saledetail.Pno1,Product.Groupname , Product.Company"
                                     ElseIf i_Prog = 2 Then
                                         sar_ProdStr = "Select Transferoutdetail.Pno1 As Pno,Sum(Transferoutdetail.quantity)  As Qty, Sum(Transferoutdetail.Rate * Transferoutdetail.quantity - Transferoutdetail.discount) As Amount ,Product.Groupname As Gno , Product.Company As Company From Transferout,Transferoutdetail,Product Where Transferout.Invno = Transferoutdetail.Invno And Transferoutdetail.Pno1 = Product.Pno1 And Transferout.Invno = '" & i_Invno & "' And Transferout.Type = ? And Val(Product.Company) = ? Group By Transferoutdetail.Pno1,Product.Groupname , Product.Company"
-                                    ElseIf i_Prog = 3 Then
-                                        sar_ProdStr = "Select Saledetail.Pno1 As Pno,Sum(Saledetail.quantity)  As Qty, Sum(Saledetail.Rate * Saledetail.quantity - Saledetail.discount) As Amount ,Product.Groupname As Gno , Product.Company As Company From Sale,Saledetail,Product Where Sale.Invno = Saledetail.Invno And Saledetail.Pno1 = Product.Pno1 And Sale.Invno = '" & i_Invno & "' And Sale.Type = ? And Val(Product.Company) = ? Group By Saledetail.Pno1,Product.Groupname , Product.Company"
+                                    End If
+                                        dt_Head = New DataTable
                                         da_CenterRep.SelectCommand = New OleDb.OleDbCommand(sar_ProdStr, pmsConnection)
                                         da_CenterRep.SelectCommand.Parameters.AddWithValue("?", If(s_InvType, String.Empty))
                                         da_CenterRep.SelectCommand.Parameters.AddWithValue("?", Convert.ToString(y_sar_Item(i_DrCol)))
                                         da_CenterRep.Fill(dt_Head)
                                         i_Row = dt_Head.Rows.Count
-                                        If i_Row = 0 Then
+                                        If i_Prog = 3 And i_Row = 0 Then
                                             sar_TrStr = "Select Transferoutdetail.Pno1 As Pno,Sum(Transferoutdetail.quantity)  As Qty, Sum(Transferoutdetail.Rate * Transferoutdetail.quantity - Transferoutdetail.discount) As Amount ,Product.Groupname As Gno , Product.Company As Company From Transferout,Transferoutdetail,Product Where Transferout.Invno = Transferoutdetail.Invno And Transferoutdetail.Pno1 = Product.Pno1 And Transferout.Invno = '" & i_Invno & "' And Transferout.Type = ? And Val(Product.Company) = ? Group By Transferoutdetail.Pno1,Product.Groupname , Product.Company"
-                                        End If
                                         da_CenterRep.SelectCommand = New OleDb.OleDbCommand(sar_TrStr, pmsConnection)
                                         da_CenterRep.SelectCommand.Parameters.AddWithValue("?", If(s_InvType, String.Empty))
                                         da_CenterRep.SelectCommand.Parameters.AddWithValue("?", Convert.ToString(y_sar_Item(i_DrCol)))
@@ -479,7 +484,7 @@ Partial Public Class ReportEssNet
                                         d_Comm = 0
                                         d_NAmt = 0
                                         s_Comp1 = ""
-                                        For i_Prd = 0 To SK_FrmCusparty.DataGridView1.RowCount - 1
+                                        For i_Prd = 0 To dt_Head.Rows.Count - 1
                                             i_Pno1 = dt_Head.Rows(i_Prd)("Pno")
                                             s_GrpName = dt_Head.Rows(i_Prd)("Gno")
                                             s_CompName = dt_Head.Rows(i_Prd)("Company")
@@ -489,20 +494,21 @@ Partial Public Class ReportEssNet
                                                 d_SAmt = 0
                                             End If
 
-                                            If dt_Head.Rows(i_RowIdx)("Qty").ToString <> "" Then
-                                                d_PQty = dt_Head.Rows(i_RowIdx)("Qty").ToString
+                                            If dt_Head.Rows(i_Prd)("Qty").ToString <> "" Then
+                                                d_PQty = dt_Head.Rows(i_Prd)("Qty").ToString
                                             Else
                                                 d_PQty = 0
                                             End If
 
-                                            sar_chk = dt_Head.Rows(i_RowIdx)("Pno")
+                                            sar_chk = dt_Head.Rows(i_Prd)("Pno")
                                             If Val(sar_chk) <> Val(s_Comp1) Then
-                                                sar_Date = Format(dt_LastCol.Rows(i_RowIdx)("Invdate"), "dd/MM/yy")
+                                                sar_Date = Format(dt_LastCol.Rows(i_Inv)("Invdate"), "MM/dd/yy")
                                                 d_NAmt = 0
                                                 sar_ComPer = 0
                                                 sar_ComAmt = 0
                                                 sar_str = "Select Commissiondetail.Commissionper As Comper,Commissiondetail.CommissionAmt As ComAmt From Commission,Commissiondetail Where Commission.Sno = Commissiondetail.Sno And Val(Commission.Doctor) = '" & i_DrSno & "' And Val(Commissiondetail.Pno1) = '" & i_Pno1 & "' And Commission.Fromdate <= #" & sar_Date & "# And Commission.Todate >= #" & sar_Date & "#"
                                                 da_CenterRep.SelectCommand = New OleDb.OleDbCommand(sar_str, pmsConnection)
+                                                dt_CDeal.Clear()
                                                 da_CenterRep.Fill(dt_CDeal)
                                                 i_Doccnt = dt_CDeal.Rows.Count
                                                 If i_Doccnt = 0 Then
@@ -553,7 +559,7 @@ Partial Public Class ReportEssNet
                                                 End If
                                             End If
 
-                                            s_Comp1 = dt_Head.Rows(i_RowIdx)("Pno").ToString
+                                            s_Comp1 = dt_Head.Rows(i_Prd)("Pno").ToString
 
                                             If Val(sar_ComPer) > 0 Or Val(sar_ComAmt) > 0 Then
                                                 i_TotQty = Val(i_TotQty) + Val(d_PQty)
@@ -575,16 +581,16 @@ Partial Public Class ReportEssNet
                                             dr_Main = dtMain.NewRow
                                             dtMain.Rows.Add(dr_Main)
 
-                                            SK_FrmCusparty.DataGridView1.Rows(i_RowIdx).Cells(0).Value = SK_FrmCusparty.DataGridView1.Rows(i_DtRow).Cells(0).Value
+                                            dr_Main(0) = SK_FrmCusparty.DataGridView1.Rows(i_DtRow).Cells(1).Value
                                             i_DocRow = 0
                                             i_GRow = i_GRow + 1
                                         End If
                                         If Val(i_InvFlag) > 0 Then
                                             dr_Main = dtMain.NewRow
                                             dtMain.Rows.Add(dr_Main)
-                                            dr_Main(0) = dt_LastCol.Rows(i_RowIdx)("Invoice")
-                                            dr_Main(1) = Format(dt_LastCol.Rows(i_RowIdx)("Invdate"), "dd/MM/yy")
-                                            dr_Main(2) = Format(dt_LastCol.Rows(i_RowIdx)("Gross"), "########0.00")
+                                            dr_Main(0) = dt_LastCol.Rows(i_Inv)("Invoice")
+                                            dr_Main(1) = Format(dt_LastCol.Rows(i_Inv)("Invdate"), "dd/MM/yy")
+                                            dr_Main(2) = Format(dt_LastCol.Rows(i_Inv)("Gross"), "########0.00")
 
                                             d_RunGross = Val(d_RunGross) + Val(dr_Main(2))
                                             d_DrGross = Val(d_DrGross) + Val(dr_Main(2))
@@ -599,13 +605,15 @@ Partial Public Class ReportEssNet
                                         d_DrAmt(i_DrCol) = Val(d_DrAmt(i_DrCol)) + Val(dr_Main(i_Col))
                                         o_GAmtArr(i_DrCol) = Val(o_GAmtArr(i_DrCol)) + Val(dr_Main(i_Col))
                                         dr_Main(i_Col + 1) = Format(Val(d_Comm), "########0.00")
+                                        o_DrComm(i_DrCol) = Val(o_DrComm(i_DrCol)) + Val(dr_Main(i_Col + 1))
+                                        o_GComm(i_DrCol) = Val(o_GComm(i_DrCol)) + Val(dr_Main(i_Col + 1))
                                     End If
 
                                     i_Col = i_Col + 2
                                 Next
 
                                 If Val(d_TAmt) > 0 Or Val(s_Comp) > 0 Then
-                                    dr_Main(i_Col) = Format(Val(d_PAmt), "########0.00")
+                                    dr_Main(i_Col) = Format(Val(d_TAmt), "########0.00")
                                     o_GAmt = Val(o_GAmt) + Val(dr_Main(i_Col))
                                     d_RunAmt = Val(d_RunAmt) + Val(dr_Main(i_Col))
                                     o_DrTot = Val(o_DrTot) + Val(dr_Main(i_Col))
@@ -617,18 +625,23 @@ Partial Public Class ReportEssNet
                             Next
                         End If
                         If i_InvCnt > 1 Then
+                            dr_Main = dtMain.NewRow
+                            dtMain.Rows.Add(dr_Main)
                             dr_Main(0) = "TOTAL : "
                             dr_Main(2) = Format(Val(d_DrGross), "########0.00")
-                        End If
+                            i_Col = 3
                         For i_DrCol = LBound(y_sar_Item) To UBound(y_sar_Item)
                             dr_Main(i_Col) = Format(Val(d_DrAmt(i_DrCol)), "########0.00")
-                            dr_Main(i_Col + 1) = Format(Val(d_DrAmt(i_DrCol)), "########0.00")
+                            dr_Main(i_Col + 1) = Format(Val(o_DrComm(i_DrCol)), "########0.00")
                             i_Col = i_Col + 2
                         Next
-                    End If
+                            dr_Main(i_Col) = Format(Val(o_DrTot), "########0.00")
+                            dr_Main(i_Col + 1) = Format(Val(s_TotComm), "########0.00")
+                        End If
                     If i_InvCnt > 0 Then
                         dr_Main = dtMain.NewRow
                         dtMain.Rows.Add(dr_Main)
+                    End If
                     End If
                 Next
 
@@ -656,9 +669,11 @@ Partial Public Class ReportEssNet
 
                 da_CenterRep.SelectCommand = New OleDb.OleDbCommand(s_Rpt, pmsConnection)
                 AddDoctorCommListParameters(da_CenterRep.SelectCommand, lst_TrDoc, If(i_Prog = 3, 8, 4))
+                dt_Head = New DataTable
                 da_CenterRep.Fill(dt_Head)
                 i_Cnt = dt_Head.Rows.Count
                 i_LastCol = i_Cnt - 1
+                ReDim y_sar_Item(i_LastCol), d_DrAmt(i_LastCol), o_GAmtArr(i_LastCol), o_DrComm(i_LastCol), o_GComm(i_LastCol)
 
                 dtMain = Nothing
                 dtMain = New DataTable
@@ -668,12 +683,12 @@ Partial Public Class ReportEssNet
                 dtMain.Columns.Add(New DataColumn("GROSS", GetType(System.String)))
 
                 i_DtRow = 0
-                For i_Grp2 = 0 To SK_FrmCusparty.DataGridView1.RowCount - 1
-                    dtMain.Columns.Add(New DataColumn("COMPANYAMT", GetType(System.String)))
-                    dtMain.Rows(i_RowIdx)(ar_GrpCol + 1) = "COMM"
-                    y_sar_Item(i_DtRow) = dt_Head.Rows(i_RowIdx)("Company")
+                For i_Grp2 = 0 To i_LastCol
+                    dtMain.Columns.Add(New DataColumn(dt_Head.Rows(i_Grp2)("Company") & "(AMT)", GetType(System.String)))
+                    dtMain.Columns.Add(New DataColumn("COMM" & i_Grp2.ToString, GetType(System.String)))
+                    y_sar_Item(i_Grp2) = dt_Head.Rows(i_Grp2)("Company")
                     If i_RowIdx < dt_Head.Rows.Count Then
-                        lst_gPno.Add(dt_Head.Rows(i_RowIdx)("Company"))
+                        lst_gPno.Add(dt_Head.Rows(i_Grp2)("Company"))
                         If s_gPno = "" Then
                             s_gPno = "?"
                         Else
@@ -728,6 +743,7 @@ Partial Public Class ReportEssNet
                         s_DrItem = "select * from doctor where pname= ?"
                         da_CenterRep.SelectCommand = New OleDb.OleDbCommand(s_DrItem, pmsConnection)
                         da_CenterRep.SelectCommand.Parameters.AddWithValue("?", Convert.ToString(SK_FrmCusparty.DataGridView1.Rows(i_DtRow).Cells(1).Value))
+                        dt_Head = New DataTable
                         da_CenterRep.Fill(dt_Head)
                         If dt_Head.Rows(i_RowIdx)("Sno") <> "" Then
                             i_DrSno = dt_Head.Rows(i_RowIdx)("Sno")
@@ -751,6 +767,7 @@ Partial Public Class ReportEssNet
                             AddDoctorCommListParameters(da_CenterRep.SelectCommand, lst_TrDoc, 1)
                             AddDoctorCommListParameters(da_CenterRep.SelectCommand, lst_gPno, 1)
                         End If
+                        dt_LastCol = New DataTable
                         da_CenterRep.Fill(dt_LastCol)
 
                         i_Cnt = dt_LastCol.Rows.Count
@@ -759,7 +776,7 @@ Partial Public Class ReportEssNet
                             i_DocFlag = 0
                             i_RowIdx = 0
 
-                            For i_Loop = 0 To dt_Head.Rows.Count - 1
+                            For i_Loop = 0 To dt_LastCol.Rows.Count - 1
                                 If JK_ReSetProgressbar("Doctor Sales Commison ", "Preparing...", 0, 0, "", -1) Then Exit Sub
                                 s_Comp = 0
                                 d_TAmt = 0
@@ -767,8 +784,8 @@ Partial Public Class ReportEssNet
                                 sar_ComPer = 0
                                 d_Comm = 0
                                 s_Comp1 = ""
-                                i_Invno = dt_LastCol.Rows(i_RowIdx)("InvNo")
-                                i_Invno = dt_LastCol.Rows(i_RowIdx)("Type")
+                                i_Invno = dt_LastCol.Rows(i_Loop)("InvNo")
+                                s_InvType = dt_LastCol.Rows(i_Loop)("Type")
                                 i_InvFlag = 5
                                 i_Col = 3
 
@@ -777,25 +794,24 @@ Partial Public Class ReportEssNet
                                     sar_ComPer = 0
                                     d_Comm = 0
                                     d_NAmt = 0
-                                    If i_Prog = 1 Then
+                                    If i_Prog = 1 Or i_Prog = 3 Then
                                         sar_GrpStr = "Select Saledetail.Pno1 As Pno, Saledetail.Rate As Rate , Saledetail.quantity As Qty , Saledetail.Discount As Discount ,Product.groupname As Gno , Product.Company As Company From Sale,Saledetail,Product Where Sale.Invno = Saledetail.Invno And Saledetail.Pno1 = Product.Pno1 And Sale.Invno = '" & i_Invno & "' And Sale.Type = ? And Product.groupname = ?"
                                     ElseIf i_Prog = 2 Then
                                         sar_GrpStr = "Select Transferoutdetail.Pno1 As Pno, Transferoutdetail.Rate As Rate , Transferoutdetail.quantity As Qty , Transferoutdetail.Discount As Discount ,Product.groupname As Gno , Product.Company As Company From Transferout,Transferoutdetail,Product Where Transferout.Invno = Transferoutdetail.Invno And Transferoutdetail.Pno1 = Product.Pno1 And Transferout.Invno = '" & i_Invno & "' And Transferout.Type = ? And Product.groupname = ?"
-                                    ElseIf i_Prog = 3 Then
-                                        sar_GrpStr = "Select Saledetail.Pno1 As Pno, Saledetail.Rate As Rate , Saledetail.quantity As Qty , Saledetail.Discount As Discount ,Product.groupname As Gno , Product.Company As Company From Sale,Saledetail,Product Where Sale.Invno = Saledetail.Invno And Saledetail.Pno1 = Product.Pno1 And Sale.Invno = '" & i_Invno & "' And Sale.Type = ? And Product.groupname = ?"
+                                    End If
+                                    dt_Head = New DataTable
+                                    da_CenterRep.SelectCommand = New OleDb.OleDbCommand(sar_GrpStr, pmsConnection)
+                                    da_CenterRep.SelectCommand.Parameters.AddWithValue("?", If(s_InvType, String.Empty))
+                                    da_CenterRep.SelectCommand.Parameters.AddWithValue("?", Convert.ToString(y_sar_Item(i_DrCol)))
+                                    da_CenterRep.Fill(dt_Head)
                                         i_Row = dt_Head.Rows.Count
-                                        If i_Row = 0 Then
+                                        If i_Prog = 3 And i_Row = 0 Then
                                             sar_GrpStr = "Select Transferoutdetail.Pno1 As Pno, Transferoutdetail.Rate As Rate , Transferoutdetail.quantity As Qty , Transferoutdetail.Discount As Discount ,Product.groupname As Gno , Product.Company As Company From Transferout,Transferoutdetail,Product Where Transferout.Invno = Transferoutdetail.Invno And Transferoutdetail.Pno1 = Product.Pno1 And Transferout.Invno = '" & i_Invno & "' And Transferout.Type = ? And Product.groupname = ?"
                                             da_CenterRep.SelectCommand = New OleDb.OleDbCommand(sar_GrpStr, pmsConnection)
                                             da_CenterRep.SelectCommand.Parameters.AddWithValue("?", If(s_InvType, String.Empty))
                                             da_CenterRep.SelectCommand.Parameters.AddWithValue("?", Convert.ToString(y_sar_Item(i_DrCol)))
                                             da_CenterRep.Fill(dt_Head)
                                         End If
-                                    End If
-                                    da_CenterRep.SelectCommand = New OleDb.OleDbCommand(sar_GrpStr, pmsConnection)
-                                    da_CenterRep.SelectCommand.Parameters.AddWithValue("?", If(s_InvType, String.Empty))
-                                    da_CenterRep.SelectCommand.Parameters.AddWithValue("?", Convert.ToString(y_sar_Item(i_DrCol)))
-                                    da_CenterRep.Fill(dt_Head)
 
                                     s_Item = dt_Head.Rows.Count
                                     If s_Item > 0 Then
@@ -831,7 +847,7 @@ Partial Public Class ReportEssNet
 
                                             sar_chk = dt_Head.Rows(i_Prd2)("Pno")
                                             If Val(sar_chk) <> Val(s_Comp1) Then
-                                                sar_Date = Format(dt_LastCol.Rows(i_RowIdx)("Invdate"), "MM/dd/yy")
+                                                sar_Date = Format(dt_LastCol.Rows(i_Loop)("Invdate"), "MM/dd/yy")
 
                                                 d_NAmt = 0
                                                 sar_ComPer = 0
@@ -839,6 +855,7 @@ Partial Public Class ReportEssNet
 
                                                 sar_GStr = "Select Commissiondetail.Commissionper As Comper,Commissiondetail.CommissionAmt As ComAmt From Commission,Commissiondetail Where Commission.Sno = Commissiondetail.Sno And Val(Commission.Doctor) = '" & i_DrSno & "' And Val(Commissiondetail.Pno1) = '" & i_Pno1 & "' And Commission.Fromdate <= #" & sar_Date & "# And Commission.Todate >= #" & sar_Date & "#"
                                                 da_CenterRep.SelectCommand = New OleDb.OleDbCommand(sar_GStr, pmsConnection)
+                                                dt_CDeal.Clear()
                                                 da_CenterRep.Fill(dt_CDeal)
                                                 i_Doccnt = dt_CDeal.Rows.Count
                                                 If i_Doccnt = 0 Then
@@ -884,7 +901,7 @@ Partial Public Class ReportEssNet
                                                 End If
 
                                                 If dt_CDeal.Rows(i_RowIdx)("ComAmt") <> "" Then
-                                                    sar_ComAmt = dt_CDeal.Rows(i_Prd2)("ComAmt")
+                                                    sar_ComAmt = dt_CDeal.Rows(i_RowIdx)("ComAmt")
                                                 Else
                                                     sar_ComAmt = 0
                                                 End If
@@ -912,15 +929,18 @@ Partial Public Class ReportEssNet
 
                                     If d_Comm > 0 Then
                                         If Val(i_DocRow) > 0 Then
+                                            dr_Main = dtMain.NewRow
+                                            dtMain.Rows.Add(dr_Main)
+                                            dr_Main(0) = SK_FrmCusparty.DataGridView1.Rows(i_DtRow).Cells(1).Value
                                             i_DocRow = 0
                                             i_GRow = i_GRow + 1
                                         End If
                                         If Val(i_InvFlag) > 0 Then
                                             dr_Main = dtMain.NewRow
                                             dtMain.Rows.Add(dr_Main)
-                                            dr_Main(0) = dt_LastCol.Rows(i_RowIdx)("Invoice")
-                                            dr_Main(1) = Format(dt_LastCol.Rows(i_RowIdx)("Invdate"), "dd/MM/yy")
-                                            dr_Main(2) = Format(dt_LastCol.Rows(i_RowIdx)("Invoice"), "########0.00")
+                                            dr_Main(0) = dt_LastCol.Rows(i_Loop)("Invoice")
+                                            dr_Main(1) = Format(dt_LastCol.Rows(i_Loop)("Invdate"), "dd/MM/yy")
+                                            dr_Main(2) = Format(dt_LastCol.Rows(i_Loop)("Gross"), "########0.00")
 
                                             d_RunGross = Val(d_RunGross) + Val(dr_Main(2))
                                             d_DrGross = Val(d_DrGross) + Val(dr_Main(2))
@@ -942,7 +962,7 @@ Partial Public Class ReportEssNet
                                 Next
 
                                 If Val(d_TAmt) > 0 Or Val(s_Comp) > 0 Then
-                                    dtMain.Rows(i_RowIdx)(i_Col) = Format(Val(d_TAmt), "########0.00")
+                                    dr_Main(i_Col) = Format(Val(d_TAmt), "########0.00")
                                     d_RunAmt = Val(d_RunAmt) + Val(dr_Main(i_Col))
                                     o_DrTot = Val(o_DrTot) + Val(dr_Main(i_Col))
                                     o_GAmt = Val(o_GAmt) + Val(dr_Main(i_Col))
@@ -973,6 +993,7 @@ Partial Public Class ReportEssNet
                         End If
                     End If
                 Next
+            End If
 
                 If i_GRow > 1 Then
                     dr_Main = dtMain.NewRow
@@ -985,10 +1006,9 @@ Partial Public Class ReportEssNet
                         dr_Main(i_Col + 1) = Format(Val(o_GComm(i_DrCol)), "########0.00")
                         i_Col = i_Col + 2
                     Next
-                    dr_Main(i_Col) = Format(Val(o_GAmtArr(i_DrCol)), "########0.00")
+                    dr_Main(i_Col) = Format(Val(o_GAmt), "########0.00")
                     dr_Main(i_Col + 1) = Format(Val(o_GTotComm), "########0.00")
                 End If
-            End If
 
             For i_Lg As Integer = 0 To arr_RptLegend.Count - 1
                 If arr_RptLegend(i_Lg).ToString.Substring(0, 1) = "Y" Then

@@ -191,7 +191,7 @@ Public Class ReffByReportTests
 
     <Fact>
     Public Sub RefBySaleListsEachDoctorsRegularCustomers()
-        TestSupport.NewDatabase(RegularRows)
+        TestSupport.NewDatabase(RegularRows.Concat({"INSERT INTO RegularCust VALUES (5,'2020-01-20 00:00:00',NULL,NULL,11,2,3,'')"}).ToArray())
         Dim w = TestSupport.OpenReportWindow()
         Dim answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection()
         w.RefBySaleToolStripMenuItem.PerformClick()
@@ -199,6 +199,6 @@ Public Class ReffByReportTests
         Assert.Equal("Doctor Wise Regular Customer Detail From : 01/01/20 To 31/01/20", Trim(w.lblGSTR.Text))
         Assert.Equal(Join(
             "||||||||", "Dr Adams||||||||", "Alpha|01/01/20|31/03/20|Main St|Near Park|Kochi|111|2|monthly", "Beta|||||||1|", "TOTAL NO OF CUSTOMERS : 2||||||||", "||||||||",
-            "Dr Brown||||||||", "Gamma|20/01/20|20/02/20|||||1|x", "||||||||"), Grid(w.dg))
+            "Dr Brown||||||||", "Beta|||||||3|", "Gamma|20/01/20|20/02/20|||||1|x", "TOTAL NO OF CUSTOMERS : 2||||||||", "||||||||"), Grid(w.dg))
     End Sub
 End Class
