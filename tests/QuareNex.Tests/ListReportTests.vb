@@ -1,8 +1,4 @@
 Public Class ListReportTests
-    Private Shared Function Cells(ByVal grid As DataGridView, ByVal row As Integer) As String()
-        Return grid.Rows(row).Cells.Cast(Of DataGridViewCell)().Select(Function(c) Trim(CStr(If(IsDBNull(c.Value), "", If(c.Value, ""))))).ToArray()
-    End Function
-
     <Fact>
     Public Sub AreaListShowsEachAreaWithItsStateAndTheTotal()
         TestSupport.NewDatabase(

@@ -1,8 +1,4 @@
 Public Class ReffByReportTests
-    Private Shared Function Cells(ByVal grid As DataGridView, ByVal row As Integer) As String()
-        Return grid.Rows(row).Cells.Cast(Of DataGridViewCell)().Select(Function(c) Trim(CStr(If(IsDBNull(c.Value), "", If(c.Value, ""))))).ToArray()
-    End Function
-
     Private Shared Function Join(ParamArray Lines() As String) As String
         Return String.Join(vbLf, Lines)
     End Function

@@ -1,8 +1,4 @@
 Public Class RegularCustomerReportTests
-    Private Shared Function Cells(ByVal grid As DataGridView, ByVal row As Integer) As String()
-        Return grid.Rows(row).Cells.Cast(Of DataGridViewCell)().Select(Function(c) Trim(CStr(If(IsDBNull(c.Value), "", If(c.Value, ""))))).ToArray()
-    End Function
-
     ''' <summary>Opens a report window, clicks the item with the answers queued, and returns the grid's rows as "a|b|c".</summary>
     Private Shared Function Run(ByVal item As Func(Of QuareNex.pmsdisplayRNew, ToolStripMenuItem), ByVal answers As DialogAnswers) As String()
         Dim w = TestSupport.OpenReportWindow()

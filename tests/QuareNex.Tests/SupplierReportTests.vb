@@ -1,8 +1,4 @@
 Public Class SupplierReportTests
-    Private Shared Function Cells(ByVal grid As DataGridView, ByVal row As Integer) As String()
-        Return grid.Rows(row).Cells.Cast(Of DataGridViewCell)().Select(Function(c) Trim(CStr(If(IsDBNull(c.Value), "", If(c.Value, ""))))).ToArray()
-    End Function
-
     Private Shared Function Column(ByVal grid As DataGridView, ByVal col As Integer) As String()
         Return grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) Trim(CStr(If(IsDBNull(r.Cells(col).Value), "", If(r.Cells(col).Value, ""))))).ToArray()
     End Function

@@ -3,10 +3,6 @@ Public Class SupplierSummaryReportTests
         Return grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) Trim(CStr(If(IsDBNull(r.Cells(col).Value), "", If(r.Cells(col).Value, ""))))).ToArray()
     End Function
 
-    Private Shared Function Cells(ByVal grid As DataGridView, ByVal row As Integer) As String()
-        Return grid.Rows(row).Cells.Cast(Of DataGridViewCell)().Select(Function(c) Trim(CStr(If(IsDBNull(c.Value), "", If(c.Value, ""))))).ToArray()
-    End Function
-
     Private Shared Sub Data()
         TestSupport.NewDatabase(
             "INSERT INTO party (pcode, pname, supplier) VALUES (1,'Alpha Dist',1),(2,'Beta Dist',1),(3,'Gamma Dist',1),(4,'Delta Dist',1),(5,'Cust A',0)",

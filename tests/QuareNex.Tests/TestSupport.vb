@@ -27,6 +27,11 @@ Module TestSupport
         Return dir
     End Function
 
+    ''' <summary>The text each cell of a grid row shows, trimmed.</summary>
+    Public Function Cells(ByVal grid As DataGridView, ByVal row As Integer) As String()
+        Return grid.Rows(row).Cells.Cast(Of DataGridViewCell)().Select(Function(c) Trim(CStr(If(IsDBNull(c.Value), "", If(c.Value, ""))))).ToArray()
+    End Function
+
     ''' <summary>Opens a report window as MDIParent1's menu does.</summary>
     Public Function OpenReportWindow() As QuareNex.pmsdisplayRNew
         Dim main As New QuareNex.MDIParent1
