@@ -231,8 +231,8 @@ Partial Public Class ReportEssNet
             LastPurchasedate = Format(cdt2, "MM/dd/yyyy")
         End If
         If Val(ChkGrp) > 0 Then
-            P_Dt1 = Format(cdt1, "dd/MM/yy")
-            P_Dt2 = Format(cdt2, "dd/MM/yy")
+            P_Dt1 = Format(cdt1, "MM/dd/yyyy")
+            P_Dt2 = Format(cdt2, "MM/dd/yyyy")
             ' This is an inclusive day count: a range from the 1st to the 10th gives 9 + 1 = 10
             ' days.
             SalesDays = DateDiff("d", cdt1, cdt2) + 1
