@@ -216,7 +216,7 @@ Module SK_ModGlobal
             ' Date and time are inlined as # literals. The remaining four ? placeholders, plus the
             ' one for Username, are filled by position.
             strInsertUserlog = "INSERT INTO USERLOG(Username , Udate , Utime , Rtype , Recno, Cname,ValueText)" &
-                "VALUES(?,#" & Format(Date.Now, "dd/MM/yyyy") & "#" &
+                "VALUES(?,#" & Format(Date.Now, "MM/dd/yyyy") & "#" &
                 ",#" & Format(Date.Now, "hh:mm:ss tt") & "#,?,?,?,?)"
 
             Dim intAffectedRows As Integer = 0
