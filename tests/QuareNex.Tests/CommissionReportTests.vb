@@ -1,3 +1,4 @@
+<Collection("Windows")>
 Public Class CommissionReportTests
     Private Shared Function Grid(ByVal dg As DataGridView) As String
         Return String.Join(vbLf, Enumerable.Range(0, dg.Rows.Count).Select(Function(r) String.Join("|", dg.Rows(r).Cells.Cast(Of DataGridViewCell)().Select(Function(c) Trim(CStr(If(IsDBNull(c.Value), "", If(c.Value, ""))))))))

@@ -1,3 +1,4 @@
+<Collection("Windows")>
 Public Class DialogTests
     <Fact>
     Public Sub DateDialogSetsThePeriodOrTakesTheCompanyYearForABlankBoxAndReportsCancel()

@@ -1,3 +1,4 @@
+<Collection("Windows")>
 Public Class ListReportTests
     <Fact>
     Public Sub AreaListShowsEachAreaWithItsStateAndTheTotal()

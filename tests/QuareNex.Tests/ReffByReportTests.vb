@@ -1,3 +1,4 @@
+<Collection("Windows")>
 Public Class ReffByReportTests
     Private Shared Function Join(ParamArray Lines() As String) As String
         Return String.Join(vbLf, Lines)

@@ -1,3 +1,4 @@
+<Collection("Windows")>
 Public Class RegularCustomerReportTests
     ''' <summary>Opens a report window, clicks the item with the answers queued, and returns the grid's rows as "a|b|c".</summary>
     Private Shared Function Run(ByVal item As Func(Of QuareNex.pmsdisplayRNew, ToolStripMenuItem), ByVal answers As DialogAnswers) As String()

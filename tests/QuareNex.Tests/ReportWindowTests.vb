@@ -1,6 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports Mono.Data.Sqlite
 
+<Collection("Windows")>
 Public Class ReportWindowTests
     ''' <summary>The Area list on three areas: rows 9 North, 12 Hills, 10 Beach, a blank, "Total : 3", a blank.</summary>
     Private Shared Function AreaWindow() As QuareNex.pmsdisplayRNew

@@ -1,3 +1,4 @@
+<Collection("Windows")>
 Public Class StartTests
     <Fact>
     Public Sub RetailCounterReportsOpensANewReportWindowOnEachClick()

@@ -1,3 +1,4 @@
+<Collection("Windows")>
 Public Class StockReportTests
     Private Shared Function Row(ByVal grid As DataGridView, ByVal r As Integer) As String
         Return String.Join("|", grid.Rows(r).Cells.Cast(Of DataGridViewCell)().Select(Function(c) Trim(CStr(If(IsDBNull(c.Value), "", If(c.Value, ""))))))

@@ -8,7 +8,15 @@ Imports Mono.Data.Sqlite
 ''' a report opens answered as a user would.
 ''' </summary>
 Module TestSupport
+    ''' <summary>Disposes the windows an earlier test left open, on the tests' own thread.</summary>
+    Public Sub CloseWindows()
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+            f.Dispose()
+        Next
+    End Sub
+
     Public Function NewDatabase(ParamArray Rows() As String) As String
+        CloseWindows()
         Dim dir As String = Path.Combine(Path.GetTempPath(), "quarenex-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
         Dim schema As String = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "pms.sql"))
@@ -34,6 +42,7 @@ Module TestSupport
 
     ''' <summary>Opens a report window as MDIParent1's menu does.</summary>
     Public Function OpenReportWindow() As QuareNex.pmsdisplayRNew
+        CloseWindows()
         Dim main As New QuareNex.MDIParent1
         main.Show()
         main.SupplierReportToolStripMenuItem.PerformClick()
@@ -97,5 +106,19 @@ Public Class DialogAnswers
                 Exit For
             End If
         Next
+    End Sub
+End Class
+
+''' <summary>Every test class runs in this one collection, whose fixture closes the last windows.</summary>
+<CollectionDefinition("Windows")>
+Public Class WindowsCollection
+    Implements ICollectionFixture(Of WindowsCleanup)
+End Class
+
+Public Class WindowsCleanup
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        TestSupport.CloseWindows()
     End Sub
 End Class
