@@ -109,14 +109,35 @@ Public Class DialogAnswers
     End Sub
 End Class
 
-''' <summary>Every test class runs in this one collection, whose fixture closes the last windows.</summary>
+''' <summary>Every test class runs in this one collection; its fixture opens the display first and closes the last windows.</summary>
 <CollectionDefinition("Windows")>
 Public Class WindowsCollection
-    Implements ICollectionFixture(Of WindowsCleanup)
+    Implements ICollectionFixture(Of WindowsFixture)
 End Class
 
-Public Class WindowsCleanup
+Public Class WindowsFixture
     Implements IDisposable
+
+    <Runtime.InteropServices.DllImport("libX11.so.6")>
+    Private Shared Function XOpenDisplay(ByVal name As IntPtr) As IntPtr
+    End Function
+
+    <Runtime.InteropServices.DllImport("libX11.so.6")>
+    Private Shared Function XCloseDisplay(ByVal display As IntPtr) As Integer
+    End Function
+
+    ''' <summary>
+    ''' Opens the X display once before the first window. Now and then Mono's first window failed
+    ''' with "Could not open display" under xvfb-run; with a connection opened first it has not.
+    ''' </summary>
+    Public Sub New()
+        For tries As Integer = 1 To 40
+            Dim display As IntPtr = XOpenDisplay(IntPtr.Zero)
+            If display <> IntPtr.Zero Then XCloseDisplay(display) : Exit For
+            Console.Error.WriteLine("X display " & Environment.GetEnvironmentVariable("DISPLAY") & " not open yet (try " & tries & ")")
+            Threading.Thread.Sleep(500)
+        Next
+    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         TestSupport.CloseWindows()
