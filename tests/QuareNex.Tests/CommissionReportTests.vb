@@ -1,9 +1,5 @@
 <Collection("Windows")>
 Public Class CommissionReportTests
-    Private Shared Function Grid(ByVal dg As DataGridView) As String
-        Return String.Join(vbLf, Enumerable.Range(0, dg.Rows.Count).Select(Function(r) String.Join("|", dg.Rows(r).Cells.Cast(Of DataGridViewCell)().Select(Function(c) Trim(CStr(If(IsDBNull(c.Value), "", If(c.Value, ""))))))))
-    End Function
-
     Private Shared ReadOnly Rows As String() = {
         "INSERT INTO Doctor (sno, pname) VALUES (1,'Dr Adams'),(2,'Dr Brown'),(3,'Dr Cole')",
         "INSERT INTO party (pcode, pname, accounttype, supplier) VALUES (10,'Alpha',1,0),(11,'Beta',1,0),(12,'Gamma',1,0),(20,'Maker A',2,0),(21,'Maker B',2,0)",

@@ -4,10 +4,6 @@ Public Class ReffByReportTests
         Return String.Join(vbLf, Lines)
     End Function
 
-    Private Shared Function Grid(ByVal dg As DataGridView) As String
-        Return String.Join(vbLf, Enumerable.Range(0, dg.Rows.Count).Select(Function(r) String.Join("|", Cells(dg, r))))
-    End Function
-
     ''' <summary>Ticks exactly the rows of the grid that show one of the texts.</summary>
     Private Shared Sub TickOnly(ByVal grid As DataGridView, ParamArray Texts() As String)
         For Each r As DataGridViewRow In grid.Rows

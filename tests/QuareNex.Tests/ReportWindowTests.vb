@@ -14,7 +14,7 @@ Public Class ReportWindowTests
     End Function
 
     Private Shared Function Column(ByVal grid As DataGridView, ByVal col As Integer) As String
-        Return String.Join("|", grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) Trim(CStr(If(IsDBNull(r.Cells(col).Value), "", If(r.Cells(col).Value, ""))))))
+        Return String.Join("|", TestSupport.Column(grid, col))
     End Function
 
     ''' <summary>Puts the caret on a cell and presses a key on the grid.</summary>

@@ -1,9 +1,5 @@
 <Collection("Windows")>
 Public Class SupplierReportTests
-    Private Shared Function Column(ByVal grid As DataGridView, ByVal col As Integer) As String()
-        Return grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) Trim(CStr(If(IsDBNull(r.Cells(col).Value), "", If(r.Cells(col).Value, ""))))).ToArray()
-    End Function
-
     <Fact>
     Public Sub SupplierWiseCompanyListShowsTheLastPurchaseOfEachCompanyForTheTickedSuppliers()
         TestSupport.NewDatabase(

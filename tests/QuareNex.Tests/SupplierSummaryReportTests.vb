@@ -1,9 +1,5 @@
 <Collection("Windows")>
 Public Class SupplierSummaryReportTests
-    Private Shared Function Column(ByVal grid As DataGridView, ByVal col As Integer) As String()
-        Return grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) Trim(CStr(If(IsDBNull(r.Cells(col).Value), "", If(r.Cells(col).Value, ""))))).ToArray()
-    End Function
-
     Private Shared Sub Data()
         TestSupport.NewDatabase(
             "INSERT INTO party (pcode, pname, supplier) VALUES (1,'Alpha Dist',1),(2,'Beta Dist',1),(3,'Gamma Dist',1),(4,'Delta Dist',1),(5,'Cust A',0)",

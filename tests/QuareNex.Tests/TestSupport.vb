@@ -37,7 +37,21 @@ Module TestSupport
 
     ''' <summary>The text each cell of a grid row shows, trimmed.</summary>
     Public Function Cells(ByVal grid As DataGridView, ByVal row As Integer) As String()
-        Return grid.Rows(row).Cells.Cast(Of DataGridViewCell)().Select(Function(c) Trim(CStr(If(IsDBNull(c.Value), "", If(c.Value, ""))))).ToArray()
+        Return grid.Rows(row).Cells.Cast(Of DataGridViewCell)().Select(AddressOf CellText).ToArray()
+    End Function
+
+    ''' <summary>The text each cell of a grid column shows, trimmed.</summary>
+    Public Function Column(ByVal grid As DataGridView, ByVal col As Integer) As String()
+        Return grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CellText(r.Cells(col))).ToArray()
+    End Function
+
+    ''' <summary>The whole grid as text: a line a row, its cells joined by "|".</summary>
+    Public Function Grid(ByVal dg As DataGridView) As String
+        Return String.Join(vbLf, Enumerable.Range(0, dg.Rows.Count).Select(Function(r) String.Join("|", Cells(dg, r))))
+    End Function
+
+    Private Function CellText(ByVal c As DataGridViewCell) As String
+        Return Trim(CStr(If(IsDBNull(c.Value), "", If(c.Value, ""))))
     End Function
 
     ''' <summary>Opens a report window as MDIParent1's menu does.</summary>
