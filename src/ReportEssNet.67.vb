@@ -212,6 +212,8 @@ Partial Public Class ReportEssNet
                          " INNER JOIN product ON TransferIndetail.pno1 = product.pno1)" & _
                          " LEFT JOIN party ON TransferIn.pcode = party.pcode Where Val(Product.Pno1) In (" & variab & ") And TransferIndetail.batchno In (" & variab2 & ")"
         End If
+        mSubQuery1 = mSubQuery1 & " And purchase.sdate Between ? And ?"
+        mSubQuery2 = mSubQuery2 & " And TransferIn.sdate Between ? And ?"
         If InvType = 1 Then
             mSubQuery = mSubQuery1 & " Order By product.pname,purchasedetail.batchno,Purchase.Sdate,len(purchase.sno),Purchase.Sno"
         Else
@@ -230,6 +232,12 @@ Partial Public Class ReportEssNet
         Dim da As New OleDbDataAdapter
         Dim dt As New DataTable
         da.SelectCommand = New OleDbCommand(mSubQuery, cnt)
+        da.SelectCommand.Parameters.AddWithValue("?", cddt1)
+        da.SelectCommand.Parameters.AddWithValue("?", cddt2)
+        If InvType = 3 Then
+            da.SelectCommand.Parameters.AddWithValue("?", cddt1)
+            da.SelectCommand.Parameters.AddWithValue("?", cddt2)
+        End If
         da.Fill(dt)
 
         Dim strSQL As String
@@ -307,6 +315,10 @@ Partial Public Class ReportEssNet
             ' A null field leaves its cell empty. Dates print as dd/MM/yy and amounts with two
             ' decimals, so 12.5 becomes "12.50". disper is copied without formatting.
             For J = 0 To dt.Rows.Count - 1
+                If dt.Rows(J).Item("Product") & "" <> tmpPrevProduct Then
+                    tmpPrevProduct = dt.Rows(J).Item("Product") & ""
+                    dtMain.Rows.Add(tmpPrevProduct)
+                End If
                 row = dtMain.NewRow
                 dtMain.Rows.Add(row)
                 If Not IsDBNull(dt.Rows(J).Item("Batchno")) Then
@@ -339,12 +351,6 @@ Partial Public Class ReportEssNet
                 End If
                 If Not IsDBNull(dt.Rows(J).Item("Scheme")) Then
                     row.Item(9) = dt.Rows(J).Item("Scheme")
-                End If
-                If Not IsDBNull(dt.Rows(J).Item("Product")) Then
-                    row.Item(10) = dt.Rows(J).Item("Product")
-                End If
-                If Not IsDBNull(dt.Rows(J).Item("Type")) Then
-                    row.Item(11) = dt.Rows(J).Item("Type")
                 End If
                 rowcount = rowcount + 1
             Next

@@ -154,33 +154,36 @@ Public Class StockReportTests
     <Fact>
     Public Sub ProductAnalysisListsTheTickedProductsBySourceAndBatch()
         TestSupport.NewDatabase(LedgerRows.Concat({
-            "INSERT INTO purchasedetail (sno,pno1,batchno,qtybilled,mrp,netrate,discountper,scheme) VALUES ('1',102,'A1',5,120,90,5,'2+1'),('1',101,'Z1',4,60,45,0,'')"}).ToArray())
+            "INSERT INTO purchase (sno,sdate,invno,invdate,type,pcode) VALUES ('4','2019-11-15 00:00:00','INV8','2019-11-15 00:00:00','GST',10)",
+            "INSERT INTO purchasedetail (sno,pno1,batchno,qtybilled,mrp,netrate,discountper,scheme) VALUES ('1',102,'A1',5,120,90,5,'2+1'),('1',101,'Z1',4,60,45,0,''),('4',102,'A0',1,120,90,0,''),('2',102,'A2',1,120,90,0,'')",
+            "INSERT INTO transferin (sno,sdate,invno,invdate,type,pcode,postinginreport) VALUES ('8','2020-02-07 00:00:00','TI2','2020-02-07 00:00:00','BR',10,1)",
+            "INSERT INTO transferindetail (sno,pno1,batchno,qtybilled) VALUES ('8',101,'Z3',1)"}).ToArray())
         Dim w = TestSupport.OpenReportWindow()
-        Dim answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection(Sub(f) DialogAnswers.TickRows(f.DataGridView2, "Amoxy", "Zincovit"))
+        Dim answers = New DialogAnswers().Dates("01/12/2019", "31/01/2020").Selection(Sub(f) DialogAnswers.TickRows(f.DataGridView2, "Amoxy", "Zincovit"))
         w.ProductAnalysisReportToolStripMenuItem1.PerformClick()
         Assert.Equal(0, answers.Pending)
-        Assert.Equal(7, w.dg.RowCount)
-        Assert.Equal("A1|GST-1|01/12/19|INV9|30/11/19|Medico|120.00|90.00|5|2+1", Row(w.dg, 1))
-        Assert.Equal("Z1|GST-1|01/12/19|INV9|30/11/19|Medico|60.00|45.00|0|", Row(w.dg, 2))
-        Assert.Equal({"Z2|GST-1", "Z3|GST-2", "Z3|GST-3"}, Enumerable.Range(3, 3).Select(Function(r) Row(w.dg, r).Substring(0, 8)).ToArray())
+        Assert.Equal({"", "Amoxy", "A1", "A2", "Zincovit", "Z1", "Z2", "Z3", ""}, Column(w.dg, 0))
+        Assert.Equal({"", "", "GST-1", "GST-2", "", "GST-1", "GST-1", "GST-2", ""}, Column(w.dg, 1))
+        Assert.Equal("A1|GST-1|01/12/19|INV9|30/11/19|Medico|120.00|90.00|5|2+1", Row(w.dg, 2))
+        Assert.Equal("Z1|GST-1|01/12/19|INV9|30/11/19|Medico|60.00|45.00|0|", Row(w.dg, 5))
 
-        answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection(Sub(f)
+        answers = New DialogAnswers().Dates("01/12/2019", "31/01/2020").Selection(Sub(f)
                                                                                        f.DataGridView1.Rows(0).Cells(0).Value = False
                                                                                        f.DataGridView1.Rows(1).Cells(0).Value = True
                                                                                    End Sub)
         w.ProductAnalysisReportToolStripMenuItem1.PerformClick()
         Assert.Equal(0, answers.Pending)
-        Assert.Equal(3, w.dg.RowCount)
-        Assert.Equal("Z3|BR-7|07/01/20|TI1|07/01/20|Medico||||", Row(w.dg, 1))
+        Assert.Equal(4, w.dg.RowCount)
+        Assert.Equal("Z3|BR-7|07/01/20|TI1|07/01/20|Medico||||", Row(w.dg, 2))
 
-        answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection(Sub(f)
+        answers = New DialogAnswers().Dates("01/12/2019", "31/01/2020").Selection(Sub(f)
                                                                                        DialogAnswers.TickRows(f.DataGridView2, "Zincovit")
                                                                                        f.Check1.Checked = True
                                                                                    End Sub).Selection(Sub(f) DialogAnswers.TickRows(f.DataGridView1, "Z1"))
         w.ProductAnalysisReportToolStripMenuItem1.PerformClick()
         Assert.Equal(0, answers.Pending)
-        Assert.Equal(3, w.dg.RowCount)
-        Assert.Equal("Z1|GST-1|01/12/19|INV9|30/11/19|Medico|60.00|45.00|0|", Row(w.dg, 1))
+        Assert.Equal({"", "Zincovit", "Z1", ""}, Column(w.dg, 0))
+        Assert.Equal("Z1|GST-1|01/12/19|INV9|30/11/19|Medico|60.00|45.00|0|", Row(w.dg, 2))
     End Sub
 
     <Fact>
