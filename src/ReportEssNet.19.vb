@@ -75,7 +75,7 @@ Partial Public Class ReportEssNet
         sSql1 = " SELECT RegularCust.Sno, RegularCust.Sdate, Doctor.Pname AS RefBy, " & _
                 " RegularCust.Fromdate, RegularCust.Todate, party.pname AS PartyName, " & _
                 " sum(RegularCustdetail.Quantity) as quantity, sum(RegularCustdetail.ForDays) as fordays, product.pname AS ProductName" & _
-                " FROM  ((party RIGHT OUTER JOIN (RegularCust INNER JOIN Doctor ON RegularCust.Sno = Doctor.sno) " & _
+                " FROM  ((party RIGHT OUTER JOIN (RegularCust INNER JOIN Doctor ON RegularCust.Doctorno = Doctor.sno) " & _
                 "ON party.pcode = RegularCust.Pcode) LEFT OUTER JOIN " & _
                 "(product RIGHT OUTER JOIN RegularCustdetail ON product.pno1 = RegularCustdetail.Pno1) " & _
                 "ON RegularCust.Sno = RegularCustdetail.Sno) where regularcust.doctorno in(" & doctorcode & ") and regularcust.pcode in (" & partyCode & ") and " & _

@@ -67,7 +67,7 @@ Partial Public Class ReportEssNet
             Exit Sub
 
         End If
-        myform.lblGSTR.Text = "NONE TRANSACTED PARTY FROM : " & Format(cddt1, "dd/MM/yy") & " To : " & Format(cddt2, "dd/MM/yy") & " As On : " & Format(Today, "dd/MM/yy")
+        myform.lblGSTR.Text = "NONE TRANSACTED PARTY FROM : " & Format(cdt1, "dd/MM/yy") & " To : " & Format(cdt2, "dd/MM/yy") & " As On : " & Format(Today, "dd/MM/yy")
         myform.text = "Customer With No Billing"
         myform.show()
         Dim pcode As String = ""

@@ -197,8 +197,8 @@ Partial Public Class ReportEssNet
         JK_ShowProgressbar("Doctor Wise Prescription Report ", "Preparing...", myform, 0, 0, "")
         Dim AJ1 As Integer = 0
         Dim p As Integer
-        ' Thanks to this leading blank row, dRow always refers to the last row added, and subtotal
-        ' and receipt values are written into that row.
+        ' The first type heading goes into this leading blank row. dRow always refers to the last
+        ' row added, and receipt values are written into that row.
         dRow = dtMain.NewRow
         dtMain.Rows.Add(dRow)
         Dim pdiffwidth, pdiffwidth3, RetVal, ictr As Integer
@@ -211,7 +211,8 @@ Partial Public Class ReportEssNet
                     ' d3 and d4 hold the prescription count and fee sum per doctor. d1, d2 and
                     ' daterd3 do the same per type group, and daterd1 and daterd4 over the whole
                     ' report. A subtotal row appears only when its group has more than one
-                    ' prescription.
+                    ' prescription. Subtotals of the group before go on new rows after its last row.
+                    If tempdoct <> "" Then dRow = dtMain.NewRow : dtMain.Rows.Add(dRow)
                     If d3 > 1 Then
 
                         dRow(3) = "D.Total : " & CStr(d3)

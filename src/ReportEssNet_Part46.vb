@@ -233,7 +233,7 @@ Partial Public Class ReportEssNet
                 Exit Function
             Else
 
-                If SK_FrmCusparty.DataGridView4.Rows(0).Cells(0).Value = True Then
+                If SK_FrmCusparty.DataGridView1.Rows(0).Cells(0).Value = True Then
                     issueflag = 1
                 End If
 
@@ -259,8 +259,8 @@ Partial Public Class ReportEssNet
             dispRecord(DispStack, 6) = CStr(cdt2)
 
 
-            ' recvflag carries the Check1 state from the selection form.
-            ListofRegularCustomer(myform, constring, P_Dt1, P_Dt2, cddt1, cddt2, recvflag, dtMain, LoginOperator, "", "", 0)
+            ' Without the Product Detail tick the list is of customers only, without their products.
+            ListofRegularCustomer(myform, constring, P_Dt1, P_Dt2, cddt1, cddt2, issueflag <> 1, dtMain, LoginOperator, "", "", 0)
 
             reportUserVisinouni.Clear()
             reportUserVisinouni.Add("1", DispStack)

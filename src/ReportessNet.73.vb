@@ -58,7 +58,7 @@ Partial Public Class ReportEssNet
             ' Between includes both end dates. P_Dt1 and P_Dt2 must be in a date form the provider
             ' accepts inside # #.
             cmdstr = "SELECT RegularCust.Sno As Sno,RegularCust.Sdate As Sdate,party.pname As Party,Party.address1 As Add1,Party.Address2 As Add2,Party.City As City,Party.Phone1 As Ph1, RegularCust.Remarks As Remarks " _
-             & "FROM (RegularCust LEFT JOIN Doctor ON RegularCust.doctorno = Doctor.sno) left JOIN party ON RegularCust.Pcode = party.pcode Where RegularCust.Sdate Between #" & P_Dt1 & "# And #" & P_Dt2 & "# And Doctor.Pname In (" & Doctor1 & ")" _
+             & "FROM (RegularCust LEFT JOIN Doctor ON RegularCust.doctorno = Doctor.sno) left JOIN party ON RegularCust.Pcode = party.pcode Where RegularCust.Sdate Between #" & P_Dt1 & "# And #" & P_Dt2 & "#" _
               & " Order By Doctor.Pname,Party.Pname"
         Else
             cmdstr = "SELECT RegularCust.Sno As Sno,RegularCust.Sdate As Sdate,party.pname As Party,Party.address1 As Add1,Party.Address2 As Add2,Party.City As City,Party.Phone1 As Ph1, RegularCust.Remarks As Remarks,product.pname as Product  " _

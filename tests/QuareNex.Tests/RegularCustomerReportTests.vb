@@ -3,10 +3,14 @@ Public Class RegularCustomerReportTests
     ''' <summary>Opens a report window, clicks the item with the answers queued, and returns the grid's rows as "a|b|c".</summary>
     Private Shared Function Run(ByVal item As Func(Of QuareNex.pmsdisplayRNew, ToolStripMenuItem), ByVal answers As DialogAnswers) As String()
         Dim w = TestSupport.OpenReportWindow()
+        Window = w
         item(w).PerformClick()
         Assert.Equal(0, answers.Pending)
         Return Enumerable.Range(0, w.dg.Rows.Count).Select(Function(i) String.Join("|", Cells(w.dg, i))).ToArray()
     End Function
+
+    ''' <summary>The window the last Run opened.</summary>
+    Private Shared Window As QuareNex.pmsdisplayRNew
 
     ''' <summary>Ticks only the given row of a list grid, as a click on a single-choice list does.</summary>
     Private Shared Sub Choose(ByVal grid As DataGridView, ByVal row As Integer)
@@ -53,8 +57,14 @@ Public Class RegularCustomerReportTests
     End Sub
 
     <Fact>
-    Public Sub ProductWiseWithNothingTickedShowsEveryProduct()
+    Public Sub PartyAndProductWiseWithNothingTickedShowEveryEntry()
         TestSupport.NewDatabase(Base)
+        Assert.Equal(New String() {
+            "|||||||", "||Alpha|||||",
+            "1|05/06/20|Dr Rao|01/06/20|30/06/20|Aspirin|2|30", "|||||Brufen|1|15", "4|20/06/20|Dr Shah|20/06/20|19/07/20|Aspirin|4|20", "||Party Total: 3||||7|65",
+            "||Beta|||||", "2|10/06/20|Dr Shah|||Brufen|3|10",
+            "|||||||", "||G Total : 4||||10|75", "|||||||"},
+            Run(Function(w) w.PartyProductWiseToolStripMenuItem1, June().Selection().Selection()))
         Assert.Equal(New String() {
             "|||||", "Aspirin|||||",
             "Alpha|Dr Rao|01/06/20|30/06/20|2|30", "Alpha|Dr Shah|20/06/20|19/07/20|4|20", "Product Total : 2||||6|50",
@@ -72,19 +82,21 @@ Public Class RegularCustomerReportTests
     End Sub
 
     <Fact>
-    Public Sub ListOfRegularCustomerShowsEachProductLineInThePeriod()
+    Public Sub ListOfRegularCustomerShowsEachProductLineInThePeriodWhenProductDetailIsTicked()
         TestSupport.NewDatabase(Base)
         Assert.Equal(New String() {
             "|||||", "Alpha|A1|Pune|111|Aspirin|r1", "Alpha|A1|Pune|111|Brufen|r1",
             "Alpha|A1|Pune|111|Aspirin|", "Beta|B1|Goa|222|Brufen|", "|||||"},
-            Run(Function(w) w.ListOfRegularCustomerToolStripMenuItem, June().Selection()))
+            Run(Function(w) w.ListOfRegularCustomerToolStripMenuItem, June().Selection(Sub(f) DialogAnswers.TickRows(f.DataGridView1, "Product Detail"))))
+        Assert.Equal(New String() {"|||||", "Alpha|A1|Pune|111||r1", "Alpha|A1|Pune|111||", "Beta|B1|Goa|222||", "|||||"},
+                     Run(Function(w) w.ListOfRegularCustomerToolStripMenuItem, June().Selection()))
     End Sub
 
     <Fact>
     Public Sub MissingShowsEachDoseWithTheCustomersLastSale()
-        TestSupport.NewDatabase(Base)
+        TestSupport.NewDatabase(Base.Concat({"INSERT INTO sale (invno, invdate, type, pcode) VALUES ('S3','2020-07-03 00:00:00','SL',1)"}).ToArray())
         Assert.Equal(New String() {
-            "Jun20|Alpha|Aspirin|2|25/06/2020", "Jun20|Alpha|Aspirin|4|25/06/2020", "Jun20|Alpha|Brufen|1|25/06/2020",
+            "Jun20|Alpha|Aspirin|2|03/07/2020", "Jun20|Alpha|Aspirin|4|03/07/2020", "Jun20|Alpha|Brufen|1|03/07/2020",
             "Jun20|Beta|Brufen|3|10/05/2020", "Aug20|Gamma|Aspirin|9|", "||||"},
             Run(Function(w) w.RegularCustomerMissingToolStripMenuItem1, June().Selection()))
     End Sub
@@ -104,11 +116,12 @@ Public Class RegularCustomerReportTests
         Assert.Equal(New String() {"||||", "Beta|B1|Goa|North Goa|222", "Gamma|G1|Agra||333", "||||", "|G TOTAL : 2|||", "||||"},
                      Run(Function(w) w.CustomerWithNoBillingToolStripMenuItem1, June().Selection()))
         Assert.Equal(New String() {"||||", "Gamma|G1|Agra||333", "||||", "|G TOTAL : 1|||", "||||"},
-                     Run(Function(w) w.CustomerWithNoBillingToolStripMenuItem1, June().Selection(Sub(f) DialogAnswers.TickRows(f.DataGridView1, "TRANSFEROUT"))))
+                     Run(Function(w) w.CustomerWithNoBillingToolStripMenuItem1, New DialogAnswers().Dates("01/06/2020", "15/06/2020").Selection(Sub(f) DialogAnswers.TickRows(f.DataGridView1, "TRANSFEROUT"))))
+        Assert.StartsWith("NONE TRANSACTED PARTY FROM : 01/06/20 To : 15/06/20 As On : ", Window.lblGSTR.Text)
     End Sub
 
     <Fact>
-    Public Sub PrescriptionRegisterShowsNewVisitsByDoctorWithFeeTotalsAndReceipt()
+    Public Sub PrescriptionRegisterShowsVisitsByDoctorWithFeeTotalsAndReceipt()
         TestSupport.NewDatabase(Base)
         Assert.Equal(New String() {
             "|||||||||||||||||", "|||Dr Rao||||||||||||||",
@@ -118,6 +131,17 @@ Public Class RegularCustomerReportTests
             "N3|20/06/20|P1|Ravi|Mohan|30Y|Male|Pune|X St|70|3|200.00||Pain|Sprain|Ice||",
             "|||Total : 3||||||||450.00||||||", "|||||||||||||||||"},
             Run(Function(w) w.PrescriptionRegisterToolStripMenuItem1, June().Selection()))
+        Dim blank = "|||||||||||||||||"
+        Assert.Equal(New String() {
+            "|||New||||||||||||||", blank, "|||Dr Rao||||||||||||||",
+            "N1|03/06/20|P1|Ravi|Mohan|30Y|Male|Pune|X St|70|7|100.00|10/06/20|Fever|Flu|Rest|77|03/06/20",
+            "N2|15/06/20|P2|Sita|Ram|25Y|Female|Goa|Y St|50|5|150.00||Cough|Cold|Syrup||",
+            "|||D.Total : 2||||||||250.00||||||", "|||Dr Shah||||||||||||||",
+            "N3|20/06/20|P1|Ravi|Mohan|30Y|Male|Pune|X St|70|3|200.00||Pain|Sprain|Ice||",
+            "|||Total : 3||||||||450.00||||||", blank, "|||Old||||||||||||||", blank, "|||Dr Rao||||||||||||||",
+            "O1|10/06/20|P2|Sita|Ram|25Y|Female|Goa|Y St|50|1|50.00||Check|OK|None||",
+            "|||G Total : 4||||||||500.00||||||", blank},
+            Run(Function(w) w.PrescriptionRegisterToolStripMenuItem1, June().Selection(Sub(f) DialogAnswers.TickRows(f.DataGridView1, "NEW", "OLD"))))
     End Sub
 
     <Fact>
