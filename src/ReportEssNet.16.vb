@@ -52,8 +52,8 @@ Partial Public Class ReportEssNet
         Dim dg As New System.Windows.Forms.DataGrid
         ' The report grid is cleared before the date dialog opens, so it stays empty even when the
         ' user cancels.
-        myform.dg1.Rows.Clear()
-        myform.dg1.Columns.Clear()
+        myform.dg.Rows.Clear()
+        myform.dg.Columns.Clear()
 
         myform.lblGSTR.text = ""
 

@@ -48,7 +48,7 @@ Partial Public Class ReportEssNet
         Dim i_TotQty As Integer
         Dim i_Doccnt As Integer
         Dim d_PAmt, d_PQty, d_SAmt, d_NAmt, sar_ComPer, sar_ComAmt As Double
-        Dim sar_Date As Date
+        Dim sar_Date As String
         Dim i_GRow As Integer
         Dim o_GComm() As Object
         Dim o_GAmt As Object

@@ -9,7 +9,7 @@ Public Class CommissionReportTests
         "INSERT INTO transferout VALUES ('1','2020-01-08 00:00:00','TOUT',11,2,'','',0,30,'',0)",
         "INSERT INTO saledetail (invno, pno1, quantity, freequantity, rate, amount, discount, discountper, scheme) VALUES ('1',100,2,0,25,50,0,0,''),('1',101,1,0,50.5,50.5,0,0,''),('2',100,2,0,25,50,0,0,''),('3',102,4,0,5,20,0,0,''),('4',100,10,0,99.9,999,0,0,''),('5',102,7,0,10,70,0,0,''),('6',100,1,0,40,40,0,0,'')",
         "INSERT INTO transferoutdetail (invno, pno1, quantity, freequantity, rate, amount, discount, discountper, scheme) VALUES ('1',101,3,0,10,30,0,0,'')",
-        "INSERT INTO Commission VALUES (1,1,'2020-01-01 00:00:00','2020-01-31 00:00:00'),(2,2,'2020-01-01 00:00:00','2020-12-31 00:00:00'),(3,3,'2020-01-01 00:00:00','2020-12-31 00:00:00')",
+        "INSERT INTO Commission VALUES (1,1,'2020-01-01 00:00:00','2020-01-31 00:00:00'),(2,2,'2020-01-15 00:00:00','2020-12-31 00:00:00'),(3,3,'2020-01-01 00:00:00','2020-12-31 00:00:00')",
         "INSERT INTO Commissiondetail VALUES (1,100,0,NULL,10,0),(1,0,21,NULL,0,2),(1,0,0,NULL,2,0),(2,0,0,'Tabs',10,0),(2,0,0,'Liquids',0,1),(3,0,0,NULL,5,0)"}
 
     <Fact>

@@ -149,6 +149,10 @@ Public Class ReffByReportTests
         Assert.Equal(Join(
             "||||||", "Maker A||||||", "01/04/19 - 31/03/20|Syrup|1|10|Liquids|Beta|Dr Adams", "01/01/20 - 31/03/20|Pill|30|30|Tabs|Alpha|Dr Adams",
             "Maker B||||||", "01/01/20 - 31/03/20|Cream|2|15|Tabs|Alpha|Dr Adams", "20/01/20 - 20/02/20|Cream|5|20|Tabs|Gamma|Dr Brown", "||||||"), Grid(w.dg))
+        answers = New DialogAnswers().Dates("01/06/2020", "30/06/2020").Selection()
+        w.CompanyGroupWiseToolStripMenuItem1.PerformClick()
+        Assert.Equal(0, answers.Pending)
+        Assert.Equal("", Grid(w.dg))
     End Sub
 
     <Fact>
