@@ -145,14 +145,14 @@ Optional ByVal RptMenuPath As String = "" _
         Call JK_ModCusparty.JK_LoadCusparty(SqlString, 0, Title, ColWidth, Hidden, 2, CN, 0, "", "SHOW BATCH SELECTION", SqlString1, 0, caption, ColWidth2, AddConstraintPackingAgency, 1, CN, SqlString3, 0, codecompany, ColWidth1, ShowPackAgency, 1, CN, "INCLUDE OP QTY IN [IN TOTAL]" _
                                            , 1, strpartyname, "3000", "1", 1, CN, "", 0, 0, 0, 0, 0, 0, 0, "", bselection)
         If SK_FrmCusparty.JK_Close = True Then Exit Function
-        If SK_FrmCusparty.DataGridView1.Rows.Count = 1 Then
+        If SK_FrmCusparty.DataGridView1.Rows.Count = 0 Then
             Exit Function
         End If
 
 
         ' all product selection
         SearchNewFind = 0
-        If SK_FrmCusparty.DataGridView1.Rows.Count = 1 Then
+        If SK_FrmCusparty.DataGridView1.Rows.Count = 0 Then
 
         Else
             If SK_FrmCusparty.DataGridView4.Rows(1).Cells(0).Value = True Then
@@ -162,7 +162,7 @@ Optional ByVal RptMenuPath As String = "" _
         End If
 
         cntBill = 0
-        If SK_FrmCusparty.DataGridView1.Rows.Count = 1 Then
+        If SK_FrmCusparty.DataGridView1.Rows.Count = 0 Then
             Exit Function
 
         Else
@@ -192,7 +192,7 @@ Optional ByVal RptMenuPath As String = "" _
 
         tmp2 = ""
         cntBill = 0
-        If SK_FrmCusparty.DataGridView2.Rows.Count = 1 Then
+        If SK_FrmCusparty.DataGridView2.Rows.Count = 0 Then
             Exit Function
 
         Else
@@ -258,7 +258,7 @@ Optional ByVal RptMenuPath As String = "" _
                 Call JK_ModCusparty.JK_LoadCusparty(SqlString, 0, Title, ColWidth, Hidden, 1, CN, 1, "", "", "", 0, "",
                                              "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", bselection)
                 If SK_FrmCusparty.JK_Close = True Then Exit Function
-                If SK_FrmCusparty.DataGridView1.Rows.Count = 1 Then
+                If SK_FrmCusparty.DataGridView1.Rows.Count = 0 Then
                     Exit Function
                 End If
 
@@ -296,7 +296,7 @@ Optional ByVal RptMenuPath As String = "" _
                 Call JK_ModCusparty.JK_LoadCusparty(SqlString, 0, Title, ColWidth, Hidden, 1, CN, 0, "", "", "", 0, "",
                                              "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", bselection)
                 If SK_FrmCusparty.JK_Close = True Then Exit Function
-                If SK_FrmCusparty.DataGridView1.Rows.Count = 1 Then
+                If SK_FrmCusparty.DataGridView1.Rows.Count = 0 Then
                     Exit Function
                 End If
 
@@ -332,7 +332,7 @@ Optional ByVal RptMenuPath As String = "" _
                 If SK_FrmCusparty.JK_Close = True Then Exit Function
 
                 strpartyname = ""
-                If SK_FrmCusparty.DataGridView1.Rows.Count = 1 Then
+                If SK_FrmCusparty.DataGridView1.Rows.Count = 0 Then
                     Exit Function
                 Else
                     For i = 0 To (SK_FrmCusparty.DataGridView1.Rows.Count - 1)

@@ -93,8 +93,6 @@ Partial Public Class ReportEssNet
 
         Dim xDiag As String = ""
 
-        ' A diagnosis grid with exactly one row ends the report here.
-        If SK_FrmCusparty.DataGridView3.Rows.Count = 1 Then Exit Sub
         For i = 0 To SK_FrmCusparty.DataGridView3.Rows.Count - 1
             If SK_FrmCusparty.DataGridView3.Rows(i).Cells(0).Value = True Then
                 ' Each name is wrapped in single quotes, and any quote inside it is doubled, so

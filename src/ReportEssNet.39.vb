@@ -81,7 +81,7 @@ Partial Public Class ReportEssNet
         End If
         Dim cnt As Integer
         Dim mstr As String = ""
-        If SK_FrmCusparty.DataGridView2.RowCount = 1 Then
+        If SK_FrmCusparty.DataGridView2.RowCount = 0 Then
             Exit Sub
         End If
 

@@ -104,7 +104,7 @@ Partial Public Class ReportEssNet
         PCnt = 0
         CompCode = ""
         ' The company loops start at row 0 because the supplier query adds no BLANK row.
-        If SK_FrmCusparty.DataGridView3.RowCount = 1 Then Exit Function
+        If SK_FrmCusparty.DataGridView3.RowCount = 0 Then Exit Function
         For K2 = 0 To SK_FrmCusparty.DataGridView3.Rows.Count - 1
             If SK_FrmCusparty.DataGridView3.Rows.Item(K2).Cells(0).Value = True Then
                 If CompCode = "" Then

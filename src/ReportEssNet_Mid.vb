@@ -41,8 +41,8 @@ Partial Public Class ReportEssNet
         ' (Prtyp 5).
         JK_LoadCusparty("|SL|SUPPLIER LIST ONLY,WITH PRODUCT LIST", 1, "Select Type", "2000", "1", 2, cn, 0, "", "", "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", "Supplier List or Product List Selection")
         If SK_FrmCusparty.JK_Close = True Then Exit Sub
-        ' A selection grid with a single row ends the report without touching the form.
-        If SK_FrmCusparty.DataGridView1.RowCount = 1 Then Exit Sub
+        ' An empty selection grid ends the report without touching the form.
+        If SK_FrmCusparty.DataGridView1.RowCount = 0 Then Exit Sub
         If SK_FrmCusparty.DataGridView1.Rows(0).Cells(0).Value = True Then
             Prtyp = 0
             myform.lblGSTR.text = "List Of Product Suppliers "

@@ -125,7 +125,7 @@ Public Class StockReportTests
     End Sub
 
     <Fact>
-    Public Sub StockLedgerRunsTheBalanceThroughEachMovementAndFiltersByParty()
+    Public Sub StockLedgerRunsTheBalanceThroughEachMovementFiltersByPartyAndRunsWithOneParty()
         TestSupport.NewDatabase(LedgerRows)
         Dim w = TestSupport.OpenReportWindow()
         Dim answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection(Sub(f) DialogAnswers.TickRows(f.DataGridView1, "Zincovit"))
@@ -149,6 +149,12 @@ Public Class StockReportTests
         Assert.Equal(0, answers.Pending)
         Assert.Equal({"CDT-C1", "SALE R-S1", "SALE-S1", "SAMPLE-1", "TOUT-O1", "SCHA- 1", "HOLD- 1"}, Enumerable.Range(2, 7).Select(Function(r) Row(w.dg, r).Split("|"c)(1)).ToArray())
         Assert.Equal("||Total:||5|0|0|5|25|0|0|25||0.0|||||", Row(w.dg, 9))
+
+        answers = New DialogAnswers().Dates("01/12/2019", "14/12/2019").Selection(Sub(f) DialogAnswers.TickRows(f.DataGridView1, "Zincovit", "Cough Syp"))
+        w.StockLedgerProductToolStripMenuItem.PerformClick()
+        Assert.Equal(0, answers.Pending)
+        Assert.Equal({"01/12/2019|PUR-1/INV9|Medico|C1|20", "01/12/2019|PUR-1/INV9|Medico|Z2|10"}, {2, 4}.Select(Function(r) Row(w.dg, r).Substring(0, 34)).ToArray())
+        Assert.Equal("||GTotal:||30|0|0|30|0|0|0|0|||||||", Row(w.dg, 6))
     End Sub
 
     <Fact>
