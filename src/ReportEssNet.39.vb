@@ -171,38 +171,38 @@ Partial Public Class ReportEssNet
         Dim inc As Integer = 1
         If op = 1 Then
 
-            utilstr5 = "select product.*,party.pname as party from (((product left join PurReturnDetail on PurReturnDetail.pno1=product.pno1)left join purchase on purchase.sno=PurReturnDetail.creditno) left join party on party.pcode=Purchase.pcode)where purchase.sdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and purchase.pcode in (" & mstr & ") order by party.Pname,Product.Pname"
+            utilstr5 = "select product.*,party.pname as party,party.pcode from (((product left join PurReturnDetail on PurReturnDetail.pno1=product.pno1)left join purchase on purchase.sno=PurReturnDetail.creditno) left join party on party.pcode=Purchase.pcode)where purchase.sdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and purchase.pcode in (" & mstr & ") order by party.Pname,Product.Pname"
             adp.SelectCommand = New OleDb.OleDbCommand(utilstr5, con1)
             adp.Fill(Dt_Det1)
 
-            utilstr5 = "select product.*,party.pname as party from (((product left join debitdetail on debitdetail.pno1=product.pno1)left join debit on debit.creditno=debitdetail.creditno)left join party on party.pcode=debit.pcode)where debit.creditdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and debit.pcode in (" & mstr & ") order by party.Pname,Product.Pname"
+            utilstr5 = "select product.*,party.pname as party,party.pcode from (((product left join debitdetail on debitdetail.pno1=product.pno1)left join debit on debit.creditno=debitdetail.creditno)left join party on party.pcode=debit.pcode)where debit.creditdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and debit.pcode in (" & mstr & ") order by party.Pname,Product.Pname"
             adp.SelectCommand = New OleDb.OleDbCommand(utilstr5, con1)
             adp.Fill(Dt_Det1)
 
-            utilstr5 = "select product.*, party.pname from (((product left join TinReturnDetail on TinReturnDetail.pno1=product.pno1)left join transferin on transferin.invno=TinReturnDetail.creditno)left join party on party.pcode=transferin.pcode) where transferin.sdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and transferin.pcode in (" & mstr & ") order by party.Pname,Product.Pname"
+            utilstr5 = "select product.*, party.pname,party.pcode from (((product left join TinReturnDetail on TinReturnDetail.pno1=product.pno1)left join transferin on transferin.invno=TinReturnDetail.creditno)left join party on party.pcode=transferin.pcode) where transferin.sdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and transferin.pcode in (" & mstr & ") order by party.Pname,Product.Pname"
             adp.SelectCommand = New OleDb.OleDbCommand(utilstr5, con1)
             adp.Fill(Dt_Det1)
 
-            utilstr5 = "select product.*,party.pname from (((product left join replaceoutdetail on replaceoutdetail.pno1=product.pno1)left join replaceout on replaceout.invno=replaceoutdetail.invno)left join party on party.pcode=replaceout.pcode)where replaceout.invdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and replaceout.pcode in (" & mstr & ") order by party.Pname,Product.Pname"
+            utilstr5 = "select product.*,party.pname,party.pcode from (((product left join replaceoutdetail on replaceoutdetail.pno1=product.pno1)left join replaceout on replaceout.invno=replaceoutdetail.invno)left join party on party.pcode=replaceout.pcode)where replaceout.invdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and replaceout.pcode in (" & mstr & ") order by party.Pname,Product.Pname"
             adp.SelectCommand = New OleDb.OleDbCommand(utilstr5, con1)
             adp.Fill(Dt_Det1)
 
 
         ElseIf op = 2 Then
-            utilstr5 = "select product.*,party.pname as party from (((product left join PurReturnDetail on PurReturnDetail.pno1=product.pno1)left join purchase on purchase.sno=PurReturnDetail.creditno) left join party on party.pcode=purchase.pcode)where purchase.sdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and purchase.pcode in (" & mstr & ") order by party.Pname,Product.Pname"
+            utilstr5 = "select product.*,party.pname as party,party.pcode from (((product left join PurReturnDetail on PurReturnDetail.pno1=product.pno1)left join purchase on purchase.sno=PurReturnDetail.creditno) left join party on party.pcode=purchase.pcode)where purchase.sdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and purchase.pcode in (" & mstr & ") order by party.Pname,Product.Pname"
             adp.SelectCommand = New OleDb.OleDbCommand(utilstr5, con1)
             adp.Fill(Dt_Det1)
 
-            utilstr5 = "select product.*,party.pname as party from (((product left join debitdetail on debitdetail.pno1=product.pno1)left join debit on debit.creditno=debitdetail.creditno)left join party on party.pcode=debit.pcode)where debit.creditdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and debit.pcode in (" & mstr & ") order by party.Pname,Product.Pname"
+            utilstr5 = "select product.*,party.pname as party,party.pcode from (((product left join debitdetail on debitdetail.pno1=product.pno1)left join debit on debit.creditno=debitdetail.creditno)left join party on party.pcode=debit.pcode)where debit.creditdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and debit.pcode in (" & mstr & ") order by party.Pname,Product.Pname"
             adp.SelectCommand = New OleDb.OleDbCommand(utilstr5, con1)
             adp.Fill(Dt_Det1)
 
         ElseIf op = 3 Then
-            utilstr5 = "select product.*,party.pname as party from (((product left join debitdetail on debitdetail.pno1=product.pno1)left join debit on debit.creditno=debitdetail.creditno)left join party on party.pcode=debit.pcode)where debit.creditdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and debit.pcode in (" & mstr & ") order by party.Pname,Product.Pname"
+            utilstr5 = "select product.*,party.pname as party,party.pcode from (((product left join debitdetail on debitdetail.pno1=product.pno1)left join debit on debit.creditno=debitdetail.creditno)left join party on party.pcode=debit.pcode)where debit.creditdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and debit.pcode in (" & mstr & ") order by party.Pname,Product.Pname"
             adp.SelectCommand = New OleDb.OleDbCommand(utilstr5, con1)
             adp.Fill(Dt_Det1)
 
-            utilstr5 = "select product.*, party.pname from (((product left join TinReturnDetail on TinReturnDetail.pno1=product.pno1)left join transferin on transferin.invno=TinReturnDetail.creditno)left join party on party.pcode=transferin.pcode) where transferin.invdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and transferin.pcode in (" & mstr & ") order by party.Pname,Product.Pname"
+            utilstr5 = "select product.*, party.pname,party.pcode from (((product left join TinReturnDetail on TinReturnDetail.pno1=product.pno1)left join transferin on transferin.invno=TinReturnDetail.creditno)left join party on party.pcode=transferin.pcode) where transferin.invdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and transferin.pcode in (" & mstr & ") order by party.Pname,Product.Pname"
             adp.SelectCommand = New OleDb.OleDbCommand(utilstr5, con1)
             adp.Fill(Dt_Det1)
 
@@ -283,6 +283,8 @@ Partial Public Class ReportEssNet
             prodname = CType(Dt_Det1.Rows(i1).Item("Party"), String)
 
             pno = Dt_Det1.Rows(i1).Item("Pno1")
+            ' From here mstr holds only this row's supplier, so each sum below takes only its own notes.
+            mstr = Dt_Det1.Rows(i1).Item("Pcode")
 
             utilstr1 = "select sum(debitdetail.quantity + debitdetail.quantityfree) as m4ss1,sum(debitdetail.amount) as m4ss2 from (debitdetail left join debit on debit.creditno=debitdetail.creditno) where  debit.creditdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and debit.Pcode in (" & mstr & ") and debitdetail.pno1 = " & pno.ToString.Trim & " and debitdetail.status = 'B'"
             adp.SelectCommand = New OleDb.OleDbCommand(utilstr1, con1)

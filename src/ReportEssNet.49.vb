@@ -73,10 +73,11 @@ Partial Public Class ReportEssNet
 
         'party-------------------------------------
         PCnt = 0
-        ' A party grid with only one row ends the function. The party and doctor loops start at
-        ' row 1, so row 0 never contributes a code.
+        ' A party grid with only the BLANK row (code 0) ends the function. The party loops pass
+        ' over the BLANK row wherever it sorts, so it never contributes a code.
         If SK_FrmCusparty.DataGridView2.Rows.Count = 1 Then Exit Function
-        For K2 = 1 To SK_FrmCusparty.DataGridView2.Rows.Count - 1
+        For K2 = 0 To SK_FrmCusparty.DataGridView2.Rows.Count - 1
+            If SK_FrmCusparty.DataGridView2.Rows.Item(K2).Cells(2).Value = 0 Then Continue For
             If SK_FrmCusparty.DataGridView2.Rows.Item(K2).Cells(0).Value = True Then
                 If PCode = "" Then
                     ' Codes are joined with commas, for example "12,15,20".
@@ -88,10 +89,11 @@ Partial Public Class ReportEssNet
                 PCnt = PCnt + 1
             End If
         Next
-        ' When no party is ticked, every row from 1 onward is taken, so an empty selection means
-        ' all parties.
+        ' When no party is ticked, every row but the BLANK one is taken, so an empty selection
+        ' means all parties.
         If PCnt = 0 Then
-            For K2 = 1 To SK_FrmCusparty.DataGridView2.Rows.Count - 1
+            For K2 = 0 To SK_FrmCusparty.DataGridView2.Rows.Count - 1
+                If SK_FrmCusparty.DataGridView2.Rows.Item(K2).Cells(2).Value = 0 Then Continue For
                 If PCode = "" Then
                     PCode = SK_FrmCusparty.DataGridView2.Rows.Item(K2).Cells(2).Value
                 Else
@@ -129,8 +131,11 @@ Partial Public Class ReportEssNet
         'DOCTOR-----------------------------
         PCnt = 0
         DoctorNo = ""
-        ' There is no early exit for doctors. A grid with only row 0 leaves DoctorNo empty.
-        For K2 = 1 To SK_FrmCusparty.DataGridView4.Rows.Count - 1
+        ' There is no early exit for doctors. The doctor loops pass over only the row without a
+        ' code (sales whose doctor is not in Doctor), which can't go into the IN list; the BLANK
+        ' row's code 0 takes in the sales with doctor number 0.
+        For K2 = 0 To SK_FrmCusparty.DataGridView4.Rows.Count - 1
+            If IsDBNull(SK_FrmCusparty.DataGridView4.Rows.Item(K2).Cells(2).Value) Then Continue For
             If SK_FrmCusparty.DataGridView4.Rows.Item(K2).Cells(0).Value = True Then
                 If DoctorNo = "" Then
                     DoctorNo = SK_FrmCusparty.DataGridView4.Rows.Item(K2).Cells(2).Value
@@ -142,7 +147,8 @@ Partial Public Class ReportEssNet
             End If
         Next
         If PCnt = 0 Then
-            For K2 = 1 To SK_FrmCusparty.DataGridView4.Rows.Count - 1
+            For K2 = 0 To SK_FrmCusparty.DataGridView4.Rows.Count - 1
+                If IsDBNull(SK_FrmCusparty.DataGridView4.Rows.Item(K2).Cells(2).Value) Then Continue For
                 If DoctorNo = "" Then
                     DoctorNo = SK_FrmCusparty.DataGridView4.Rows.Item(K2).Cells(2).Value.ToString
                 Else

@@ -60,13 +60,13 @@ Partial Public Class ReportEssNet
             sno = sno + 1
         Loop
 
-        pp2 = "Select Max(Purchasedetail.Mrp - Purchasedetail.Netrate) From Purchase INNER JOIN Purchasedetail On Purchase.Sno = Purchasedetail.Sno Where Purchasedetail.Pno1 = Product.Pno1 And Purchase.Pcode = Party.Pcode And Purchasedetail.Mrp is not Null And Purchasedetail.Netrate is not Null"
-        ar2 = "Select Max(Transferindetail.Mrp - Transferindetail.Netrate) From Transferin INNER JOIN Transferindetail On Transferin.Sno = Transferindetail.Sno Where Transferindetail.Pno1 = Product.Pno1 And Transferin.Pcode = Party.Pcode And Transferindetail.Mrp is not Null And Transferindetail.Netrate is not Null"
+        pp2 = "Select Max(Purchasedetail.Mrp - Purchasedetail.Netrate) From Purchase INNER JOIN Purchasedetail On Purchase.Sno = Purchasedetail.Sno Where Purchasedetail.Pno1 = Product.Pno1 And Purchase.Pcode = Party.Pcode And Purchasedetail.Mrp is not Null And Purchasedetail.Netrate is not Null And Purchase.Sdate Between ? And ?"
+        ar2 = "Select Max(Transferindetail.Mrp - Transferindetail.Netrate) From Transferin INNER JOIN Transferindetail On Transferin.Sno = Transferindetail.Sno Where Transferindetail.Pno1 = Product.Pno1 And Transferin.Pcode = Party.Pcode And Transferindetail.Mrp is not Null And Transferindetail.Netrate is not Null And Transferin.Sdate Between ? And ?"
         strsql1 = "SELECT Distinct party_1.pname As Company , product.pname As Product, party.pname As Supplier, Last(Purchase.Invno) As Invno,Last(purchasedetail.netrate) As Netrate, Last(purchasedetail.mrp) As Mrp,(Last(purchasedetail.mrp)-Last(purchasedetail.netrate)) As Pnet FROM (((purchase INNER JOIN purchasedetail ON purchase.sno = purchasedetail.sno) INNER JOIN party ON purchase.pcode = party.pcode) INNER JOIN product ON purchasedetail.pno1 = product.pno1) INNER JOIN party AS party_1 ON product.company = party_1.pcode Where Val(Product.Pno1) = '0' GROUP BY party_1.pname, product.pname, party.pname,Purchase.Invno,purchasedetail.netrate, purchasedetail.mrp"
         strsql2 = "SELECT Distinct party_1.pname As Company, product.pname As Product, party.pname As Supplier, Last(Purchase.Invno) As Invno,Last(purchasedetail.netrate) As Netrate, Last(purchasedetail.mrp) As Mrp,(Last(purchasedetail.mrp)-Last(purchasedetail.netrate)) As Pnet FROM (((purchase INNER JOIN purchasedetail ON purchase.sno = purchasedetail.sno) INNER JOIN party ON purchase.pcode = party.pcode) INNER JOIN product ON purchasedetail.pno1 = product.pno1) INNER JOIN party AS party_1 ON product.company = party_1.pcode " &
-                    "Where ltrim(rtrim(party_1.pname)) In (" & P_TCOMP & ") And (Purchasedetail.Mrp - Purchasedetail.Netrate) >= (iif((" & pp2 & ")<>null,(" & pp2 & "),0)) And (Purchasedetail.Mrp - Purchasedetail.Netrate) >= (iif((" & ar2 & ")<>null,(" & ar2 & "),0)) And Purchasedetail.Mrp is not Null And Purchasedetail.Netrate is not Null And Purchase.Pcode Is Not Null GROUP BY party_1.pname, product.pname, party.pname,Purchase.Invno, purchasedetail.netrate, purchasedetail.mrp"
+                    "Where ltrim(rtrim(party_1.pname)) In (" & P_TCOMP & ") And (Purchasedetail.Mrp - Purchasedetail.Netrate) >= (iif((" & pp2 & ")<>null,(" & pp2 & "),0)) And (Purchasedetail.Mrp - Purchasedetail.Netrate) >= (iif((" & ar2 & ")<>null,(" & ar2 & "),0)) And Purchasedetail.Mrp is not Null And Purchasedetail.Netrate is not Null And Purchase.Pcode Is Not Null And Purchase.Sdate Between ? And ? GROUP BY party_1.pname, product.pname, party.pname,Purchase.Invno, purchasedetail.netrate, purchasedetail.mrp"
         strsql3 = "SELECT Distinct party_1.pname As Company,product.pname As Product,party.pname As Supplier,Last(Transferin.Invno) As Invno,Last(Transferindetail.netrate) As Netrate,Last(Transferindetail.mrp) As Mrp,(Last(Transferindetail.mrp)-Last(Transferindetail.netrate)) As Pnet FROM (((Transferin INNER JOIN Transferindetail ON Transferin.sno = Transferindetail.sno) INNER JOIN party ON Transferin.pcode = party.pcode) INNER JOIN product ON Transferindetail.pno1 = product.pno1) INNER JOIN party AS party_1 ON product.company = party_1.pcode " &
-                  " Where ltrim(rtrim(party_1.pname)) In (" & P_TCOMP & ") And (Transferindetail.Mrp - Transferindetail.Netrate) >= (iif((" & pp2 & ")<>null,(" & pp2 & "),0)) And (Transferindetail.Mrp - Transferindetail.Netrate) >= (iif((" & ar2 & ")<>null,(" & ar2 & "),0)) And Transferindetail.Mrp is not Null And Transferindetail.Netrate is not Null And Transferin.Pcode Is Not Null GROUP BY party_1.pname, product.pname, party.pname,Transferin.Invno, Transferindetail.netrate, Transferindetail.mrp"
+                  " Where ltrim(rtrim(party_1.pname)) In (" & P_TCOMP & ") And (Transferindetail.Mrp - Transferindetail.Netrate) >= (iif((" & pp2 & ")<>null,(" & pp2 & "),0)) And (Transferindetail.Mrp - Transferindetail.Netrate) >= (iif((" & ar2 & ")<>null,(" & ar2 & "),0)) And Transferindetail.Mrp is not Null And Transferindetail.Netrate is not Null And Transferin.Pcode Is Not Null And Transferin.Sdate Between ? And ? GROUP BY party_1.pname, product.pname, party.pname,Transferin.Invno, Transferindetail.netrate, Transferindetail.mrp"
         If P_Rtype = 1 Then
             strsql = strsql1 & " UNION " & strsql2 & " Order By Company,Product,Supplier,Pnet"
         ElseIf P_Rtype = 2 Then
@@ -76,6 +76,11 @@ Partial Public Class ReportEssNet
         End If
 
         da = New OleDb.OleDbDataAdapter(strsql, conn)
+        ' Each "Between ? And ?" in strsql, pp2 and ar2 included, takes the period's first and last day.
+        For k As Integer = 1 To UBound(Split(strsql, "Between ? And ?"))
+            da.SelectCommand.Parameters.AddWithValue("?", cddt1)
+            da.SelectCommand.Parameters.AddWithValue("?", cddt2)
+        Next
         da.Fill(dtsub)
         Dim rows As Integer = dtsub.Rows.Count
         JK_ShowProgressbar("Supplier Wise Purchase Net Report", "Preparing...", myform, 0, 0, "")

@@ -143,8 +143,9 @@ Partial Public Class ReportEssNet
                         Prodrow(1) = "COMPANY" : ColorList.Add(dtMain.Rows.Count - 1 & ":" & 1 & ":B")
                         Prodrow(2) = "[MRP - P.NET - MARGIN %]" : ColorList.Add(dtMain.Rows.Count - 1 & ":" & 2 & ":B")
 
+                        PrevCompanyName = String.Empty
                         For M As Integer = 0 To df2.Rows.Count - 1
-                            tMrpStr = IsDBNull(df2.Rows(M).Item("Product"))
+                            tMrpStr = df2.Rows(M).Item("Product").ToString
                             If tMrpStr <> PrevCompanyName Then
                                 Prodrow = dtMain.NewRow
                                 dtMain.Rows.Add(Prodrow)

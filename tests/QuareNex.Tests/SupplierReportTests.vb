@@ -101,8 +101,9 @@ Public Class SupplierReportTests
         TestSupport.NewDatabase(
             "INSERT INTO party (pcode, pname) VALUES (1,'Alpha Dist'),(2,'Beta Dist'),(3,'Gamma Dist'),(4,'Delta Dist'),(10,'Cipla'),(11,'Sun Pharma')",
             "INSERT INTO product (pno1, pname, company) VALUES (100,'Para',10),(101,'Crocin',11),(102,'Dolo',10),(103,'Amla',10)",
-            "INSERT INTO purchase (sno, sdate, invno, type, pcode) VALUES ('P1','2020-01-05 00:00:00','A1','PB',1),('P2','2020-01-06 00:00:00','B1','PB',2),('P3','2020-01-07 00:00:00','G1','PB',3)",
-            "INSERT INTO purchasedetail (sno, pno1, netrate, mrp) VALUES ('P1',100,6,10),('P1',102,9,15),('P1',101,1,30),('P2',100,7.5,10),('P2',102,12,15),('P2',103,8,20),('P3',100,5,10)",
+            "INSERT INTO purchase (sno, sdate, invno, type, pcode) VALUES ('P1','2020-01-05 00:00:00','A1','PB',1),('P2','2020-01-06 00:00:00','B1','PB',2),('P3','2020-01-07 00:00:00','G1','PB',3)," &
+                "('P4','2019-12-20 00:00:00','D0','PB',4),('P5','2020-02-10 00:00:00','A2','PB',1)",
+            "INSERT INTO purchasedetail (sno, pno1, netrate, mrp) VALUES ('P1',100,6,10),('P1',102,9,15),('P1',101,1,30),('P2',100,7.5,10),('P2',102,12,15),('P2',103,8,20),('P3',100,5,10),('P4',102,1,15),('P5',100,1,10)",
             "INSERT INTO transferin (sno, sdate, invno, type, pcode) VALUES ('T1','2020-01-15 00:00:00','D1','TI',4)",
             "INSERT INTO transferindetail (sno, pno1, netrate, mrp) VALUES ('T1',100,2,10)")
         Dim w = TestSupport.OpenReportWindow()
@@ -125,13 +126,13 @@ Public Class SupplierReportTests
     Public Sub SupplierListWithProductListsEachSupplierWithTheProductsItBringsAndTheirMargins()
         TestSupport.NewDatabase(
             "INSERT INTO party (pcode, pname, address1, address2, city, phone1, phone2, bstno, supplier) VALUES " &
-                "(1,'Alpha Dist','Main Rd','Ward 2','Kochi','111','222','TIN9',1),(2,'Beta Dist',NULL,NULL,NULL,NULL,NULL,NULL,1),(3,'Gamma Dist',NULL,NULL,NULL,NULL,NULL,NULL,0),(10,'Cipla',NULL,NULL,NULL,NULL,NULL,NULL,0),(11,'Sun Pharma',NULL,NULL,NULL,NULL,NULL,NULL,0)",
+                "(1,'Alpha Dist','Main Rd','Ward 2','Kochi','111','222','TIN9',1),(2,'Beta Dist',NULL,NULL,NULL,NULL,NULL,NULL,1),(4,'Delta Dist',NULL,NULL,NULL,NULL,NULL,NULL,1),(3,'Gamma Dist',NULL,NULL,NULL,NULL,NULL,NULL,0),(10,'Cipla',NULL,NULL,NULL,NULL,NULL,NULL,0),(11,'Sun Pharma',NULL,NULL,NULL,NULL,NULL,NULL,0)",
             "INSERT INTO product (pno1, pname, company, mrp) VALUES (100,'Para',10,12),(101,'Crocin',11,30),(102,'Dolo',10,15)",
             "INSERT INTO purchase (sno, sdate, type, pcode) VALUES ('P1','2020-01-05 00:00:00','PB',1),('P3','2020-01-07 00:00:00','PB',3)",
             "INSERT INTO purchasedetail (sno, pno1, netrate, mrp) VALUES ('P1',100,6,10),('P3',101,20,30)",
             "INSERT INTO transferin (sno, sdate, type, pcode) VALUES ('T1','2020-01-15 00:00:00','TI',2)",
-            "INSERT INTO transferindetail (sno, pno1, netrate, mrp) VALUES ('T1',101,24,30)",
-            "INSERT INTO Prodsupplier (pno1, pcode, company) VALUES (102,1,NULL),(NULL,2,10)")
+            "INSERT INTO transferindetail (sno, pno1, netrate, mrp) VALUES ('T1',101,24,30),('T1',100,7,10)",
+            "INSERT INTO Prodsupplier (pno1, pcode, company) VALUES (102,1,NULL),(NULL,2,10),(100,4,NULL)")
         Dim w = TestSupport.OpenReportWindow()
         Dim answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection(
             Sub(f)
@@ -140,7 +141,7 @@ Public Class SupplierReportTests
             End Sub)
         w.SupplierListWithProductToolStripMenuItem1.PerformClick()
         Assert.Equal(0, answers.Pending)
-        Assert.Equal(11, w.dg.Rows.Count)
+        Assert.Equal(14, w.dg.Rows.Count)
         Assert.Equal(New String() {"Alpha Dist", "Main Rd,Ward 2", "Kochi", "111 , 222", "TIN9", ""}, Cells(w.dg, 1))
         Assert.Equal(New String() {"PRODUCT NAME", "COMPANY", "[MRP - P.NET - MARGIN %]"}, Cells(w.dg, 2).Take(3).ToArray())
         Assert.Equal(New String() {"Dolo", "Cipla", "15 - 0 - 100.00%"}, Cells(w.dg, 3).Take(3).ToArray())
@@ -148,7 +149,9 @@ Public Class SupplierReportTests
         Assert.Equal(New String() {"Beta Dist", "", "", "", "", ""}, Cells(w.dg, 5))
         Assert.Equal(New String() {"Crocin", "Sun Pharma", "30 - 24 - 20.00%"}, Cells(w.dg, 7).Take(3).ToArray())
         Assert.Equal(New String() {"Dolo", "Cipla", "15 - 0 - 100.00%"}, Cells(w.dg, 8).Take(3).ToArray())
-        Assert.Equal(New String() {"Para", "Cipla", "12 - 0 - 100.00%"}, Cells(w.dg, 9).Take(3).ToArray())
+        Assert.Equal(New String() {"Para", "Cipla", "10 - 7 - 30.00%"}, Cells(w.dg, 9).Take(3).ToArray())
+        Assert.Equal(New String() {"Delta Dist", "PRODUCT NAME", "Para", ""}, Column(w.dg, 0).Skip(10).ToArray())
+        Assert.Equal(New String() {"Para", "Cipla", "12 - 0 - 100.00%"}, Cells(w.dg, 12).Take(3).ToArray())
     End Sub
 
     <Fact>
@@ -180,11 +183,11 @@ Public Class SupplierReportTests
     Public Sub SalePurchasePercentGivesEachTickedPartysShareOfSalesAndEachTickedSuppliersShareOfPurchases()
         TestSupport.NewDatabase(
             "INSERT INTO district (districtno, districtname) VALUES (1,'North HQ')",
-            "INSERT INTO party (pcode, pname, city, partydistrict, accounttype) VALUES (20,'Cust A','Kochi',1,1),(21,'Cust B','Goa',NULL,1),(22,'Cust C',NULL,NULL,1)," &
+            "INSERT INTO party (pcode, pname, city, partydistrict, accounttype) VALUES (19,'Anand Medicals','Pune',NULL,1),(20,'Cust A','Kochi',1,1),(21,'Cust B','Goa',NULL,1),(22,'Cust C',NULL,NULL,1)," &
                 "(1,'Alpha Dist',NULL,NULL,2),(2,'Beta Dist',NULL,NULL,2),(3,'Gamma Dist',NULL,NULL,2)",
-            "INSERT INTO Doctor (sno, pname) VALUES (5,'Dr Rao')",
-            "INSERT INTO sale (invno, invdate, pcode, doctorno) VALUES ('S1','2020-01-05 00:00:00',20,5),('S2','2020-01-06 00:00:00',21,5),('S3','2020-01-07 00:00:00',22,5),('S4','2020-02-10 00:00:00',20,5)",
-            "INSERT INTO saledetail (invno, quantity, freequantity, repqty, rate) VALUES ('S1',2,1,0,10),('S1',1,0,0,20),('S2',3,0,0,50),('S3',10,0,0,10),('S4',7,0,0,10)",
+            "INSERT INTO Doctor (sno, pname) VALUES (5,'Dr Rao'),(6,'Anil Rao')",
+            "INSERT INTO sale (invno, invdate, pcode, doctorno) VALUES ('S1','2020-01-05 00:00:00',20,5),('S2','2020-01-06 00:00:00',21,5),('S3','2020-01-07 00:00:00',22,5),('S4','2020-02-10 00:00:00',20,5),('S5','2020-01-09 00:00:00',19,6)",
+            "INSERT INTO saledetail (invno, quantity, freequantity, repqty, rate) VALUES ('S1',2,1,0,10),('S1',1,0,0,20),('S2',3,0,0,50),('S3',10,0,0,10),('S4',7,0,0,10),('S5',20,0,0,10)",
             "INSERT INTO transferout (invno, invdate, pcode, doctorno) VALUES ('O1','2020-01-08 00:00:00',20,5)",
             "INSERT INTO transferoutdetail (invno, quantity, freequantity, repqty, rate) VALUES ('O1',4,0,0,10)",
             "INSERT INTO purchase (sno, sdate, pcode) VALUES ('P1','2020-01-05 00:00:00',1),('P2','2020-01-06 00:00:00',3),('P3','2020-03-01 00:00:00',1)",
@@ -194,19 +197,20 @@ Public Class SupplierReportTests
         Dim w = TestSupport.OpenReportWindow()
         Dim answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection(
             Sub(f)
-                DialogAnswers.TickRows(f.DataGridView2, "Cust A", "Cust B")
+                DialogAnswers.TickRows(f.DataGridView2, "Anand Medicals", "Cust A", "Cust B")
                 DialogAnswers.TickRows(f.DataGridView3, "Alpha Dist", "Beta Dist")
             End Sub)
         w.SalePurchasePercentToolStripMenuItem.PerformClick()
         Assert.Equal(0, answers.Pending)
         Assert.Equal("Sale Purchase Summary Party/Supplier Wise Precent From : Jan 2020 To Jan 2020", w.lblGSTR.Text)
-        Assert.Equal(9, w.dg.Rows.Count)
-        Assert.Equal(New String() {"", "TOTAL SALE", "", "", "200.00", ""}, Cells(w.dg, 1))
-        Assert.Equal(New String() {"20", "Cust A", "Kochi", "North HQ", "50.00", "25.00"}, Cells(w.dg, 2))
-        Assert.Equal(New String() {"21", "Cust B", "Goa", "", "150.00", "75.00"}, Cells(w.dg, 3))
-        Assert.Equal(New String() {"", "TOTAL PURCHASE", "", "", "100.00", ""}, Cells(w.dg, 5))
-        Assert.Equal(New String() {"1", "Alpha Dist", "", "", "55.00", "55.00"}, Cells(w.dg, 6))
-        Assert.Equal(New String() {"2", "Beta Dist", "", "", "45.00", "45.00"}, Cells(w.dg, 7))
+        Assert.Equal(10, w.dg.Rows.Count)
+        Assert.Equal(New String() {"", "TOTAL SALE", "", "", "400.00", ""}, Cells(w.dg, 1))
+        Assert.Equal(New String() {"19", "Anand Medicals", "Pune", "", "200.00", "50.00"}, Cells(w.dg, 2))
+        Assert.Equal(New String() {"20", "Cust A", "Kochi", "North HQ", "50.00", "12.50"}, Cells(w.dg, 3))
+        Assert.Equal(New String() {"21", "Cust B", "Goa", "", "150.00", "37.50"}, Cells(w.dg, 4))
+        Assert.Equal(New String() {"", "TOTAL PURCHASE", "", "", "100.00", ""}, Cells(w.dg, 6))
+        Assert.Equal(New String() {"1", "Alpha Dist", "", "", "55.00", "55.00"}, Cells(w.dg, 7))
+        Assert.Equal(New String() {"2", "Beta Dist", "", "", "45.00", "45.00"}, Cells(w.dg, 8))
     End Sub
 
     <Fact>
@@ -216,16 +220,17 @@ Public Class SupplierReportTests
             "INSERT INTO product (pno1, pname, pack1, pack2) VALUES (100,'Para',10,1),(101,'Crocin',20,1),(102,'Dolo',15,1)",
             "INSERT INTO debit (creditno, creditdate, pcode) VALUES ('D1','2020-01-10 00:00:00',1),('D2','2020-01-12 00:00:00',2),('D3','2020-02-15 00:00:00',1),('D4','2020-01-11 00:00:00',3)",
             "INSERT INTO debitdetail (creditno, pno1, quantity, quantityfree, amount, status) VALUES " &
-                "('D1',100,2,1,20,'B'),('D1',102,4,0,40,'E'),('D2',101,5,0,50,'F'),('D3',100,9,0,90,'B'),('D4',101,7,0,70,'B')")
+                "('D1',100,2,1,20,'B'),('D1',102,4,0,40,'E'),('D2',101,5,0,50,'F'),('D2',100,1,0,10,'B'),('D3',100,9,0,90,'B'),('D4',101,7,0,70,'B')")
         Dim w = TestSupport.OpenReportWindow()
         Dim answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection(Sub(f) DialogAnswers.TickRows(f.DataGridView2, "Alpha Dist", "Beta Dist"))
         w.SupplierToolStripMenuItem1.PerformClick()
         Assert.Equal(0, answers.Pending)
-        Assert.Equal(New String() {"", "Alpha Dist", "Dolo", "", "Para", "", "Total :", "Beta Dist", "Crocin", "", "G Total :", ""}, Column(w.dg, 1))
+        Assert.Equal(New String() {"", "Alpha Dist", "Dolo", "", "Para", "", "Total :", "Beta Dist", "Crocin", "", "Para", "Total :", "", "G Total :", ""}, Column(w.dg, 1))
         Assert.Equal(New String() {"102", "Dolo", "15 X 1", "0", "0.00", "4", "40.00", "0", "0.00", "4", "40.00"}, Cells(w.dg, 2))
         Assert.Equal(New String() {"100", "Para", "10 X 1", "3", "20.00", "0", "0.00", "0", "0.00", "3", "20.00"}, Cells(w.dg, 4))
         Assert.Equal(New String() {"", "Total :", "", "3", "20.00", "4", "40.00", "0", "0.00", "7", "60.00"}, Cells(w.dg, 6))
         Assert.Equal(New String() {"101", "Crocin", "20 X 1", "0", "0.00", "0", "0.00", "5", "50.00", "5", "50.00"}, Cells(w.dg, 8))
-        Assert.Equal(New String() {"", "G Total :", "", "3", "20.00", "4", "40.00", "5", "50.00", "12", "110.00"}, Cells(w.dg, 10))
+        Assert.Equal(New String() {"100", "Para", "10 X 1", "1", "10.00", "0", "0.00", "0", "0.00", "1", "10.00"}, Cells(w.dg, 10))
+        Assert.Equal(New String() {"", "G Total :", "", "4", "30.00", "4", "40.00", "5", "50.00", "13", "120.00"}, Cells(w.dg, 13))
     End Sub
 End Class

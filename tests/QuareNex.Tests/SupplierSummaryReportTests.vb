@@ -74,10 +74,10 @@ Public Class SupplierSummaryReportTests
     <Fact>
     Public Sub SalePurchasePercentWithTransferInOnlyGivesEachTickedSuppliersShareOfTransfersIn()
         TestSupport.NewDatabase(
-            "INSERT INTO party (pcode, pname, accounttype) VALUES (20,'Cust A',1),(1,'Alpha Dist',2),(2,'Beta Dist',2),(3,'Gamma Dist',2)",
+            "INSERT INTO party (pcode, pname, accounttype) VALUES (19,'Anand Medicals',1),(20,'Cust A',1),(1,'Alpha Dist',2),(2,'Beta Dist',2),(3,'Gamma Dist',2)",
             "INSERT INTO Doctor (sno, pname) VALUES (5,'Dr Rao')",
-            "INSERT INTO sale (invno, invdate, pcode, doctorno) VALUES ('S1','2020-01-05 00:00:00',20,5)",
-            "INSERT INTO saledetail (invno, quantity, freequantity, repqty, rate) VALUES ('S1',2,0,0,10)",
+            "INSERT INTO sale (invno, invdate, pcode, doctorno) VALUES ('S1','2020-01-05 00:00:00',20,5),('S2','2020-01-06 00:00:00',19,5)",
+            "INSERT INTO saledetail (invno, quantity, freequantity, repqty, rate) VALUES ('S1',2,0,0,10),('S2',3,0,0,10)",
             "INSERT INTO purchase (sno, sdate, pcode) VALUES ('P1','2020-01-05 00:00:00',1)",
             "INSERT INTO purchasedetail (sno, qtybilled, qtyfree, qtyrepl, purchaserate) VALUES ('P1',10,1,0,5)",
             "INSERT INTO transferin (sno, sdate, pcode) VALUES ('T1','2020-01-15 00:00:00',2),('T2','2020-01-16 00:00:00',3),('T3','2020-02-16 00:00:00',2)",
@@ -90,8 +90,10 @@ Public Class SupplierSummaryReportTests
             End Sub)
         w.SalePurchasePercentToolStripMenuItem.PerformClick()
         Assert.Equal(0, answers.Pending)
-        Assert.Equal(New String() {"", "TOTAL PURCHASE", "", "", "45.00", ""}, Cells(w.dg, 4))
-        Assert.Equal(New String() {"2", "Beta Dist", "", "", "45.00", "100.00"}, Cells(w.dg, 5))
-        Assert.Equal(7, w.dg.Rows.Count)
+        Assert.Equal(New String() {"", "TOTAL SALE", "", "", "50.00", ""}, Cells(w.dg, 1))
+        Assert.Equal(New String() {"19", "Anand Medicals", "", "", "30.00", "60.00"}, Cells(w.dg, 2))
+        Assert.Equal(New String() {"", "TOTAL PURCHASE", "", "", "45.00", ""}, Cells(w.dg, 5))
+        Assert.Equal(New String() {"2", "Beta Dist", "", "", "45.00", "100.00"}, Cells(w.dg, 6))
+        Assert.Equal(8, w.dg.Rows.Count)
     End Sub
 End Class
