@@ -14,14 +14,17 @@ Module JK_ModGridSetting
     End Sub
 
     ''' <summary>
-    ''' Widths are twips, as the callers write them for the old grid ("4000,1000" fills a 265-pixel
-    ''' grid with the first column). A width under the column's minimum, such as "1", hides it; a
-    ''' column that sizes itself (the check column) is fitted to its content instead.
+    ''' Widths are twips, as most callers write them for the old grid ("4000,1000" fills a 265-pixel
+    ''' grid with the first column). A few callers write pixels ("200,50"): a list whose widest entry
+    ''' is under 1000, which as twips would leave no column readable, is taken as pixels. A width
+    ''' under the column's minimum, such as "1", hides it; a column that sizes itself (the check
+    ''' column) is fitted to its content instead.
     ''' </summary>
     Public Sub KbSetWidthInDataGrid(ByVal grid As DataGridView, ByVal widths As String)
         Dim w As String() = Split(widths, ",")
+        Dim perPixel As Single = If(w.Max(Function(x) Val(x)) < 1000, 1, Microsoft.VisualBasic.Compatibility.VB6.TwipsPerPixelX())
         For i As Integer = 0 To Math.Min(w.Length, grid.ColumnCount) - 1
-            Dim px As Integer = CInt(Val(w(i)) / Microsoft.VisualBasic.Compatibility.VB6.TwipsPerPixelX())
+            Dim px As Integer = CInt(Val(w(i)) / perPixel)
             If grid.Columns(i).InheritedAutoSizeMode <> DataGridViewAutoSizeColumnMode.None Then
                 grid.AutoResizeColumn(i)
             ElseIf px < grid.Columns(i).MinimumWidth Then

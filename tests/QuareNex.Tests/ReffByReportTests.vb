@@ -172,7 +172,8 @@ Public Class ReffByReportTests
     Public Sub ProductDetailListsEachDoctorsCustomersWithTheirProducts()
         TestSupport.NewDatabase(RegularRows)
         Dim w = TestSupport.OpenReportWindow()
-        Dim answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection()
+        Dim seen As Integer() = Nothing
+        Dim answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection(Sub(f) seen = ColumnWidths(f.DataGridView1))
         w.ToolStripMenuItem1.PerformClick()
         Assert.Equal(0, answers.Pending)
         Assert.Equal("Regular Customer Doctor Wise And Product Wise Listing From : 01/01/20 To 31/01/20", w.lblGSTR.Text)
@@ -180,6 +181,7 @@ Public Class ReffByReportTests
             "|||||", "Dr Adams|||||", "Alpha|||||", "01/01/20 - 31/03/20|Cream|2|15|Tabs|Maker B", "|Pill|30|30|Tabs|Maker A",
             "Beta|||||", "01/04/19 - 31/03/20|Syrup|1|10|Liquids|Maker A", "|||||",
             "Dr Brown|||||", "Gamma|||||", "20/01/20 - 20/02/20|Cream|5|20|Tabs|Maker B", "|||||"), Grid(w.dg))
+        Assert.Equal(New Integer() {228, 228, 228, 200, 200, 200, 200, 200}, seen)
     End Sub
 
     <Fact>

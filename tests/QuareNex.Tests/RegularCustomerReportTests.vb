@@ -55,13 +55,15 @@ Public Class RegularCustomerReportTests
     <Fact>
     Public Sub ProductWiseWithNothingTickedShowsEveryProduct()
         TestSupport.NewDatabase(Base)
+        Dim seen As Integer() = Nothing
         Assert.Equal(New String() {
             "|||||", "Aspirin|||||",
             "Alpha|Dr Rao|01/06/20|30/06/20|2|30", "Alpha|Dr Shah|20/06/20|19/07/20|4|20", "Product Total : 2||||6|50",
             "Brufen|||||",
             "Alpha|Dr Rao|01/06/20|30/06/20|1|15", "Beta|Dr Shah|||3|10", "Product Total : 2||||4|25",
             "|||||", "G Total : 4||||10|75", "|||||"},
-            Run(Function(w) w.PartyProductWiseToolStripMenuItem1, June().Selection(Sub(f) Choose(f.DataGridView1, 1)).Selection()))
+            Run(Function(w) w.PartyProductWiseToolStripMenuItem1, June().Selection(Sub(f) Choose(f.DataGridView1, 1)).Selection(Sub(f) seen = ColumnWidths(f.DataGridView1))))
+        Assert.Equal(New Integer() {200, 200, 100, 100, 100, 100}, seen)
     End Sub
 
     <Fact>
@@ -110,6 +112,7 @@ Public Class RegularCustomerReportTests
     <Fact>
     Public Sub PrescriptionRegisterShowsNewVisitsByDoctorWithFeeTotalsAndReceipt()
         TestSupport.NewDatabase(Base)
+        Dim seen As New List(Of Integer())
         Assert.Equal(New String() {
             "|||||||||||||||||", "|||Dr Rao||||||||||||||",
             "N1|03/06/20|P1|Ravi|Mohan|30Y|Male|Pune|X St|70|7|100.00|10/06/20|Fever|Flu|Rest|77|03/06/20",
@@ -117,7 +120,8 @@ Public Class RegularCustomerReportTests
             "|||D.Total : 2||||||||250.00||||||", "|||Dr Shah||||||||||||||",
             "N3|20/06/20|P1|Ravi|Mohan|30Y|Male|Pune|X St|70|3|200.00||Pain|Sprain|Ice||",
             "|||Total : 3||||||||450.00||||||", "|||||||||||||||||"},
-            Run(Function(w) w.PrescriptionRegisterToolStripMenuItem1, June().Selection()))
+            Run(Function(w) w.PrescriptionRegisterToolStripMenuItem1, June().Selection(Sub(f) seen.AddRange({ColumnWidths(f.DataGridView1), ColumnWidths(f.DataGridView2)}))))
+        Assert.Equal({New Integer() {200, 50}, New Integer() {200, 50}}, seen)
     End Sub
 
     <Fact>

@@ -162,9 +162,15 @@ Public Class SupplierReportTests
                 "('P1',100,10,1,5,6,10),('P1',102,4,0,8,9,15),('P2',100,5,0,5.5,6.5,10),('P8',100,3,0,5,6,10)," &
                 "('P3',100,1,0,6,7,10),('P4',100,1,0,5,5.5,10),('P7',100,1,0,1,1,10),('P5',100,1,0,7,8,10),('P5',102,1,0,9,10,16)")
         Dim w = TestSupport.OpenReportWindow()
-        Dim answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection(Sub(f) DialogAnswers.TickRows(f.DataGridView3, "Alpha Dist"))
+        Dim seen As New List(Of Integer())
+        Dim answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection(
+            Sub(f)
+                seen.AddRange({ColumnWidths(f.DataGridView2), ColumnWidths(f.DataGridView3)})
+                DialogAnswers.TickRows(f.DataGridView3, "Alpha Dist")
+            End Sub)
         w.PurchaseMarginComparisonToolStripMenuItem.PerformClick()
         Assert.Equal(0, answers.Pending)
+        Assert.Equal({New Integer() {60, 70, 100, 100, 100}, New Integer() {200}}, seen)
         Assert.Equal(8, w.dg.Rows.Count)
         Assert.Equal("Alpha Dist", Cells(w.dg, 1)(0))
         Assert.Equal(New String() {"PUR-P1", "05/01/20", "Para", "10 X 1", "10.00", "10.0", "1.0", "5.00", "6.00", "60.00", "40.00", "40.00",

@@ -50,6 +50,11 @@ Module TestSupport
         Return String.Join(vbLf, Enumerable.Range(0, dg.Rows.Count).Select(Function(r) String.Join("|", Cells(dg, r))))
     End Function
 
+    ''' <summary>The width of each visible column of a grid after its check column.</summary>
+    Public Function ColumnWidths(ByVal grid As DataGridView) As Integer()
+        Return grid.Columns.Cast(Of DataGridViewColumn)().Where(Function(c) c.Visible AndAlso c.Index > 0).Select(Function(c) c.Width).ToArray()
+    End Function
+
     Private Function CellText(ByVal c As DataGridViewCell) As String
         Return Trim(CStr(If(IsDBNull(c.Value), "", If(c.Value, ""))))
     End Function
