@@ -29,6 +29,7 @@ Partial Public Class ReportEssNet
         Dim sfrom As Integer
         Dim sto As Integer
 
+        myform.Text = "List Of The Area"
         myform.lblGSTR.Text = "LIST OF THE AREA"
         myform.Show()
 

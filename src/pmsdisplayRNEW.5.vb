@@ -19,7 +19,7 @@ Partial Friend Class pmsdisplayRNew
             StoreValue = dg.CurrentCell.ColumnIndex
             CurrentCount = dg.CurrentRow.Index
             If dg.CurrentCell.Style.BackColor = Color.Red Then
-                dg.Item(StoreValue, 0).Style.BackColor = Color.White
+                dg.Item(StoreValue, CurrentCount).Style.BackColor = Color.White
             Else
                 ' Only the cell's own style is changed. Other cells in the row or column keep
                 ' their colours.

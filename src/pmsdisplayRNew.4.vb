@@ -45,9 +45,10 @@ Partial Friend Class pmsdisplayRNew
     End Sub
 
     Private Sub dg_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles dg.MouseDown
-        ' A press on a column header picks the column to drag; anywhere else picks none.
+        ' A press on a column header picks the column to drag; anywhere else picks none, and so
+        ' does a press on the header's last 4 pixels, where the grid starts a column resize.
         Dim ri As DataGridView.HitTestInfo = dg.HitTest(e.X, e.Y)
-        intDragColumn = If(ri.Type = DataGridViewHitTestType.ColumnHeader, ri.ColumnIndex, -1)
+        intDragColumn = If(ri.Type = DataGridViewHitTestType.ColumnHeader AndAlso e.X < dg.GetCellDisplayRectangle(ri.ColumnIndex, -1, False).Right - 4, ri.ColumnIndex, -1)
     End Sub
 
     Private Sub dg_OLEStartDrag(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles dg.MouseMove
@@ -61,10 +62,20 @@ Partial Friend Class pmsdisplayRNew
         On Error Resume Next
         Dim ri As DataGridView.HitTestInfo
         ri = dg.HitTest(dg.PointToClient(New Point(e.X, e.Y)).X, dg.PointToClient(New Point(e.X, e.Y)).Y)
-        ' Moves the column whose index is in intDragColumn to the display position under the drop
-        ' point. If the point is not over a column the index is -1, the assignment throws, and On
-        ' Error Resume Next leaves the order as it was.
-        dg.Columns.Item(intDragColumn).DisplayIndex = ri.ColumnIndex
+        ' Moves the column whose index is in intDragColumn to the display position of the column
+        ' under the drop point. If the point is not over a column the index is -1, the lookup
+        ' throws, and On Error Resume Next leaves the column at its own position. The new order is
+        ' laid down from the left; where Mono's grid leaves a column one place right of k, behind
+        ' the column that held k, that column is moved two places on.
+        Dim order As List(Of DataGridViewColumn) = dg.Columns.Cast(Of DataGridViewColumn).OrderBy(Function(c) c.DisplayIndex).ToList()
+        Dim onto As Integer = dg.Columns.Item(intDragColumn).DisplayIndex
+        onto = dg.Columns.Item(ri.ColumnIndex).DisplayIndex
+        order.Remove(dg.Columns.Item(intDragColumn))
+        order.Insert(onto, dg.Columns.Item(intDragColumn))
+        For k As Integer = 0 To order.Count - 1
+            order(k).DisplayIndex = k
+            If order(k).DisplayIndex <> k Then dg.Columns.Cast(Of DataGridViewColumn).OrderBy(Function(c) c.DisplayIndex).ElementAt(k).DisplayIndex = k + 2
+        Next
     End Sub
 
 

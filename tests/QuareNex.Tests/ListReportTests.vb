@@ -7,6 +7,7 @@ Public Class ListReportTests
             "INSERT INTO area (areano, areaname, stateno) VALUES (10,'North',1),(11,'Beach',2),(12,'Hills',NULL)")
         Dim w = TestSupport.OpenReportWindow()
         w.AreaToolStripMenuItem.PerformClick()
+        Assert.Equal("List Of The Area", w.Text)
         Assert.Equal(New String() {"12", "Hills", ""}, Cells(w.dg, 0))
         Assert.Equal(New String() {"10", "North", "Kerala"}, Cells(w.dg, 1))
         Assert.Equal(New String() {"11", "Beach", "Goa"}, Cells(w.dg, 2))

@@ -17,6 +17,16 @@ Public Class ReportWindowTests
         Return String.Join("|", TestSupport.Column(grid, col))
     End Function
 
+    ''' <summary>The column headers in the order the grid shows them.</summary>
+    Private Shared Function Order(ByVal grid As DataGridView) As String
+        Return String.Join("|", grid.Columns.Cast(Of DataGridViewColumn)().OrderBy(Function(c) c.DisplayIndex).Select(Function(c) c.HeaderText))
+    End Function
+
+    ''' <summary>Raises a left-button mouse event of the grid at a point, as the window system does.</summary>
+    Private Shared Sub Mouse(ByVal grid As DataGridView, ByVal name As String, ByVal x As Integer, ByVal y As Integer)
+        GetType(Control).GetMethod(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(grid, {New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)})
+    End Sub
+
     ''' <summary>Puts the caret on a cell and presses a key on the grid.</summary>
     Private Shared Sub Press(ByVal grid As DataGridView, ByVal col As Integer, ByVal row As Integer, ByVal key As Keys)
         grid.CurrentCell = grid(col, row)
@@ -60,11 +70,13 @@ Public Class ReportWindowTests
         Return IO.File.ReadAllLines(printed.ToString().Split({vbLf}, StringSplitOptions.None).Last(Function(l) l.Contains("QuareNex-")).Trim())
     End Function
 
-    ''' <summary>Drops column col onto the header of column onto, as the window's drag and drop does.</summary>
+    ''' <summary>Presses inside the header of column col and drops it onto the header of column onto, as the window's drag and drop does.</summary>
     Private Shared Sub DragColumn(ByVal w As QuareNex.pmsdisplayRNew, ByVal col As Integer, ByVal onto As Integer)
+        Dim pressed = w.dg.GetCellDisplayRectangle(col, -1, False)
+        Mouse(w.dg, "OnMouseDown", pressed.X + 5, pressed.Y + 5)
+        Mouse(w.dg, "OnMouseUp", pressed.X + 5, pressed.Y + 5)
         Dim header = w.dg.GetCellDisplayRectangle(onto, -1, False)
         Dim p = w.dg.PointToScreen(New Point(header.X + 5, header.Y + 5))
-        w.intDragColumn = col
         GetType(Control).GetMethod("OnDragDrop", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(w.dg, {New DragEventArgs(New DataObject("x"), 1, p.X, p.Y, DragDropEffects.Copy, DragDropEffects.Copy)})
     End Sub
 
@@ -135,25 +147,41 @@ Public Class ReportWindowTests
         Dim messages = AnswerMessages("Yes")
         Press(w.dg, 2, 0, Keys.Enter)
         w.dg.Columns(1).Width = 200
+        DragColumn(w, 1, 2)
+        Assert.Equal("NO|STATE NAME|AREA NAME", Order(w.dg))
         w.SaveDefaultColPosToolStripMenuItem.PerformClick()
 
-        DragColumn(w, 2, 0)
-        Assert.NotEqual(2, w.dg.Columns(2).DisplayIndex)
-        w.dg.Columns(1).Width = 50
+        w.AreaToolStripMenuItem.PerformClick()
+        Assert.Equal("NO|AREA NAME|STATE NAME", Order(w.dg))
         w.GetDefaultColPosToolStripMenuItem.PerformClick()
+        Assert.Equal("NO|STATE NAME|AREA NAME", Order(w.dg))
         Assert.Equal(200, w.dg.Columns(1).Width)
         Assert.Equal(Color.Red, w.dg(2, 0).Style.BackColor)
 
-        DragColumn(w, 2, 0)
+        DragColumn(w, 0, 1)
+        Assert.Equal("STATE NAME|AREA NAME|NO", Order(w.dg))
         w.SaveDefaultColPosToolStripMenuItem.PerformClick()
-        Assert.Equal(New String() {"Retail Counter Reports Setting already saved. " & vbNewLine & "Would you like to replace with current setting?"}, messages)
+        Assert.Equal(New String() {"List Of The Area Setting already saved. " & vbNewLine & "Would you like to replace with current setting?"}, messages)
         Using cn As New SqliteConnection("Data Source=" & IO.Path.Combine(Environment.GetEnvironmentVariable("PMS_DATA_DIR"), "pms4.accdb"))
             cn.Open()
             Using cmd = cn.CreateCommand()
-                cmd.CommandText = "SELECT count(*) || ' ' || max(Sno) || ' ' || max(xreportname) || ' ' || max(DefColPos) || ' ' || max(DefColWidth) FROM Report WHERE reportname = 'Retail Counter Reports'"
-                Assert.Matches("^1 1 Retail Counter Reports DataGridViewTextBoxColumn { Name=NO, Index=0 }:RDCW:DataGridViewTextBoxColumn { Name=STATE NAME, Index=2 }:RDCW:DataGridViewTextBoxColumn { Name=AREA NAME, Index=1 } 60,200,120\|P\|M\|S\|.*,255$", CStr(cmd.ExecuteScalar()))
+                cmd.CommandText = "SELECT count(*) || ' ' || max(Sno) || ' ' || max(xreportname) || ' ' || max(DefColPos) || ' ' || max(DefColWidth) FROM Report WHERE reportname = 'List Of The Area'"
+                Assert.Matches("^1 1 List Of The Area DataGridViewTextBoxColumn { Name=STATE NAME, Index=2 }:RDCW:DataGridViewTextBoxColumn { Name=AREA NAME, Index=1 }:RDCW:DataGridViewTextBoxColumn { Name=NO, Index=0 } 60,200,120\|P\|M\|S\|.*,255$", CStr(cmd.ExecuteScalar()))
             End Using
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub PressOnAColumnBorderResizesTheColumnInsteadOfPickingItToDrag()
+        Dim w = AreaWindow()
+        Dim header = w.dg.GetCellDisplayRectangle(1, -1, False)
+        Mouse(w.dg, "OnMouseDown", header.Right - 2, header.Y + 5)
+        ' A column picked here would start the drag's modal loop on the move below.
+        Assert.Equal(-1, w.intDragColumn)
+        Mouse(w.dg, "OnMouseMove", header.Right + 28, header.Y + 5)
+        Mouse(w.dg, "OnMouseUp", header.Right + 28, header.Y + 5)
+        Assert.Equal(150, w.dg.Columns(1).Width)
+        Assert.Equal("NO|AREA NAME|STATE NAME", Order(w.dg))
     End Sub
 
     <Fact>
@@ -163,6 +191,10 @@ Public Class ReportWindowTests
         Assert.Equal(Color.Red, w.dg(1, 0).Style.BackColor)
         Press(w.dg, 1, 0, Keys.Enter)
         Assert.Equal(Color.White, w.dg(1, 0).Style.BackColor)
+        Press(w.dg, 1, 2, Keys.Enter)
+        Assert.Equal(Color.Red, w.dg(1, 2).Style.BackColor)
+        Press(w.dg, 1, 2, Keys.Enter)
+        Assert.Equal(Color.White, w.dg(1, 2).Style.BackColor)
 
         Press(w.dg, 2, 3, Keys.Space)
         Assert.Equal(Color.Magenta, w.dg(2, 0).Style.BackColor)
