@@ -244,13 +244,14 @@ Partial Public Class ReportEssNet
                     d4 = 0 : daterd3 = 0
 
                     d2 = 0
+                    B4 = String.Empty
                 End If
                 tempdoct = CStr(Dt0.Rows(rowcount).Item("type"))
             End If
             d1 = d1 + 1
             dpartyloop = CStr(Dt0.Rows(rowcount).Item("pname"))
-            ' B4 starts empty, so the first row always opens a doctor heading. Names are compared
-            ' after trimming.
+            ' B4 starts empty and is emptied at each type heading, so the first row of each type
+            ' opens a doctor heading. Names are compared after trimming.
             If dpartyloop.Trim <> B4.Trim Then
                 If d3 > 1 Then
                     dRow = dtMain.NewRow

@@ -652,6 +652,7 @@ Partial Public Class ReportEssNet
                 dt_Main.Rows(colmn).Item("BATCHNAME") = prodopng
                 vto += 1
                 vcnt4 += 1
+                vcnt1 = vcnt4
             End If
             prodchkop = dt_Main.Rows(vcnt4).Item("Product")
             pr = dt_Main.Rows(vcnt4).Item("Product")

@@ -146,6 +146,13 @@ Public Class RegularCustomerReportTests
             "O1|10/06/20|P2|Sita|Ram|25Y|Female|Goa|Y St|50|1|50.00||Check|OK|None||",
             "|||G Total : 4||||||||500.00||||||", blank},
             Run(Function(w) w.PrescriptionRegisterToolStripMenuItem1, June().Selection(Sub(f) DialogAnswers.TickRows(f.DataGridView1, "NEW", "OLD"))))
+        Assert.Equal(New String() {
+            "|||New||||||||||||||", blank, "|||Dr Rao||||||||||||||",
+            "N1|03/06/20|P1|Ravi|Mohan|30Y|Male|Pune|X St|70|7|100.00|10/06/20|Fever|Flu|Rest|77|03/06/20",
+            "|||Old||||||||||||||", blank, "|||Dr Rao||||||||||||||",
+            "O1|10/06/20|P2|Sita|Ram|25Y|Female|Goa|Y St|50|1|50.00||Check|OK|None||",
+            "|||G Total : 2||||||||150.00||||||", blank},
+            Run(Function(w) w.PrescriptionRegisterToolStripMenuItem1, New DialogAnswers().Dates("01/06/2020", "14/06/2020").Selection(Sub(f) DialogAnswers.TickRows(f.DataGridView1, "NEW", "OLD"))))
     End Sub
 
     <Fact>

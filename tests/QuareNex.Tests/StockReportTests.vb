@@ -155,6 +155,11 @@ Public Class StockReportTests
         Assert.Equal(0, answers.Pending)
         Assert.Equal({"01/12/2019|PUR-1/INV9|Medico|C1|20", "01/12/2019|PUR-1/INV9|Medico|Z2|10"}, {2, 4}.Select(Function(r) Row(w.dg, r).Substring(0, 34)).ToArray())
         Assert.Equal("||GTotal:||30|0|0|30|0|0|0|0|||||||", Row(w.dg, 6))
+
+        answers = New DialogAnswers().Dates("01/02/2020", "29/02/2020").Selection(Sub(f) DialogAnswers.TickRows(f.DataGridView1, "Zincovit"))
+        w.StockLedgerProductToolStripMenuItem.PerformClick()
+        Assert.Equal(0, answers.Pending)
+        Assert.Equal("05/02/2020|PUR-3/INV13|Medico|Z3|7|0|0|7|0|0|0|0|40.00|41.0|280.00||||", Row(w.dg, 2))
     End Sub
 
     <Fact>
