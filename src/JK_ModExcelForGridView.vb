@@ -971,9 +971,8 @@ BackXRpt:
 
             Dim kl As Integer
             ' The search for a saved key runs over all columns, and a match is moved to display
-            ' position kl by DisplayIndex only. The Columns index stays unchanged. Mono's grid can
-            ' leave the match one place right of kl, behind the column that held kl; moving that
-            ' column two places on puts the match at kl.
+            ' position kl by DisplayIndex only (mended where Mono's grid leaves it elsewhere). The
+            ' Columns index stays unchanged.
             For kl = LBound(chk_col) To UBound(chk_col)
                 p_col = chk_col(kl)
                 For p = 0 To P_Tgt.ColumnCount - 1
@@ -982,7 +981,7 @@ BackXRpt:
 
                         If P_Tgt.Columns(p).DisplayIndex <> kl Then
                             P_Tgt.Columns(p).DisplayIndex = kl
-                            If P_Tgt.Columns(p).DisplayIndex <> kl Then P_Tgt.Columns.Cast(Of DataGridViewColumn).OrderBy(Function(c) c.DisplayIndex).ElementAt(kl).DisplayIndex = kl + 2
+                            JK_MendDisplayIndexInDataGrid(P_Tgt, P_Tgt.Columns(p), kl)
                         End If
                         Exit For
                     End If

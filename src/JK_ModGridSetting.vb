@@ -38,6 +38,15 @@ Module JK_ModGridSetting
     End Sub
 
     ''' <summary>
+    ''' Run after a column's DisplayIndex is set to k. Mono's grid can leave the column one place
+    ''' right of k, behind the column that held k; moving that column two places on puts the column
+    ''' at k. On .NET the column is already at k and nothing changes.
+    ''' </summary>
+    Public Sub JK_MendDisplayIndexInDataGrid(ByVal grid As DataGridView, ByVal column As DataGridViewColumn, ByVal k As Integer)
+        If column.DisplayIndex <> k Then grid.Columns.Cast(Of DataGridViewColumn).OrderBy(Function(c) c.DisplayIndex).ElementAt(k).DisplayIndex = k + 2
+    End Sub
+
+    ''' <summary>
     ''' Values are DataGridViewContentAlignment numbers: 1 TopLeft, 16 MiddleLeft, 32 MiddleCenter, 64 MiddleRight.
     ''' </summary>
     Public Sub JK_SetAlignmentInDataGrid(ByVal grid As DataGridView, ByVal alignments As String)
