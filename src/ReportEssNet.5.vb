@@ -226,10 +226,10 @@ Partial Public Class ReportEssNet
         If mytemp200.Rows.Count > 0 Then
             myoprsd200 = mytemp200.Copy
         End If
-        If mytemp200.Rows.Count > 0 Then
-            sqlstring = "delete * from temp1"
-            sunitname = New OleDb.OleDbCommand(sqlstring, Cn)
-            sunitname.ExecuteNonQuery()
+        sqlstring = "delete * from temp1"
+        sunitname = New OleDb.OleDbCommand(sqlstring, Cn)
+        sunitname.ExecuteNonQuery()
+        If mytemp200.Rows.Count > 0 Or mytemp2000.Rows.Count > 0 Then
             sqlstring = "Select * from temp1"
             ds = New DataSet
             da = New OleDb.OleDbDataAdapter
@@ -265,6 +265,14 @@ Partial Public Class ReportEssNet
                 newrow("dlong") = mytemp200.Rows(i)("pno1")
                 newrow("dlong1") = tempcheck
 
+            Next i
+            For i = 0 To mytemp2000.Rows.Count - 1
+                If mytemp200.Select("pno1=" & mytemp2000.Rows(i)("pno1")).Length = 0 Then
+                    newrow = ds.Tables(0).NewRow
+                    ds.Tables(0).Rows.Add(newrow)
+                    newrow("dlong") = mytemp2000.Rows(i)("pno1")
+                    newrow("dlong1") = mytemp2000.Rows(i)("temp2")
+                End If
             Next i
             If cb.QuotePrefix.Length = 0 Then
                 cb.QuotePrefix = "["

@@ -155,6 +155,7 @@ Public Class StockReportTests
         Assert.Equal(0, answers.Pending)
         Assert.Equal({"01/12/2019|PUR-1/INV9|Medico|C1|20", "01/12/2019|PUR-1/INV9|Medico|Z2|10"}, {2, 4}.Select(Function(r) Row(w.dg, r).Substring(0, 34)).ToArray())
         Assert.Equal("||GTotal:||30|0|0|30|0|0|0|0|||||||", Row(w.dg, 6))
+        Assert.Equal({"20.0", "20.0"}, {2, 4}.Select(Function(r) Row(w.dg, r).Split("|"c)(13)).ToArray())
 
         answers = New DialogAnswers().Dates("01/02/2020", "29/02/2020").Selection(Sub(f) DialogAnswers.TickRows(f.DataGridView1, "Zincovit"))
         w.StockLedgerProductToolStripMenuItem.PerformClick()
