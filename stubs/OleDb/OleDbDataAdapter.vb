@@ -44,6 +44,8 @@ Namespace Global.System.Data.OleDb
                     ElseIf found.Count > 0 Then
                         Dim types = found.Select(Function(v) v.GetType()).Distinct().ToList()
                         type = If(types.Count = 1, types(0), If(types.All(Function(x) x Is GetType(Long) OrElse x Is GetType(Double)), GetType(Double), GetType(String)))
+                    ElseIf rows.Count > 0 Then
+                        type = GetType(String)
                     End If
                     If type IsNot Nothing Then dataTable.Columns(names(i)).DataType = type
                 Next

@@ -126,7 +126,8 @@ Public Class StockReportTests
 
     <Fact>
     Public Sub StockLedgerRunsTheBalanceThroughEachMovementFiltersByPartyAndRunsWithOneParty()
-        TestSupport.NewDatabase(LedgerRows)
+        TestSupport.NewDatabase(LedgerRows.Concat({"INSERT INTO sale (invno,invdate,type,pcode) VALUES ('S4','2020-02-10 00:00:00','CA',20)",
+                                                   "INSERT INTO saledetail (invno,pno1,batchno,quantity,freequantity,repqty) VALUES ('S4',101,'Z3',1,0,0)"}).ToArray())
         Dim w = TestSupport.OpenReportWindow()
         Dim answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection(Sub(f) DialogAnswers.TickRows(f.DataGridView1, "Zincovit"))
         w.StockLedgerProductToolStripMenuItem.PerformClick()
@@ -161,6 +162,7 @@ Public Class StockReportTests
         w.StockLedgerProductToolStripMenuItem.PerformClick()
         Assert.Equal(0, answers.Pending)
         Assert.Equal("05/02/2020|PUR-3/INV13|Medico|Z3|7|0|0|7|0|0|0|0|40.00|41.0|280.00||||", Row(w.dg, 2))
+        Assert.Equal("SALE-S4|40.0", String.Join("|", {1, 13}.Select(Function(c) Row(w.dg, 3).Split("|"c)(c))))
     End Sub
 
     <Fact>
