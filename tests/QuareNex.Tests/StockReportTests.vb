@@ -1,7 +1,7 @@
 <Collection("Windows")>
 Public Class StockReportTests
     Private Shared Function Row(ByVal grid As DataGridView, ByVal r As Integer) As String
-        Return String.Join("|", grid.Rows(r).Cells.Cast(Of DataGridViewCell)().Select(Function(c) Trim(CStr(If(IsDBNull(c.Value), "", If(c.Value, ""))))))
+        Return String.Join("|", Cells(grid, r))
     End Function
 
     Private Shared ReadOnly StockRows As String() = {
@@ -156,13 +156,13 @@ Public Class StockReportTests
         Assert.Equal(0, answers.Pending)
         Assert.Equal({"01/12/2019|PUR-1/INV9|Medico|C1|20", "01/12/2019|PUR-1/INV9|Medico|Z2|10"}, {2, 4}.Select(Function(r) Row(w.dg, r).Substring(0, 34)).ToArray())
         Assert.Equal("||GTotal:||30|0|0|30|0|0|0|0|||||||", Row(w.dg, 6))
-        Assert.Equal({"20.0", "20.0"}, {2, 4}.Select(Function(r) Row(w.dg, r).Split("|"c)(13)).ToArray())
+        Assert.Equal({"20.0", "20.0"}, {2, 4}.Select(Function(r) Cells(w.dg, r)(13)).ToArray())
 
         answers = New DialogAnswers().Dates("01/02/2020", "29/02/2020").Selection(Sub(f) DialogAnswers.TickRows(f.DataGridView1, "Zincovit"))
         w.StockLedgerProductToolStripMenuItem.PerformClick()
         Assert.Equal(0, answers.Pending)
         Assert.Equal("05/02/2020|PUR-3/INV13|Medico|Z3|7|0|0|7|0|0|0|0|40.00|41.0|280.00||||", Row(w.dg, 2))
-        Assert.Equal("SALE-S4|40.0", String.Join("|", {1, 13}.Select(Function(c) Row(w.dg, 3).Split("|"c)(c))))
+        Assert.Equal({"SALE-S4", "40.0"}, {1, 13}.Select(Function(c) Cells(w.dg, 3)(c)).ToArray())
     End Sub
 
     <Fact>
