@@ -148,10 +148,11 @@ Module JK_ModCusparty
                     .DataGridView4.Location = New System.Drawing.Point(5, 26)
                 End If
             Else
-                ' For two or three grids, grids 1 and 2 become two full-height columns, and grids
-                ' 1 and 3 become two full-width rows.
+                ' For two or three grids, grids 1 and 2 become two full-height columns when grid 3
+                ' is not shown, and grids 1 and 3 become two full-width rows when grid 2 is not
+                ' shown.
                 If Val(gridsel) <= 3 And P_AutoResize > 0 Then
-                    If Val(P_SelType1) > 0 And Val(P_SelType2) > 0 Then
+                    If Val(P_SelType1) > 0 And Val(P_SelType2) > 0 And Val(P_SelType3) = 0 Then
                         .DataGridView1.Size = New System.Drawing.Size(265, 313)
                         .DataGridView1.Location = New System.Drawing.Point(5, 26)
 
@@ -159,7 +160,7 @@ Module JK_ModCusparty
                         .DataGridView2.Location = New System.Drawing.Point(273, 26)
                     End If
 
-                    If Val(P_SelType1) > 0 And Val(P_SelType3) > 0 Then
+                    If Val(P_SelType1) > 0 And Val(P_SelType3) > 0 And Val(P_SelType2) = 0 Then
                         .DataGridView1.Size = New System.Drawing.Size(533, 193)
                         .DataGridView1.Location = New System.Drawing.Point(5, 26)
 
@@ -348,7 +349,7 @@ Module JK_ModCusparty
     End Function
 
     ''' <summary>
-    ''' Joins Val of column 1 from row 1 to the last row with commas, so values 3 and 7 give "3,7".
+    ''' Joins Val of column 1 from the first row to the last row with commas, so values 3 and 7 give "3,7".
     ''' Text that does not start with a number gives 0.
     ''' </summary>
     Public Function JK_GetCuspartyGridStatus(ByVal P_Tgt As DataGridView) As String
@@ -358,7 +359,7 @@ Module JK_ModCusparty
         Jkk12 = ""
         Dim Jkk11 As Integer
         Jkk11 = P_Tgt.Rows.Count - 1
-        For i As Integer = 1 To Jkk11
+        For i As Integer = 0 To Jkk11
             Jkk12 = Val(P_Tgt.Rows(i).Cells(1).Value)
             If JK_GetCuspartyGridStatus = "" Then
                 JK_GetCuspartyGridStatus = Jkk12
@@ -415,7 +416,11 @@ Module JK_ModCusparty
             ' AccessibleDescription 1 marks multi-selection (P_SelType 2) and 0 marks anything
             ' else. Tag gets P_SelType itself further down.
             If P_SqlType = 0 Then
-                P_Dt1 = KE_as_TableDataListInDataTable(P_Sql, P_Cnn1)
+                If P_Cnn IsNot Nothing Then
+                    P_Dt1 = KE_as_TableDataListInDataTable(P_Sql, P_Cnn)
+                Else
+                    P_Dt1 = KE_as_TableDataListInDataTable(P_Sql, P_Cnn1)
+                End If
                 ' When the query returns no rows, the grid is left unbound and holds only the
                 ' check column. Setting the current cell to (1, 0) then raises an error that On
                 ' Error Resume Next ignores.
@@ -601,7 +606,7 @@ Module JK_ModCusparty
             For Ki1 = 0 To totrec - 1
                 Ki3 = Len(Trim(P_Tx))
                 Ki5 = P_Tgt.Rows(Ki1).Cells.Item(ColCtrl).Value
-                If UCase(Left(Ki5, Ki3)) = UCase(P_Tx) Then
+                If UCase(Left(Ki5, Ki3)) = UCase(Trim(P_Tx)) Then
                     P_Tgt.Rows(Ki1).Cells.Item(ColCtrl).Selected = True
                     Exit For
                 End If
@@ -679,7 +684,7 @@ Module JK_ModCusparty
                 ' Column names, widths and alignments are captured before the grid is rebound,
                 ' because rebinding generates the columns again. The names are then reused as
                 ' headers.
-                For i As Integer = 0 To P_TTgt.Columns.Count - 1
+                For i As Integer = 1 To P_TTgt.Columns.Count - 1
                     ColHeaders(i) = P_TTgt.Columns(i).Name()
                     ColWidth(i) = P_TTgt.Columns(i).Width
                     ColAlign(i) = P_TTgt.Columns(i).DefaultCellStyle.Alignment
@@ -688,8 +693,8 @@ Module JK_ModCusparty
                 With cbColumn
                     .HeaderText = " "
                     .Name = "Column1"
-                    .FalseValue = 0
-                    .TrueValue = 1
+                    .FalseValue = False
+                    .TrueValue = True
                     .Frozen = True
                     .ReadOnly = False
                     .DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
@@ -701,8 +706,10 @@ Module JK_ModCusparty
                 End With
 
                 P_Dt1 = KE_as_TableDataListInDataTable(T5, P_Cnn1)
-                P_Dt1.Compute("", wherecondChecked)
+                P_Dt1.DefaultView.RowFilter = wherecondChecked
+                P_Dt1 = P_Dt1.DefaultView.ToTable()
                 If P_Dt1.Rows.Count > 0 Then
+                    P_TTgt.Columns.RemoveAt(0)
                     P_TTgt.DataSource = P_Dt1
                     P_TTgt.ColumnHeadersHeight = 22
                     For i As Integer = 0 To P_TTgt.Columns.Count - 1
