@@ -34,7 +34,11 @@ Partial Public Class ReportEssNet
         myform.Show()
 
         JK_ShowProgressbar("List Of The Area", "Preparing...", myform, 0, 0, "")
-        If JK_ReSetProgressbar("List Of The Area", "Preparing...", 0, 0, "", -1) Then Exit Sub
+        If JK_ReSetProgressbar("List Of The Area", "Preparing...", 0, 0, "", -1) Then
+            ad.Dispose()
+            ocn1.Close()
+            Exit Sub
+        End If
         dtMain = Nothing
         dtMain = New DataTable
 
@@ -56,7 +60,11 @@ Partial Public Class ReportEssNet
         gtotal = 0
         For i = 0 To ds.Rows.Count - 1
             ' Checked on every row, so a cancel stops the report before binding.
-            If JK_ReSetProgressbar("List Of The Area", "Preparing...", 0, 0, "", -1) Then Exit Sub
+            If JK_ReSetProgressbar("List Of The Area", "Preparing...", 0, 0, "", -1) Then
+                ad.Dispose()
+                ocn1.Close()
+                Exit Sub
+            End If
 
             nr = dtMain.NewRow
             dtMain.Rows.Add(nr)
