@@ -37,6 +37,8 @@ Partial Public Class ReportEssNet
 
         ' A True result ends the report before the query runs.
         If JK_Modprogress.JK_ReSetProgressbar("List Of The Area", "Preparing...", 0, 0, "", -1L) = True Then
+            da.Dispose()
+            cn.Close()
             Exit Sub
         End If
 
@@ -63,7 +65,7 @@ Partial Public Class ReportEssNet
 
         crow = dtMain.NewRow
         dtMain.Rows.Add(crow)
-        crow(1) = "Total : " & Val(csrno)
+        crow(1) = "Total : " & Val(cnt)
 
         ' Style entries read "row:column:style". With 10 data rows the blank row is index 10 and
         ' the total row is 11, giving "11:1:Y".
