@@ -48,7 +48,7 @@ Partial Public Class ReportEssNet
 
         For i = 0 To dtTemp.Rows.Count - 1
             ' A True result ends the report before any grid binding.
-            If JK_ReSetProgressbar("List Of HQtr", "Preparing...", 0, 0, "", -1) Then Return
+            If JK_ReSetProgressbar("List Of HQtr", "Preparing...", 0, 0, "", -1) Then mytemp.Dispose() : mycon.Close() : Return
             HQtr_NAME = dtMain.NewRow
             dtMain.Rows.Add(HQtr_NAME)
 
