@@ -52,6 +52,7 @@ Partial Public Class ReportEssNet
 
             da.SelectCommand = New OleDbCommand(sql2, myconn)
             da.Fill(dt_Main)
+            myconn.Close()
 
             'inserting columns to the datatable
             dtMain = Nothing
