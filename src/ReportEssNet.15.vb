@@ -35,7 +35,7 @@ Partial Public Class ReportEssNet
         ' When UseReportDate2 is True after the dialog, nothing is stored or built and the
         ' function returns Nothing.
         JK_ModCommonForAll.Sk_CallDateDialog(UseReportDate2)
-        If UseReportDate2 Then Exit Function
+        If UseReportDate2 Then ConTmp.Close() : Exit Function
 
 
         ' The query wraps these in # date delimiters, so they take the form yyyy/MM/dd, e.g. 5
@@ -53,8 +53,8 @@ Partial Public Class ReportEssNet
         JK_LoadCusparty(strqrytmp, 0, strheadingtmp, strfldstmp, strfldstyletmp, 1, ConTmp, 1, "", "", "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", strMemo)
         ' If the picker is closed or has no rows, the function returns without pushing a
         ' navigation entry.
-        If SK_FrmCusparty.JK_Close = True Then Exit Function
-        If SK_FrmCusparty.DataGridView1.Rows.Count = 0 Then Exit Function
+        If SK_FrmCusparty.JK_Close = True Then ConTmp.Close() : Exit Function
+        If SK_FrmCusparty.DataGridView1.Rows.Count = 0 Then ConTmp.Close() : Exit Function
         Dim PartyName As String = ""
         PartyName = ""
 
@@ -65,9 +65,9 @@ Partial Public Class ReportEssNet
         For I = 0 To SK_FrmCusparty.DataGridView1.Rows.Count - 1
             If SK_FrmCusparty.DataGridView1.Rows(I).Cells(0).Value = True Then
                 If PartyName = "" Then
-                    PartyName = "'" & SK_FrmCusparty.DataGridView1.Rows(I).Cells(1).Value & "'"
+                    PartyName = "'" & Replace(SK_FrmCusparty.DataGridView1.Rows(I).Cells(1).Value & "", "'", "''") & "'"
                 Else
-                    PartyName = PartyName & ",'" & SK_FrmCusparty.DataGridView1.Rows(I).Cells(1).Value & "'"
+                    PartyName = PartyName & ",'" & Replace(SK_FrmCusparty.DataGridView1.Rows(I).Cells(1).Value & "", "'", "''") & "'"
                 End If
             End If
         Next
