@@ -74,7 +74,7 @@ Partial Public Class ReportEssNet
         Sk_CallDateDialog(btnclick)
         ' btnclick set to True means the date dialog was cancelled; the function then returns
         ' Nothing instead of a dictionary.
-        If btnclick = True Then Exit Function
+        If btnclick = True Then conn.Close() : Exit Function
 
         ' Year/month/day order inside the # delimiters gives an Access date literal that does not
         ' depend on regional date settings.
@@ -119,8 +119,8 @@ Partial Public Class ReportEssNet
         ' The dialog shows four grids: doctors, companies, groups, and the company-wise/group-wise
         ' choice. Check1 carries the doctor-grouping option.
         JK_LoadCusparty(tmpSelStr, 0, tmpSelFld, tmpSelWid, tmpSelFldSize, 1, conn, 0, "", "WITH DR GROUPING", tmpSelStr1, 0, tmpSelFld2, tmpSelWid1, tmpSelFldSize2, 1, conn, tmpSelStr3, 0, tmpSelFld3, tmpSelWid3, tmpSelFldSize3, 1, conn, tmpSelWidP1, 1, tmpSelFldP, tmpSelWidP, tmpSelFldSizeP, 2, conn, "", 0, 0, 0, 0, 0, 0, 0, "", tmpSelTitle)
-        If SK_FrmCusparty.JK_Close Then Exit Function
-        If SK_FrmCusparty.DataGridView1.RowCount = 0 Then Exit Function
+        If SK_FrmCusparty.JK_Close Then conn.Close() : Exit Function
+        If SK_FrmCusparty.DataGridView1.RowCount = 0 Then conn.Close() : Exit Function
 
         tmpRange = ""
 
