@@ -32,7 +32,7 @@ Partial Public Class ReportEssNet
         Dim c_yrto As String = Format(dacomp.Rows(0)!YearTo, "MM/dd/yy")
 
         Call JK_ShowProgressbar("Regular Customer Company Group Wise", "Preparing...", myform, 0, 0, "")
-        If JK_ReSetProgressbar("Regular Customer Company Group Wise", "Preparing...", 0, 0, "", -1) = True Then Exit Sub
+        If JK_ReSetProgressbar("Regular Customer Company Group Wise", "Preparing...", 0, 0, "", -1) = True Then Call JK_CloseProgressbar() : cn.Close() : Exit Sub
 
         Dim firstctrl As String
         Dim lastctrl As String
@@ -42,8 +42,7 @@ Partial Public Class ReportEssNet
             If R_GROUP = 1 Then
                 strprod = "REF BY/COMPANY/PERIOD"
                 bfstring = "Order By Doctor.Pname,Party_1.Pname,Fromdate,Product.Pname"
-            End If
-            If R_GROUP = 2 Then
+            Else
                 strprod = "REF BY/GROUP/PERIOD"
                 bfstring = "Order By Doctor.Pname,PRODUCT.GROUPNAME,Fromdate,Product.Pname"
             End If
@@ -53,8 +52,7 @@ Partial Public Class ReportEssNet
             If R_GROUP = 1 Then
                 strprod = "COMPANY/PERIOD"
                 bfstring = "Order By Party_1.Pname,Fromdate,Product.Pname"
-            End If
-            If R_GROUP = 2 Then
+            Else
                 strprod = "GROUP/PERIOD"
                 bfstring = "Order By PRODUCT.GROUPNAME,Fromdate,Product.Pname"
             End If
@@ -112,7 +110,7 @@ Partial Public Class ReportEssNet
             Dim catrowindex As Integer
             Dim catcolindex As Integer
             For i = 0 To ds.Rows.Count - 1
-                If JK_ReSetProgressbar("Regular Customer Company Group Wise", "Preparing...", 0, 0, "", -1) = True Then Exit Sub
+                If JK_ReSetProgressbar("Regular Customer Company Group Wise", "Preparing...", 0, 0, "", -1) = True Then Call JK_CloseProgressbar() : cn.Close() : Exit Sub
                 If dg = True Then
                     If ds.Rows(i)("Doctor") <> "" Then
                         tempcust = ds.Rows(i)("Doctor")
