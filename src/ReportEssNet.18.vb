@@ -84,7 +84,7 @@ Partial Public Class ReportEssNet
 
         Call JK_Modprogress.JK_ShowProgressbar("Regular Customer Report (Party Wise)", "Preparing...", myform, 0, 0, "")
         ' A True return abandons the report before the grid is rebound.
-        If JK_Modprogress.JK_ReSetProgressbar("Regular Customer Report (Party Wise)", "Preparing...", 0, 0, "") Then Exit Sub
+        If JK_Modprogress.JK_ReSetProgressbar("Regular Customer Report (Party Wise)", "Preparing...", 0, 0, "") Then cns.Close() : Exit Sub
 
         ' One row per product per prescription. Quantity and ForDays are summed over detail lines
         ' of the same product. Ordering by party name keeps each party's rows together, which the
@@ -94,7 +94,7 @@ Partial Public Class ReportEssNet
         & " RegularCust.Fromdate, RegularCust.Todate, party.pname AS PartyName, " _
         & " sum(RegularCustdetail.Quantity) as quantity, sum(RegularCustdetail.ForDays) as fordays, product.pname AS ProductName " _
      & "FROM  ((party RIGHT OUTER JOIN" _
-       & " (RegularCust INNER JOIN Doctor ON RegularCust.Sno = Doctor.sno) ON party.pcode = RegularCust.Pcode)" _
+       & " (RegularCust INNER JOIN Doctor ON RegularCust.doctorno = Doctor.sno) ON party.pcode = RegularCust.Pcode)" _
        & " LEFT OUTER JOIN (product RIGHT OUTER JOIN RegularCustdetail ON product.pno1 = RegularCustdetail.Pno1)" _
      & " ON RegularCust.Sno = RegularCustdetail.Sno) where regularcust.doctorno in(" & doctorcode & ") and" _
        & " regularcust.pcode in (" & partyCode & ") and " _
@@ -103,6 +103,7 @@ Partial Public Class ReportEssNet
 
         Da.SelectCommand = New OleDbCommand(querystring, cns)
         Da.Fill(Dt)
+        cns.Close()
         Dim row0 As Integer = Dt.Rows.Count
         Dim ccrow As Integer = 0
         ' The grand total label counts product rows, not prescriptions.
