@@ -33,7 +33,7 @@ Partial Public Class ReportEssNet
             dtMain.Columns.Add(New DataColumn("DOSE", GetType(System.String)))
             dtMain.Columns.Add(New DataColumn("FOR DAYS", GetType(System.String)))
             JK_ShowProgressbar("Regular Customer Report (Product Wise)", "Preparing...", myform, 0, 0, "")
-            If JK_ReSetProgressbar("Regular Customer Report (Product Wise)", "Preparing...", 0, 0, "", -1) = True Then Exit Sub
+            If JK_ReSetProgressbar("Regular Customer Report (Product Wise)", "Preparing...", 0, 0, "", -1) = True Then cn.Close() : Exit Sub
 
             sql = "SELECT product.pname AS ProductName, party.pname AS PartyName, Doctor.Pname AS RefBy, " & _
                   " RegularCust.Fromdate, RegularCust.Todate, SUM(RegularCustdetail.Quantity) AS Dose, " & _
@@ -44,6 +44,7 @@ Partial Public Class ReportEssNet
                   "RegularCust.Fromdate, RegularCust.Todate, product.pname ORDER BY product.pname, party.pname"
             da.SelectCommand = New OleDbCommand(sql, cn)
             da.Fill(cdt)
+            cn.Close()
             cntCol = 0
             cntCol1 = cdt.Rows.Count
             rs = dtMain.NewRow()
