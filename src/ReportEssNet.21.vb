@@ -68,6 +68,7 @@ ValueReturn:
         ' On cancel the function returns Nothing and no entry is pushed on the stack.
         If Cancel = True Then
             Sk_PurOrderReport_130609 = Nothing
+            cn.Close()
             Exit Function
         End If
         P_Dt1 = Format(cdt1, "yyyy/MM/dd")
