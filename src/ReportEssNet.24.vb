@@ -35,6 +35,7 @@ Partial Public Class ReportEssNet
         Dim CancelF As Boolean = False
         Call Sk_CallDateDialog(CancelF)
         If CancelF = True Then
+            cnpms.Close()
             Exit Function
         End If
         stDate = Format(cdt1, "yyyy/MM/dd")
@@ -45,9 +46,11 @@ Partial Public Class ReportEssNet
         RptAlign = "1,1" : rptTitle = "Company Wise Selection"
         Call JK_LoadCusparty(rptname, 0, RptWid, rptHead, RptAlign, 1, cnpms, 0, "", "With Batch", "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", rptTitle)
         If SK_FrmCusparty.JK_Close = True Then
+            cnpms.Close()
             Exit Function
         End If
         If SK_FrmCusparty.DataGridView1.RowCount = 0 Then
+            cnpms.Close()
             Exit Function
         End If
         Dim totYes As Integer, selDetectYes As Integer
