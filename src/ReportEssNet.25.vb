@@ -71,11 +71,15 @@ Partial Public Class ReportEssNet
         JK_LoadCusparty(MySqlStr, 0, varwidth, varHead, varaddstring, 1, pmsConn, 0, "", "With Batch", "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", "Select The Range")
 
         If SK_FrmCusparty.JK_Close = True Then
+            SK_FrmCusparty.Close()
+            pmsConn.Close()
             Exit Sub
 
         End If
 
         If SK_FrmCusparty.DataGridView1.RowCount = 0 Then
+            SK_FrmCusparty.Close()
+            pmsConn.Close()
             Exit Sub
         End If
         ' chk decides whether a batch number is looked up per product.
@@ -162,7 +166,7 @@ Partial Public Class ReportEssNet
         JK_ShowProgressbar("Short List-Company Wise", "Preparing...", myform, 0, 0, "")
         ' A True return ends the report here, before any rows are bound to the grid.
         If JK_ReSetProgressbar("Short List-Company Wise", "Preparing...", 0, 0, "", -1) = True Then
-            Exit Sub
+            GoTo ShortListCleanup
         End If
 
         ' UNION removes duplicates, so each product that went out by sale, transfer out,
@@ -234,7 +238,7 @@ Partial Public Class ReportEssNet
             ' The same check runs on every product, so the report can stop partway, leaving
             ' the grid unbound.
             If JK_ReSetProgressbar("Short List-Company Wise", "Preparing...", 0, 0, "", -1) = True Then
-                Exit Sub
+                GoTo ShortListCleanup
             End If
 
             CNTR = 0
@@ -248,7 +252,7 @@ Partial Public Class ReportEssNet
             If Not (opnstock > 0) Then
 
                 If JK_ReSetProgressbar("Short List-Company Wise", "Preparing...", 0, 0, "", -1) = True Then
-                    Exit Sub
+                    GoTo ShortListCleanup
                 End If
 
                 PNAME2 = rsshort2.Rows(CTR).Item("pnme").ToString()
@@ -312,6 +316,8 @@ Partial Public Class ReportEssNet
                     Else
                         aftername = ""
                     End If
+                Else
+                    aftername = ""
                 End If
 
                 vartmpstring = LTrim(Str(rsshort2.Rows(I).Item("Pack1")))
@@ -400,11 +406,11 @@ Partial Public Class ReportEssNet
         GTOT = GTOT + ATOT
         dtMain.Rows.Add()
 
-        ' If the last group had more than one product, its subtotal row is labelled "G Total"
-        ' with a yellow highlight. The grand-total row is then written below it.
+        ' If the last group had more than one product, its subtotal row is labelled "Total"
+        ' in bold like the other groups. The grand-total row is then written below it.
         If ATOT > 1 Then
-            dtMain.Rows(dtMain.Rows.Count - 1).Item(1) = "G Total : " & LTrim(Str(ATOT))
-            ARMERGE.Add(dtMain.Rows.Count - 1 & ":" & "1" & ":Y")
+            dtMain.Rows(dtMain.Rows.Count - 1).Item(1) = "Total : " & LTrim(Str(ATOT))
+            ARMERGE.Add(dtMain.Rows.Count - 1 & ":" & "1" & ":B")
             dtMain.Rows.Add()
         End If
         ' GTOT covers every listed product, including those in single-product groups.
@@ -417,6 +423,7 @@ Partial Public Class ReportEssNet
         myform.dg.Columns(0).Width = 60
         myform.dg.Columns(1).Width = 200
         myform.dg.Columns(2).Width = 80
+        myform.dg.Columns(2).Visible = (chk = 1)
         myform.dg.Columns(3).Width = 80
         myform.dg.Columns(4).Width = 150
         myform.dg.Columns(5).Width = 100
@@ -486,6 +493,7 @@ Partial Public Class ReportEssNet
 
         Next
 
+ShortListCleanup:
         SK_FrmCusparty.Close()
         JK_CloseProgressbar()
         rsshort2.Dispose()
