@@ -27,6 +27,7 @@ Partial Public Class ReportEssNet
         Sk_CallDateDialog(DlgResult)
         ' When DlgResult comes back True, nothing is recorded and Nothing is returned.
         If DlgResult = True Then
+            OcnRep.Close()
             Exit Function
         End If
 
