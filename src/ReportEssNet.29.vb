@@ -25,7 +25,7 @@ Partial Public Class ReportEssNet
         Sk_CallDateDialog(Cancel)
         ' Cancelling exits before the history entry is added, so the stack is unchanged and
         ' Nothing is returned.
-        If Cancel = True Then Exit Function
+        If Cancel = True Then dcn.Close() : Exit Function
         P_Dt1 = Format(cdt1, "yyyy/MM/dd")
         P_Dt2 = Format(cdt2, "yyyy/MM/dd")
 
