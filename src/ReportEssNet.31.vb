@@ -46,6 +46,7 @@ Partial Public Class ReportEssNet
         ' handle Nothing.
         Sk_CallDateDialog(abx)
         If abx = True Then
+            pmsConnection.Close()
             Return Nothing
         End If
 
