@@ -54,12 +54,12 @@ Partial Public Class ReportEssNet
         ctitle = "Select Type"
         strStatus = "Select Group For Filter Report"
         Call JK_LoadCusparty(cqtype, 1, ctitle, cqwidth, cqheading, 2, oledbcon, 0, "", "", "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, oledbcon, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", strStatus)
-        If SK_FrmCusparty.JK_Close Then Exit Sub
+        If SK_FrmCusparty.JK_Close Then oledbcon.Close() : Exit Sub
         '================ One CheckBox Selection============
         If SK_FrmCusparty.DataGridView1.Rows(0).Cells(0).Value = True Then
             Get_Radio_val = 1
         Else
-            If SK_FrmCusparty.DataGridView1.Rows(2).Cells(0).Value = True Then
+            If SK_FrmCusparty.DataGridView1.Rows(1).Cells(0).Value = True Then
                 Get_Radio_val = 2
             Else
                 Get_Radio_val = 1
@@ -88,7 +88,7 @@ Partial Public Class ReportEssNet
         Else
             Call JK_LoadCusparty(cqtype, 1, ctitle, cqwidth, cqheading, 1, oledbcon, 0, "", "SHOW GROUP WISE", "", 0, "", "", "", 0, oledbcon, tbltext, 0, cqltitle, cqlwidth, cqvalue, 1, oledbcon, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", strStatus)
         End If
-        If SK_FrmCusparty.JK_Close Then Exit Sub
+        If SK_FrmCusparty.JK_Close Then oledbcon.Close() : Exit Sub
         ' ''=========== One Option Select End ==================================
         If SK_FrmCusparty.DataGridView1.Rows(0).Cells(0).Value = True Then
             If SK_FrmCusparty.DataGridView1.Rows(1).Cells(0).Value = True Then
@@ -253,7 +253,7 @@ Partial Public Class ReportEssNet
         Dim Gqtystrip As Object = 0
         For k = 0 To dttbl.Rows.Count - 1
             ' A true result ends the report here, before the grid is bound.
-            If JK_ReSetProgressbar("Product Wise Prescription Report", "Preparing...", 0, 0, "", -1) Then Exit Sub
+            If JK_ReSetProgressbar("Product Wise Prescription Report", "Preparing...", 0, 0, "", -1) Then JK_CloseProgressbar() : SK_FrmCusparty.Close() : oledbcon.Close() : Exit Sub
             '------------------------
             If opt3 = 1 Then
                 igroup = dttbl.Rows(k)("groupname")
@@ -274,7 +274,7 @@ Partial Public Class ReportEssNet
                     row(7) = dttbl.Rows(k)("groupname")
                     mylist.Add(dtMain.Rows.Count - 1 & ":6:Y")
                     row = dtMain.NewRow : dtMain.Rows.Add(row)
-                    lastxid = 0 : gtotal1 = 0
+                    lastxid = 0 : gtotal1 = 0 : Lqty = 0 : qtystrip = 0
                 End If
                 GDesc = dttbl.Rows(k)("groupname") 'Group Desc Assign
                 lastxid = lastxid + 1
