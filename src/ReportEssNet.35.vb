@@ -46,7 +46,10 @@ Partial Public Class ReportEssNet
         JK_LoadCusparty(strformat, 1, lbltext, strformatname, strformatwidth, 1, s_, 0, "", "SHOW GROUP WISE", cmd1, 0, txtlbl1, frmpos, frmwidth, 1, s_, cmd2, 0, txtlbl2, wfrmpos, wwidth, 1, s_, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", optname)
 
 
-        If SK_FrmCusparty.JK_Close Then Exit Sub
+        If SK_FrmCusparty.JK_Close Then
+            s_.Close()
+            Exit Sub
+        End If
         Dim billtype As Double
         Dim All As Double
 
@@ -228,7 +231,12 @@ Partial Public Class ReportEssNet
         Dim grpnm As String, oldgrpnm As String = "", oldgrpcnt As Integer, grpcnt, grptotqty As String
 
         For ro = 0 To cmh.Rows.Count - 1
-            If JK_ReSetProgressbar("Product Wise Prescription Report", "Preparing...", 0, 0, "", -1) Then Exit Sub
+            If JK_ReSetProgressbar("Product Wise Prescription Report", "Preparing...", 0, 0, "", -1) Then
+                SK_FrmCusparty.Close()
+                JK_CloseProgressbar()
+                s_.Close()
+                Exit Sub
+            End If
             If grpwise = 1 Then
                 grpnm = cmh.Rows(ro).Item("groupname")
                 If grpnm.Trim <> oldgrpnm.Trim Then
@@ -252,6 +260,8 @@ Partial Public Class ReportEssNet
                     dtMain.Rows.Add(datarow)
                     oldgrpcnt = 0
                     grptotqty = 0
+                    TotalQuantity = 0
+                    TotalFree = 0
                 End If
                 oldgrpnm = cmh.Rows(ro)("groupname")
                 oldgrpcnt = oldgrpcnt + 1
