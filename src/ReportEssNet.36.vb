@@ -27,7 +27,10 @@ Partial Public Class ReportEssNet
         ' the stack changes.
         Sk_CallDateDialog(OnlyStock)
         '-------------------------
-        If OnlyStock = True Then Return Nothing
+        If OnlyStock = True Then
+            cnn.Close()
+            Return Nothing
+        End If
         '-------------------------------------------------
         P_Dt1 = Format(cdt1, "yyyy/MM/dd")
         P_Dt2 = Format(cdt2, "yyyy/MM/dd")
