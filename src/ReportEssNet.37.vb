@@ -101,6 +101,7 @@ Partial Public Class ReportEssNet
         JK_LoadCusparty(Doctor, 0, DoctorItemno, Doctorfldsizes, Doctorfldalign, 1, lngslab1, 0, "", "", Party, 0, Partyitemno, Partyfldsizes, Partyfldalign, 1, lngslab1, CatFld, 1, CatHead, CatSizes, CatAlign, 1, lngslab1, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", Frm_Criteria)
 
         If SK_FrmCusparty.JK_Close = True Then
+            lngslab1.Close()
             Exit Sub
         End If
 
@@ -200,7 +201,7 @@ Partial Public Class ReportEssNet
 
         ' A True result ends the method at once. The grid is left unfilled and the selection
         ' form and progress bar stay open.
-        If JK_ReSetProgressbar("Reff By Report Bill Wise", "Preparing...", 0, 0, "", -1) = True Then Exit Sub
+        If JK_ReSetProgressbar("Reff By Report Bill Wise", "Preparing...", 0, 0, "", -1) = True Then lngslab1.Close() : Exit Sub
 
         Dim SqlQry1 As String
         Dim SqlQry2 As String
@@ -211,7 +212,8 @@ Partial Public Class ReportEssNet
         SqlQry3 = ""
         SqlFinalQry = ""
 
-        ' SqlQry1 is part of every UNION below. UNION drops identical rows across the parts.
+        ' SqlQry1 heads every UNION below, and in the transfer-only one "1 = 0" leaves it without
+        ' rows. UNION drops identical rows across the parts.
         ' Dates go between # marks, so P_Dt1 and P_Dt2 must already be in a date form the OLE
         ' DB provider accepts.
         SqlQry1 = "SELECT Doctor.pname As Doctor,Party.Pname As Party,Sale.Type + '-' + Sale.Invno As Invno,Len(Sale.Invno) As Linv,Sale.Invdate As Invdate,Sale.Address1 As Patient,Sale.Gross As Gross,Sale.Remarks As Remarks FROM (sale INNER JOIN Doctor ON sale.Doctorno = Doctor.Sno) INNER JOIN Party On Sale.Pcode = Party.Pcode Where Doctor.SNO In (" & strDoctorno & ") And Party.PCODE In (" & strPartyno & ") And Sale.Invdate Between #" & P_Dt1 & "# And #" & P_Dt2 & "# And Sale.Doctorno = 0"
@@ -224,7 +226,7 @@ Partial Public Class ReportEssNet
             ' "9".
             SqlFinalQry = SqlQry1 & " UNION " & SqlQry2 & " Order By Doctor,Party,Invdate,Linv,Invno"
         ElseIf Custom_type1 = 2 Then
-            SqlFinalQry = SqlQry1 & " UNION " & SqlQry3 & " Order By Doctor,Party,Invdate,Linv,Invno"
+            SqlFinalQry = SqlQry1 & " And 1 = 0 UNION " & SqlQry3 & " Order By Doctor,Party,Invdate,Linv,Invno"
         ElseIf Custom_type1 = 3 Then
             SqlFinalQry = SqlQry1 & " UNION " & SqlQry2 & " UNION " & SqlQry3 & " Order By Doctor,Party,Invdate,Linv,Invno"
         End If
@@ -244,7 +246,7 @@ Partial Public Class ReportEssNet
 
             For cnt = 0 To myTable.Rows.Count - 1
 
-                If JK_ReSetProgressbar("Reff By Report Bill Wise", "Preparing...", 0, 0, "", -1) = True Then Exit Sub
+                If JK_ReSetProgressbar("Reff By Report Bill Wise", "Preparing...", 0, 0, "", -1) = True Then lngslab1.Close() : Exit Sub
 
                 strCondition = myTable.Rows(cnt).Item("Doctor")
 
@@ -449,6 +451,7 @@ Partial Public Class ReportEssNet
         ' Reached only when the progress bar was not cancelled. The selection form and
         ' progress bar close after the grid is filled.
         myTable.Dispose()
+        lngslab1.Close()
         SK_FrmCusparty.Close()
         JK_CloseProgressbar()
 
