@@ -24,6 +24,7 @@ Partial Public Class ReportEssNet
         ' On cancel the function returns Nothing rather than a history list, and the grid stays
         ' cleared.
         If DateDialogCancelled Then
+            Cnmain.Close()
             Exit Function
         End If
         P_Dt1 = Format(cdt1, "yyyy/MM/dd")
