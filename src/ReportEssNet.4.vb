@@ -338,7 +338,7 @@ Partial Public Class ReportEssNet
             'pack return
             strPackReturn = "select  PACK.INVDATE as [DATEE],'PACK RT-' + STR(PACK.INVNO) as [NOY],party.pname as [PARTY NAME],PACKreturndetail.batchno as BATCHNAME,val(sum(PACKreturndetail.quantity)) as [IN QTY],val(sum(PACKreturndetail.quantityfree)) as [IN FREE],val(0) as  [IN RPL],val(sum(PACKreturndetail.quantity+PACKreturndetail.quantityfree)) AS [IN TOTAL],val(0) as  [OUT QTY],val(0) as  [OUT FREE],val(0) as  [OUT RPL],val(0) as  [OUT TOTAL], Format((PACKreturndETAIL.rate1),'########0.00') as [RATEE],'0.00' as  BALANCE, Format(sum(PACKreturndetail.amount),'########0.00') as AMT,iif(instr(remarks,chr(13))>0,'',remarks) as REMARKS2,PackReturnDetail.godownname AS GODOWN,'' as batchtoprint,'' AS PRODDETAIL,product.pname as product,iif(isnull(compp.pname),'Blank',compp.pname) as Company,product.pno1,iif(PACK.autoinc is null,0,PACK.autoinc) as csno,'1' as ttype" _
                 & " from  (( ((PACKreturndetail inner join PACK on PACKreturndetail.creditno = PACK.INVNO)left join party on party.pcode=PACK.pcode)left join product on product.pno1=PACKreturndetail.pno1)left join party as compp on product.company=compp.pcode)" _
-                & " where product.pno1 in (" & P_TPROD1 & ") " & batchstrfrmtprno & " and (creditno in (select PACK.invno from PACK where invdate  between #" & p_Dt1 & "# and #" & p_Dt2 & "#  ) and (PACKreturndetail.status='F' ))" & " AND PACK.PCODE IN (" & P_TPROD2 & ")" _
+                & " where product.pno1 in (" & P_TPROD1 & ") " & batchstrfrmtprno & " and (creditno in (select PACK.invno from PACK where invdate  between #" & p_Dt1 & "# and #" & p_Dt2 & "# AND convert=false ) and (PACKreturndetail.status='F' ))" & " AND PACK.PCODE IN (" & P_TPROD2 & ")" _
                 & "   group by PACK.INVDATE ,('PACK RT-' + STR(PACK.INVNO)) ,party.pname ,PACKreturndetail.batchno , PACKreturndETAIL.rate1 ,pack.remarks ,PackReturnDetail.godownname ,product.pname ,compp.pname ,Product.pno1,PACK.autoinc "
 
             'processing out
@@ -437,6 +437,8 @@ Partial Public Class ReportEssNet
         cmd_Main.SelectCommand = New OleDbCommand(strUnion2, n_cn)
         cmd_Main.Fill(dt_MainChk)
         If JK_ReSetProgressbar("Stock Ledger", "Preparing...", 0, 0, "", -1) = True Then
+            JK_CloseProgressbar()
+            n_cn.Close()
             Exit Sub
         End If
 
@@ -456,6 +458,8 @@ Partial Public Class ReportEssNet
         cmd_Main.SelectCommand = New OleDbCommand(strUnion4, n_cn)
         cmd_Main.Fill(Dt_Totstock1)
         If JK_ReSetProgressbar("Stock Ledger", "Preparing...", 0, 0, "", -1) = True Then
+            JK_CloseProgressbar()
+            n_cn.Close()
             Exit Sub
         End If
 
@@ -478,6 +482,8 @@ Partial Public Class ReportEssNet
             dt_Main = Dt_Totstock1.Copy()
         End If
         If JK_ReSetProgressbar("Stock Ledger", "Preparing...", 0, 0, "", -1) = True Then
+            JK_CloseProgressbar()
+            n_cn.Close()
             Exit Sub
         End If
         myform.dg.DataSource = Nothing
