@@ -27,6 +27,7 @@ Partial Public Class ReportEssNet
         Sk_CallDateDialog(cancel)
         ' Cancelling exits before DispStack is raised, so nothing is recorded for reopening.
         If cancel = True Then
+            pmsCon.Close()
             Exit Function
         End If
         P_Dt1 = Format(cdt1, "yyyy/MM/dd")
