@@ -54,7 +54,10 @@ Partial Public Class ReportEssNet
         "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", WinCaption)
 
         'For Sql Print Filter in 
-        If mdlCommon.SK_FrmCusparty.JK_Close = True Then Exit Sub
+        If mdlCommon.SK_FrmCusparty.JK_Close = True Then
+            conn.Close()
+            Exit Sub
+        End If
 
         Dim da As New Data.OleDb.OleDbDataAdapter
         Dim dt As New Data.DataTable
@@ -83,7 +86,10 @@ Partial Public Class ReportEssNet
 
 
         ' With no suppliers listed, the method ends before the form is shown.
-        If mdlCommon.SK_FrmCusparty.DataGridView2.RowCount = 0 Then Exit Sub
+        If mdlCommon.SK_FrmCusparty.DataGridView2.RowCount = 0 Then
+            conn.Close()
+            Exit Sub
+        End If
 
         Dim cnt1 As Integer
         If mdlCommon.SK_FrmCusparty.DataGridView1.Rows(0).Cells(0).Value = True Then
@@ -135,7 +141,12 @@ Partial Public Class ReportEssNet
 
         Call JK_Modprogress.JK_ShowProgressbar("Supplier Wise Product List", "Preparing...", myform)
 
-        If JK_Modprogress.JK_ReSetProgressbar("Supplier Wise Product List", "Preparing...") = True Then Exit Sub
+        If JK_Modprogress.JK_ReSetProgressbar("Supplier Wise Product List", "Preparing...") = True Then
+            conn.Close()
+            mdlCommon.SK_FrmCusparty.Close()
+            Call JK_Modprogress.JK_CloseProgressbar()
+            Exit Sub
+        End If
 
         Dim SqlQuery1 As String
         Dim SqlQuery2 As String
@@ -210,14 +221,19 @@ Partial Public Class ReportEssNet
         If dt.Rows.Count > 0 Then
 
             ' The layout is a supplier header row followed by one row per product for that
-            ' supplier. A fresh empty row is added after every source row.
+            ' supplier. A fresh empty row is added after every product row written.
             drow = dtMain.NewRow
             dtMain.Rows.Add(drow)
             cnt3 = cnt3 + 1
             For cnt2 = 0 To dt.Rows.Count - 1
 
                 ' A cancel at this point leaves the grid unbound.
-                If JK_Modprogress.JK_ReSetProgressbar("Supplier Wise Product List", "Preparing...") = True Then Exit Sub
+                If JK_Modprogress.JK_ReSetProgressbar("Supplier Wise Product List", "Preparing...") = True Then
+                    conn.Close()
+                    mdlCommon.SK_FrmCusparty.Close()
+                    Call JK_Modprogress.JK_CloseProgressbar()
+                    Exit Sub
+                End If
 
                 Supplier = dt.Rows(cnt2).Item("Supplier")
                 If Supplier <> Supplier1 Then
@@ -249,11 +265,11 @@ Partial Public Class ReportEssNet
                     If IsDBNull(dt.Rows(cnt2).Item("Discper")) = False Then dtMain.Rows(cnt3).Item(8) = Strings.Format(dt.Rows(cnt2).Item("Discper"), "########0.00")
                     If IsDBNull(dt.Rows(cnt2).Item("Scheme")) = False Then dtMain.Rows(cnt3).Item(9) = dt.Rows(cnt2).Item("Scheme")
                     If IsDBNull(dt.Rows(cnt2).Item("Tax")) = False Then dtMain.Rows(cnt3).Item(10) = dt.Rows(cnt2).Item("Tax")
+                    drow = dtMain.NewRow
+                    dtMain.Rows.Add(drow)
+                    cnt3 = cnt3 + 1
                 End If
                 PName1 = dt.Rows(cnt2).Item("Product")
-                drow = dtMain.NewRow
-                dtMain.Rows.Add(drow)
-                cnt3 = cnt3 + 1
             Next cnt2
         End If
 
