@@ -38,6 +38,7 @@ Partial Public Class ReportEssNet
         If cancelevent Then
             ' Cancelling returns Nothing instead of the dictionary, and the grid has already been
             ' emptied.
+            cnYTry.Close()
             Return ret
         End If
 
