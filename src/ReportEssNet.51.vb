@@ -56,7 +56,7 @@ Partial Public Class ReportEssNet
         Call Sk_CallDateDialog(tDateNonUniv)
         ' Leaving here, or at the two checks after the selection form, returns Nothing and adds no
         ' history entry.
-        If tDateNonUniv = True Then Exit Function
+        If tDateNonUniv = True Then dbconn.Close() : Exit Function
 
         P_Dt1 = Format(cdt1, "yyyy/MM/dd")
         P_Dt2 = Format(cdt2, "yyyy/MM/dd")
@@ -79,8 +79,8 @@ Partial Public Class ReportEssNet
                              "", "", 0, Nothing, "", 0, "", "",
                              "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", FrmTitle)
 
-        If SK_FrmCusparty.JK_Close = True Then Exit Function
-        If SK_FrmCusparty.DataGridView1.RowCount = 0 Then Exit Function
+        If SK_FrmCusparty.JK_Close = True Then dbconn.Close() : Exit Function
+        If SK_FrmCusparty.DataGridView1.RowCount = 0 Then dbconn.Close() : Exit Function
         ' Both invoice-type rows ticked gives 3, only the first gives 1, only the second gives 2,
         ' and neither ticked also gives 3, the same as both.
         If SK_FrmCusparty.DataGridView1.Rows(0).Cells(0).Value = True Then
