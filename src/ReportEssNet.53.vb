@@ -52,6 +52,7 @@ UseReportDateUniv As Object, cddt1 As Date, cddt2 As Date, ByVal DispStack As Ob
         Call Sk_CallDateDialog(Cancelled)
         ' On cancel the function returns Nothing and the stack is left unchanged.
         If Cancelled = True Then
+            conn.Close()
             Exit Function
         End If
 
