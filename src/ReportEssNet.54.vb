@@ -95,6 +95,7 @@ Partial Public Class ReportEssNet
 
         Return RECORDINPUT
 EventExitSub:
+        CON1.Close()
         Return Nothing
 
     End Function
