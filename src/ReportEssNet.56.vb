@@ -35,6 +35,7 @@ Partial Public Class ReportEssNet
         Call Sk_CallDateDialog(retbln)
         ' A True result from the dialog ends here, returning Nothing with no history entry added.
         If retbln = True Then
+            pmsCon.Close()
             Exit Function
         End If
 
