@@ -60,8 +60,14 @@ Partial Public Class ReportEssNet
         JK_ModCusparty.JK_LoadCusparty(str, 1, str1, str11, str211, 1, cnSP, 0, "", "", str12, 1, qrymy, qrymy1, qrymy2, 1, cnSP, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", Msg1)
         ' Closing the form, or getting no rows in the first grid, ends the routine before any
         ' report is built.
-        If SK_FrmCusparty.JK_Close = True Then Exit Sub
-        If SK_FrmCusparty.DataGridView1.RowCount = 0 Then Exit Sub
+        If SK_FrmCusparty.JK_Close = True Then
+            cnSP.Close()
+            Exit Sub
+        End If
+        If SK_FrmCusparty.DataGridView1.RowCount = 0 Then
+            cnSP.Close()
+            Exit Sub
+        End If
         Dim moving As Integer
         Dim nonmoving As Integer
 
@@ -182,6 +188,9 @@ Partial Public Class ReportEssNet
                 ' A True return ends the routine at once, leaving whatever rows were already
                 ' added.
                 If JK_ReSetProgressbar("Non Moving Party Supplier", "Preparing...") = True Then
+                    JK_CloseProgressbar()
+                    cnSP.Close()
+                    SK_FrmCusparty.Close()
                     Exit Sub
                 End If
                 p_code = dt_party.Rows(j).Item("Pcode")
@@ -190,7 +199,7 @@ Partial Public Class ReportEssNet
                 Dim bill_party() As DataRow = dtbill_party.Select("Pcode = (" & Val(p_code) & ")")
 
                 If Val(nbillrow) > 0 Then
-                    For k As Integer = 0 To dtbill_party.Rows.Count - 1
+                    For k As Integer = 0 To bill_party.Length - 1
                         If IsDBNull(bill_party(k).Item("Nbill")) = False Then
                             nbill = bill_party(k).Item("Nbill")
                         Else
@@ -249,6 +258,9 @@ Partial Public Class ReportEssNet
                     End If
 
                     If JK_ReSetProgressbar("Non Moving Party Supplier", "Preparing...") = True Then
+                        JK_CloseProgressbar()
+                        cnSP.Close()
+                        SK_FrmCusparty.Close()
                         Exit Sub
                     End If
 
