@@ -91,6 +91,8 @@ Partial Public Class ReportEssNet
 
         ' Leave before any query runs if the selection form was closed without a choice.
         If SK_FrmCusparty.JK_Close = True Then
+            oconSp.Close()
+            SK_FrmCusparty.Close()
             Exit Sub
         End If
 
@@ -222,6 +224,8 @@ Partial Public Class ReportEssNet
 
                 ' A True result ends the report at once, and nothing is bound to the grid.
                 If JK_ReSetProgressbar("Non Moving Party Supplier", "Preparing...", 0, 0, "", -1) = True Then
+                    oconSp.Close()
+                    SK_FrmCusparty.Close()
                     Exit Sub
                 End If
 
@@ -232,15 +236,15 @@ Partial Public Class ReportEssNet
                 ' "Pcode = (12)".
                 drBill = dtP.Select("Pcode = (" & Val(Pcode) & ")")
                 If Val(nBillCnt) > 0 Then
-                    For nBillRow = 0 To dtP.Rows.Count - 1
+                    For nBillRow = 0 To drBill.Length - 1
 
                         If Not IsDBNull(drBill(nBillRow)!Nbill) Then
                             NBill = drBill(nBillRow)!Nbill
                         Else
                             NBill = 0
-                            If Val(NBill) > 0 Then
-                                Exit For
-                            End If
+                        End If
+                        If Val(NBill) > 0 Then
+                            Exit For
                         End If
 
                         TotRowCol = TotRowCol + 1
@@ -257,9 +261,9 @@ Partial Public Class ReportEssNet
                     SnoN = ""
                     SdateN = ""
                     drTrans = dt.Select("Pcode = (" & Val(Pcode) & ")")
-                    If Val(nRowcnt) > 0 Then
+                    If Val(nRowcnt) > 0 And drTrans.Length > 0 Then
 
-                        TotRowCol = TotRowCol + 1
+                        TotRowCol = drTrans.Length - 1
 
                         If Not IsDBNull(drTrans(TotRowCol)!Sno) Then
                             SnoNP = drTrans(TotRowCol)!Sno
@@ -302,6 +306,8 @@ Partial Public Class ReportEssNet
                     End If
 
                     If JK_ReSetProgressbar("Non Moving Party Supplier", "Preparing...", 0, 0, "", -1) = True Then
+                        oconSp.Close()
+                        SK_FrmCusparty.Close()
                         Exit Sub
                     End If
 
