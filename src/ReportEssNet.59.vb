@@ -45,6 +45,7 @@ Partial Public Class ReportEssNet
         Sk_CallDateDialog(Cancel)
 
         If Cancel = True Then
+            rptcon.Close()
             Exit Function
         End If
 
@@ -100,8 +101,8 @@ Partial Public Class ReportEssNet
 
         ' When the dialog closes early or lists no parties, the function returns Nothing and no
         ' stack entry is pushed.
-        If SK_FrmCusparty.JK_Close = True Then Exit Function
-        If SK_FrmCusparty.DataGridView1.RowCount = 0 Then Exit Function
+        If SK_FrmCusparty.JK_Close = True Then rptcon.Close() : Exit Function
+        If SK_FrmCusparty.DataGridView1.RowCount = 0 Then rptcon.Close() : Exit Function
 
         ' Val gives 0 for text that isn't numeric.
         maxno = Val(SK_FrmCusparty.Text1.Text)
@@ -140,9 +141,9 @@ Partial Public Class ReportEssNet
             If CheckAllParty = 0 Or SK_FrmCusparty.DataGridView1.Rows(i).Cells(0).Value = True Then
 
                 If rData = "" Then
-                    rData = "'" & SK_FrmCusparty.DataGridView1.Rows(i).Cells(1).Value & "'"
+                    rData = "'" & Replace(SK_FrmCusparty.DataGridView1.Rows(i).Cells(1).Value & "", "'", "''") & "'"
                 Else
-                    rData = rData & ",'" & SK_FrmCusparty.DataGridView1.Rows(i).Cells(1).Value & "'"
+                    rData = rData & ",'" & Replace(SK_FrmCusparty.DataGridView1.Rows(i).Cells(1).Value & "", "'", "''") & "'"
                 End If
 
             End If
