@@ -59,7 +59,7 @@ Partial Public Class ReportEssNet
         ' chosen period.
         Call Sk_CallDateDialog(CallBackScreen)
 
-        If CallBackScreen = True Then Return Nothing
+        If CallBackScreen = True Then cn.Close() : Return Nothing
         ' Dates are formatted year first so they can sit inside the Access #...# literals built
         ' below.
         DateFrom = Format(cdt1, "yyyy/MM/dd")
@@ -119,7 +119,7 @@ Partial Public Class ReportEssNet
         strQuery2 = " select  party.pname, pquery.pcode from party right join (" & string1 & ") as pquery on party.pcode=pquery.pcode order by party.pname"
         strHeadingWidth2 = "3000,1000"
         strHeadingCaption2 = "SELECT PARTY,PCODE"
-        strHeadingAlignment = "1,1"
+        strHeadingAlignment2 = "1,1"
 
         strQueryLabelText = "Select Product / Party / Company Wise"
         Call JK_LoadCusparty(query, 0, strHeadingCaption, strHeadingWidth, strHeadingAlignment, 1,
@@ -128,7 +128,7 @@ Partial Public Class ReportEssNet
                            cn, "INCLUDE OP QTY IN [IN TOTAL]", 1, "", "3000", "1", 1,
                            cn, "", 0, 0, 0, 0, 0, 0, 0, "", strQueryLabelText)
         ' Exit Function here returns Nothing, the same result as the cancel paths below.
-        If SK_FrmCusparty.JK_Close = True Then Exit Function
+        If SK_FrmCusparty.JK_Close = True Then cn.Close() : Exit Function
 
         If SK_FrmCusparty.DataGridView1.Rows.Count = 1 Then
             shoowbatch = 0
@@ -138,6 +138,7 @@ Partial Public Class ReportEssNet
         ' s counts ticked rows in one grid; p keeps a running count across all grids.
         s = 0
         If SK_FrmCusparty.DataGridView1.Rows.Count = 1 Then
+            cn.Close()
             Return Nothing
         End If
         ' Ticked rows of DataGridView1 are joined from cell 4 into a comma list, e.g. 12 and 15
@@ -168,6 +169,7 @@ Partial Public Class ReportEssNet
         s = 0
         ' A grid with a single row ends the method without a report.
         If SK_FrmCusparty.DataGridView2.Rows.Count = 1 Then
+            cn.Close()
             Return Nothing
         End If
 
@@ -188,6 +190,7 @@ Partial Public Class ReportEssNet
         ' Check1 chooses between the batch-wise path and the product-wise path below.
         If SK_FrmCusparty.Check1.Checked = True Then myval = 1 Else myval = 0
         If strPartyCode = "" Then
+            cn.Close()
             Return Nothing
         End If
         Dim mybatch As Integer = 0
@@ -223,9 +226,10 @@ Partial Public Class ReportEssNet
                                    Nothing, "", 0, "", "", "", 0,
                                    Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", strQueryLabelText)
 
-                If SK_FrmCusparty.JK_Close = True Then Return Nothing
+                If SK_FrmCusparty.JK_Close = True Then cn.Close() : Return Nothing
 
                 If SK_FrmCusparty.DataGridView1.Rows.Count = 1 Then
+                    cn.Close()
                     Return Nothing
                 End If
 
@@ -247,6 +251,12 @@ Partial Public Class ReportEssNet
                         End If
                     End If
                 Next
+                If strPartyCode = "" Then
+                    MsgBox("Please Select Product !", vbInformation)
+                    SK_FrmCusparty.Close()
+                    cn.Close()
+                    Return Nothing
+                End If
             Else
 
                 'list batch nos
@@ -269,8 +279,9 @@ Partial Public Class ReportEssNet
                                    Nothing, "", 0, "", "", "", 0,
                                    Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", strQueryLabelText)
 
-                If SK_FrmCusparty.JK_Close = True Then Return Nothing
+                If SK_FrmCusparty.JK_Close = True Then cn.Close() : Return Nothing
                 If SK_FrmCusparty.DataGridView1.Rows.Count = 1 Then
+                    cn.Close()
                     Return Nothing
                 End If
                 s = 0
@@ -304,10 +315,11 @@ Partial Public Class ReportEssNet
                                    Nothing, "", 0, "", "", "", 0,
                                    Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", strQueryLabelText)
 
-                If SK_FrmCusparty.JK_Close = True Then Return Nothing
+                If SK_FrmCusparty.JK_Close = True Then cn.Close() : Return Nothing
                 ' In this path the list is rebuilt only from the rows ticked in the product pick.
                 strPartyCode = ""
                 If SK_FrmCusparty.DataGridView1.Rows.Count = 1 Then
+                    cn.Close()
                     Return Nothing
                 End If
 
@@ -325,6 +337,7 @@ Partial Public Class ReportEssNet
             If strPartyCode = "" Then
                 MsgBox("Please Select Product !", vbInformation)
                 SK_FrmCusparty.Close()
+                cn.Close()
                 Return Nothing
 
             End If
