@@ -26,6 +26,7 @@ Partial Public Class ReportEssNet
         Sk_CallDateDialog(BCancel)
         ' Cancelling leaves the grid cleared and returns Nothing without pushing a stack entry.
         If BCancel Then
+            cn.Close()
             Exit Function
         End If
 
