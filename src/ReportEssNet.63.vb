@@ -97,6 +97,7 @@ Partial Public Class ReportEssNet
         ' shown.
         JK_ModCusparty.JK_LoadCusparty(vPreBasis, 1, vPreName, vColCap, vColWidth, 1, Cn1, 0, "", "", vTempSno, 0, vPreSno, vPreSnoWidth, vSnoWidth, 1, Cn1, vTempParty, 0, vColHead1, vColName1, vTitle1, 1, Cn1, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", vProgCode)
         If mdlCommon.SK_FrmCusparty.JK_Close = True Then
+            Cn1.Close()
             Exit Sub
         End If
         ' Columns 0 to 11 are used by position throughout, for example 5 is QTY, 8 is NET RATE and
@@ -116,6 +117,7 @@ Partial Public Class ReportEssNet
         dtMain.Columns.Add(New System.Data.DataColumn("MARGIN %", GetType(String)))
         dtMain.Columns.Add(New System.Data.DataColumn("MARGIN AMT", GetType(String)))
         If mdlCommon.SK_FrmCusparty.DataGridView1.RowCount = 0 Then
+            Cn1.Close()
             Exit Sub
         End If
         ' Row 0 of DataGridView1 maps to purchase and row 1 to transfer-in. Only row 0 checked
@@ -163,12 +165,12 @@ Partial Public Class ReportEssNet
         vParty3 = ""
         For I = 0 To mdlCommon.SK_FrmCusparty.DataGridView3.Rows.Count - 1
             If mdlCommon.SK_FrmCusparty.DataGridView3.Rows(I).Cells(0).Value = True Then
-                If InStr(mdlCommon.SK_FrmCusparty.DataGridView3.Rows(I).Cells(0).Value, "'") <> 0 Then
+                If InStr(mdlCommon.SK_FrmCusparty.DataGridView3.Rows(I).Cells(1).Value, "'") <> 0 Then
                 Else
                     If vParty3 = "" Then
-                        vParty3 = "'" & mdlCommon.SK_FrmCusparty.DataGridView3.Rows(I).Cells(0).Value & "'"
+                        vParty3 = "'" & mdlCommon.SK_FrmCusparty.DataGridView3.Rows(I).Cells(1).Value & "'"
                     Else
-                        vParty3 = vParty3 & "," & "'" & mdlCommon.SK_FrmCusparty.DataGridView3.Rows(I).Cells(0).Value & "'"
+                        vParty3 = vParty3 & "," & "'" & mdlCommon.SK_FrmCusparty.DataGridView3.Rows(I).Cells(1).Value & "'"
                     End If
                 End If
             End If
@@ -178,8 +180,11 @@ Partial Public Class ReportEssNet
         myform.show()
         JK_ShowProgressbar("Supplier Wise Margin Report", "Preparing...", myform, 0, 0, "")
         ' When this returns True, control jumps to the end label. Nothing after it runs, including
-        ' the grid binding, the highlight pass and the close calls.
+        ' the grid binding and the highlight pass, so the close calls are made before the jump.
         If JK_ReSetProgressbar("Supplier Wise Margin Report", "Preparing...", 0, 0, "", -1) = True Then
+            Cn1.Close()
+            mdlCommon.SK_FrmCusparty.Close()
+            Call JK_CloseProgressbar()
             GoTo outlable
         End If
         ' Selected bills take priority over selected supplier names. vReportTyp 5 marks filtering
@@ -506,15 +511,15 @@ Partial Public Class ReportEssNet
                 j = 12
                 vPname = ""
                 ' This selects pool rows for the same product bought from a different supplier
-                ' code. The values are compared as quoted strings. The rates used below always
-                ' come from vMi(0), the first match returned.
+                ' code. The values are compared as quoted strings. The rates used below come
+                ' from the same matched row as the name being shown.
                 Dim vMi() As DataRow = DtG2.Select("Pno1 = '" & vPno1 & "' And Pcode <> '" & vSplCode & "'")
                 If vMi.Length > 0 Then
-                    For J1 = 0 To DtG2.Rows.Count - 1
-                        vPname1 = DtG2.Rows(J1)("Party")
-                        ' The MRP test compares this line's MRP with the MRP of vMi(0) only, not
-                        ' with the MRP of the row whose party name is being read.
-                        If vPname1 <> vSpName And Val(DtG1.Rows(I)("Mrp")) = Val(vMi(0)("Mrp")) Then
+                    For J1 = 0 To vMi.Length - 1
+                        vPname1 = vMi(J1)("Party")
+                        ' The MRP test compares this line's MRP with the MRP of the matched row
+                        ' whose party name is being read.
+                        If vPname1 <> vSpName And Val(DtG1.Rows(I)("Mrp")) = Val(vMi(J1)("Mrp")) Then
                             ' InStr tests for a substring, so a name that is part of a name
                             ' already in vPname counts as already listed. Names are kept
                             ' comma-separated only for this test.
@@ -524,8 +529,8 @@ Partial Public Class ReportEssNet
                                 Else
                                     vPname = vPname & "," & vPname1
                                 End If
-                                vMrp = Format(vMi(0)("Mrp"), "########0.00##")
-                                vNetRate = Format(vMi(0)("Netrate"), "########0.00##")
+                                vMrp = Format(vMi(J1)("Mrp"), "########0.00##")
+                                vNetRate = Format(vMi(J1)("Netrate"), "########0.00##")
                                 vamt1 = Val(vMrp) * Val(Dr.Item(5))
                                 vamt2 = Val(vNetRate) * Val(Dr.Item(5))
                                 vamt3 = Val(vamt1) - Val(vamt2)
@@ -543,7 +548,7 @@ Partial Public Class ReportEssNet
                                         Dr.Item(12) = dtMain.Columns.Add("SUPPLIER1 [MRP-NET-MARGIN %]", GetType(String))
                                     End If
                                     If j = 15 Then
-                                        Dr.Item(15) = "SUPPLIER2 [MRP-NET-MARGIN%]"
+                                        Dr.Item(15) = dtMain.Columns.Add("SUPPLIER2 [MRP-NET-MARGIN%]", GetType(String))
                                     End If
                                     If j = 18 Then
                                         Dr.Item(18) = "SUPPLIER3 [MRP-NET-MARGIN%]"
@@ -558,13 +563,13 @@ Partial Public Class ReportEssNet
                                 j = j + 1
                                 If dtMain.Columns.Count < Val(j + 1) Then
                                     If j = 13 Then
-                                        Dr.Item(13) = dtMain.Columns.Add("NET AMT")
+                                        Dr.Item(13) = dtMain.Columns.Add("NET AMT1")
                                     End If
                                     If j = 16 Then
-                                        Dr.Item(16) = dtMain.Columns.Add("NET AMT")
+                                        Dr.Item(16) = dtMain.Columns.Add("NET AMT2")
                                     End If
                                     If j = 19 Then
-                                        Dr.Item(19) = dtMain.Columns.Add("NET AMT")
+                                        Dr.Item(19) = dtMain.Columns.Add("NET AMT3")
                                     End If
                                 End If
                                 ' The other supplier's net amount is this line's billed quantity
@@ -588,13 +593,13 @@ Partial Public Class ReportEssNet
                                 j = j + 1
                                 If dtMain.Columns.Count < Val(j + 1) Then
                                     If j = 14 Then
-                                        Dr.Item(14) = dtMain.Columns.Add("MARGIN AMT")
+                                        Dr.Item(14) = dtMain.Columns.Add("MARGIN AMT1")
                                     End If
                                     If j = 17 Then
-                                        Dr.Item(17) = dtMain.Columns.Add("MARGIN AMT")
+                                        Dr.Item(17) = dtMain.Columns.Add("MARGIN AMT2")
                                     End If
                                     If j = 20 Then
-                                        Dr.Item(20) = dtMain.Columns.Add("MARGIN AMT")
+                                        Dr.Item(20) = dtMain.Columns.Add("MARGIN AMT3")
                                     End If
                                 End If
                                 ' The other supplier's margin amount is quantity times (MRP - net
