@@ -35,6 +35,7 @@ Partial Public Class ReportEssNet
         ' Cancelling leaves the history stack untouched and the function returns Nothing.
         Call Sk_CallDateDialog(bycancel)
         If bycancel = True Then
+            con.Close()
             Exit Function
         End If
 
