@@ -26,7 +26,7 @@ Partial Public Class ReportEssNet
         Call Sk_CallDateDialog(Flg)
         ' A cancelled dialog returns Nothing with the grid already cleared and the stack
         ' unchanged.
-        If Flg = True Then Return prg
+        If Flg = True Then cn.Close() : Return prg
 
         P_Dt1 = Format(cdt1, "yyyy/MM/dd")
         P_Dt2 = Format(cdt2, "yyyy/MM/dd")
