@@ -28,6 +28,7 @@ Partial Public Class ReportEssNet
         dtMain.Columns.Add(New DataColumn("NET RATE", GetType(String)))
         dtMain.Columns.Add(New DataColumn("DISC %", GetType(String)))
         dtMain.Columns.Add(New DataColumn("SCHEME", GetType(String)))
+        dtMain.Columns.Add(New DataColumn("PRODUCT", GetType(String)))
         Call JK_ShowProgressbar("Product Analysis Report", "Preparing...", myform, 0, 0, "")
         Dim sqlQ51 As String = ""
         Dim sqlQ52 As String = ""
@@ -66,6 +67,8 @@ Partial Public Class ReportEssNet
             Dim tbl(p) As DataTable
             For p = LBound(tbl) To UBound(tbl)
                 If JK_ReSetProgressbar("Product Analysis Report", "Preparing...", 0, 0, "", -1) = True Then
+                    obcon.Dispose()
+                    Call JK_CloseProgressbar()
                     Exit Sub
                 End If
                 If dt.Rows(p).Item(0) = False Then
@@ -112,6 +115,7 @@ Partial Public Class ReportEssNet
             Next p
         End If
         dt.Dispose()
+        dt = New DataTable
         da.SelectCommand = New OleDb.OleDbCommand(sSQL5, obcon)
         da.Fill(dt)
         If dt.Rows.Count > 0 Then
