@@ -31,7 +31,10 @@ Partial Public Class ReportEssNet
         Call Sk_CallDateDialog(ssts)
         ' A True flag from the date dialog ends the function before anything is pushed, so the
         ' result is Nothing.
-        If ssts = True Then Exit Function
+        If ssts = True Then
+            conn.Close()
+            Exit Function
+        End If
         P_Dt1 = Format(cdt1, "yyyy/MM/dd")
         P_Dt2 = Format(cdt2, "yyyy/MM/dd")
         ' Raised before writing so this report fills a new top row and earlier rows stay as they
