@@ -66,6 +66,7 @@ Partial Public Class ReportEssNet
         sSql = "Invoice Type Doctor / Company Wise Selection"
         ' Opens the picker for doctors, companies and invoice type. Its grids are read below.
         JK_ModCusparty.JK_LoadCusparty(CStr(iParti), 0, CStr(iCol), CStr(iwidth), CStr(iformat), 1, cn, 0, "", "", CStr(iParti1), 0, CStr(iCol1), CStr(iwidth1), CStr(iformat1), 1, cn, CStr(Xtrfld), 1, CStr(Xtrcol), CStr(Xtrwidth), CStr(Xtralign), 1, cn, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", CStr(sSql))
+        cn.Close()
         If SK_FrmCusparty.JK_Close Then Exit Sub
         ' Row 0 with row 1 ticked gives 3, and row 0 alone gives 1. With row 0 clear, row 1 ticked
         ' gives 2, and anything else gives 3.
@@ -161,19 +162,19 @@ Partial Public Class ReportEssNet
         ' the provider can read inside them.
         sSql1 = "SELECT Doctor.pname As Doctor,Party.Pname As Company,Doctor.Sno As Doctorno," & _
         "Product.Pname As Product,Sum(saledetail.quantity) AS Qty," & _
-        "Sum(saledetail.quantity * saledetail.rate) AS Amount, (Select Count(Sale.Invno) From Sale Where Sale.Doctorno = Doctor.Sno) AS Nbills " & _
+        "Sum(saledetail.quantity * saledetail.rate) AS Amount, (Select Count(S2.Invno) From Sale AS S2 Where S2.Doctorno = Doctor.Sno And S2.Invdate Between #" & P_Dt1 & "# And #" & P_Dt2 & "# And S2.Invno In (Select D2.Invno From (Saledetail AS D2 INNER JOIN Product AS P2 On D2.Pno1 = P2.Pno1) INNER JOIN Party AS C2 On P2.Company = C2.Pcode Where P2.Pname = Product.Pname And C2.Pname = Party.Pname)) AS Nbills " & _
         "FROM (((sale INNER JOIN saledetail ON sale.invno = saledetail.invno) INNER JOIN Doctor ON sale.Doctorno = Doctor.Sno) INNER JOIN Product On Saledetail.Pno1 = Product.Pno1) INNER JOIN Party On Product.Company = Party.Pcode " & _
         "Where Doctor.SNO In (" & tvar1 & ") And Party.PCODE In (" & tvar2 & ") And Sale.Invdate Between #" & P_Dt1 & "# And #" & P_Dt2 & "# And Sale.Doctorno = 0 " & _
         "GROUP BY Doctor.pname,Doctor.Sno,Party.Pname,Product.Pname "
-        ' Nbills counts every invoice of the doctor in the table, whatever the date range, company
-        ' or product of the row.
+        ' Nbills counts the invoices of the doctor within the date range that contain the company
+        ' and product of the row.
         sSql2 = "SELECT Doctor.pname As Doctor,Party.Pname As Company,Doctor.Sno As Doctorno,Product.Pname As Product, Sum(saledetail.quantity) AS Qty," & _
-                "Sum(saledetail.quantity * saledetail.rate) AS Amount, (Select Count(Sale.Invno) From Sale Where Sale.Doctorno = Doctor.Sno) AS Nbills " & _
+                "Sum(saledetail.quantity * saledetail.rate) AS Amount, (Select Count(S2.Invno) From Sale AS S2 Where S2.Doctorno = Doctor.Sno And S2.Invdate Between #" & P_Dt1 & "# And #" & P_Dt2 & "# And S2.Invno In (Select D2.Invno From (Saledetail AS D2 INNER JOIN Product AS P2 On D2.Pno1 = P2.Pno1) INNER JOIN Party AS C2 On P2.Company = C2.Pcode Where P2.Pname = Product.Pname And C2.Pname = Party.Pname)) AS Nbills " & _
         "FROM (((sale INNER JOIN saledetail ON sale.invno = saledetail.invno) INNER JOIN Doctor ON sale.Doctorno = Doctor.Sno) INNER JOIN Product On Saledetail.Pno1 = Product.Pno1) INNER JOIN Party On Product.Company = Party.Pcode " & _
         "Where Doctor.SNO In (" & tvar1 & ") And Party.PCODE In (" & tvar2 & ") And Sale.Invdate Between #" & P_Dt1 & "# And #" & P_Dt2 & "# " & _
         "GROUP BY Doctor.pname,Doctor.Sno,Party.Pname,Product.Pname"
         sSql3 = "SELECT Doctor.pname As Doctor,Party.Pname As Company,Doctor.Sno As Doctorno,Product.Pname As Product, Sum(Transferoutdetail.quantity) AS Qty," & _
-                "Sum(Transferoutdetail.quantity * Transferoutdetail.rate) AS Amount, (Select Count(Transferout.Invno) From Transferout Where Transferout.Doctorno = Doctor.Sno) AS Nbills " & _
+                "Sum(Transferoutdetail.quantity * Transferoutdetail.rate) AS Amount, (Select Count(T2.Invno) From Transferout AS T2 Where T2.Doctorno = Doctor.Sno And T2.Invdate Between #" & P_Dt1 & "# And #" & P_Dt2 & "# And T2.Invno In (Select D2.Invno From (Transferoutdetail AS D2 INNER JOIN Product AS P2 On D2.Pno1 = P2.Pno1) INNER JOIN Party AS C2 On P2.Company = C2.Pcode Where P2.Pname = Product.Pname And C2.Pname = Party.Pname)) AS Nbills " & _
         "FROM (((Transferout INNER JOIN Transferoutdetail ON Transferout.invno = Transferoutdetail.invno) INNER JOIN Doctor ON Transferout.Doctorno = Doctor.Sno) INNER JOIN Product On Transferoutdetail.Pno1 = Product.Pno1) INNER JOIN Party On Product.Company = Party.Pcode " & _
         "Where Doctor.SNO In (" & tvar1 & ") And Party.PCODE In (" & tvar2 & ") And Transferout.Invdate Between #" & P_Dt1 & "# And #" & P_Dt2 & "# " & _
         "GROUP BY Doctor.pname,Doctor.Sno,Party.Pname,Product.Pname"

@@ -55,7 +55,7 @@ Public Class ReffByReportTests
         Assert.Equal(0, answers.Pending)
         Assert.Equal("Doctor/Product Wise Sale Report From : 01/01/20 To 31/01/20", Trim(w.lblGSTR.Text))
         Assert.Equal(Join(
-            "|||", "Dr Adams|||", "Maker A|||", "Pill|4|100.00|4", "Syrup|1|50.50|4", "TOTAL :||150.50|", "Maker B|||", "Cream|4|20.00|4", "DOCTOR TOTAL :||170.50|", "|||",
+            "|||", "Dr Adams|||", "Maker A|||", "Pill|4|100.00|2", "Syrup|1|50.50|1", "TOTAL :||150.50|", "Maker B|||", "Cream|4|20.00|1", "DOCTOR TOTAL :||170.50|", "|||",
             "Dr Brown|||", "Maker B|||", "Cream|7|70.00|1", "|||", "G TOTAL :||240.50|", "|||"), Grid(w.dg))
     End Sub
 
