@@ -56,11 +56,11 @@ Partial Public Class ReportEssNet
         Dim mysale, mysample, mytransferout, mydebit, mybreakage, myshortage, mypack, myhold, mypurreturn, mytinreturn, myreplaceout, myprocessingin As String
         ' Gname is embedded in SQL string literals, so each single quote is doubled first.
         Gname = Replace(Gname, "'", "''")
-        ' BATCH_NO is checked for emptiness before it is parsed. OPRSTOCK starts with " and " for
+        ' BATCH_NO is parsed first and then checked for emptiness. OPRSTOCK starts with " and " for
         ' appending to an existing WHERE. mycondition has no " and " because it serves as the
         ' whole WHERE on the opening query.
+        BATCH_NO = BatchInList(BATCH_NO)
         If BATCH_NO <> "" Then
-            BATCH_NO = BatchInList(BATCH_NO)
             OPRSTOCK = " and BATCHNO IN (" & BATCH_NO & ") "
             mycondition = " BATCHNO IN (" & BATCH_NO & ") "
             OPRSTOCKIN = " and  processingindetail.BATCHNO IN (" & BATCH_NO & ") "
@@ -334,7 +334,7 @@ Mid(yrto, 4, 2) & "-" & Mid(yrto, 1, 2) & "-" & Mid(yrto, 7, 4) & "#  And godown
                 & mypack & vbCr & " UNION ALL " & vbCr & mychallan & "))" & vbCr & " UNION ALL " & vbCr & "Select * from (" _
                 & mysalesreturn & vbCr & " UNION ALL " & vbCr & mytoutreturn & "))" & vbCr & " UNION ALL " & vbCr & "Select * from (" _
                 & mypackreturn & vbCr & " UNION ALL " & vbCr & myprocessingout & "))" & vbCr & " UNION ALL " & vbCr & "Select * from (" _
-                & myprocessingin & " )) group by Type1,pno1 order by pno1 "
+                & myprocessingin & " )) group by Type1,pno1 order by pno1,Type1 "
             Else
                 ' This is the same union without the two processing queries. It ends after
                 ' mypackreturn.
@@ -360,7 +360,13 @@ Mid(yrto, 4, 2) & "-" & Mid(yrto, 1, 2) & "-" & Mid(yrto, 7, 4) & "#  And godown
                 & myreplaceout & vbCr & " UNION ALL " & vbCr & myrelease & "))" & vbCr & " UNION ALL " & vbCr & "Select * from (" _
                 & mypack & vbCr & " UNION ALL " & vbCr & mychallan & "))" & vbCr & " UNION ALL " & vbCr & "Select * from (" _
                 & mysalesreturn & vbCr & " UNION ALL " & vbCr & mytoutreturn & "))" & vbCr & " UNION ALL " & vbCr & "Select * from (" _
-                & mypackreturn & " ))  group by Type1,pno1 order by pno1 "
+                & mypackreturn & " ))  group by Type1,pno1 order by pno1,Type1 "
+            End If
+            ' The warehouse queries carry no Type1 column and their outward totals are already
+            ' negative, so every row is tagged '1' and the totals are summed per pno1.
+            If Gname <> "" Then
+                mystring = Replace(mystring, "Select Type1,pno1,", "Select '1' as Type1,pno1,")
+                mystring = Replace(mystring, "group by Type1,pno1 order by pno1,Type1", "group by pno1 order by pno1")
             End If
             ' mytemp200 is passed ByRef, so the caller receives the raw Type1/pno1 movement
             ' totals.
@@ -380,12 +386,12 @@ Mid(yrto, 4, 2) & "-" & Mid(yrto, 1, 2) & "-" & Mid(yrto, 7, 4) & "#  And godown
                 mytemp22 = mytemp200.Copy
             End If
 
-            ' temp1 is cleared and refilled only when there are movements. It is shared working
+            ' temp1 is always cleared, and refilled when there are movements or openings. It is shared working
             ' storage with numeric columns dlong (product) and dlong1 (balance).
-            If mytemp200.Rows.Count > 0 Then
-                mystring = "delete * from temp1"
-                mycommand = New OleDbCommand(mystring, myconn1000)
-                mycommand.ExecuteNonQuery()
+            mystring = "delete * from temp1"
+            mycommand = New OleDbCommand(mystring, myconn1000)
+            mycommand.ExecuteNonQuery()
+            If mytemp200.Rows.Count > 0 Or mytemp2000.Rows.Count > 0 Then
                 mystring = "Select * from temp1"
                 ' temp1 is loaded after the delete, so the dataset starts empty and every row
                 ' added below is sent as an insert.
@@ -397,9 +403,8 @@ Mid(yrto, 4, 2) & "-" & Mid(yrto, 1, 2) & "-" & Mid(yrto, 7, 4) & "#  And godown
                 ' Each product appears at most twice in mytemp200, once per Type1, because the
                 ' movements are grouped by Type1 and pno1. The loop folds both rows into one temp1
                 ' row holding opening plus inward minus outward. For example, an opening of 100
-                ' with 40 inward and 25 outward writes dlong1 = 115. Only products with at least
-                ' one movement in the period get a row; a product with only an opening balance
-                ' gets none.
+                ' with 40 inward and 25 outward writes dlong1 = 115. A product with only an
+                ' opening balance gets its row from the loop after this one.
                 For i = 0 To mytemp200.Rows.Count - 1
                     ' The filter is built as "pno1=" followed by the raw value, so pno1 must be
                     ' numeric for the filter to parse. Only the first matching opening row is
@@ -443,6 +448,14 @@ Mid(yrto, 4, 2) & "-" & Mid(yrto, 1, 2) & "-" & Mid(yrto, 7, 4) & "#  And godown
                     mydatarow("dlong") = mytemp200.Rows(i).Item("pno1")
                     mydatarow("dlong1") = mybal
                 Next i
+                For i = 0 To mytemp2000.Rows.Count - 1
+                    If mytemp200.Select("pno1=" & mytemp2000.Rows(i).Item("pno1")).Length = 0 Then
+                        mydatarow = mydataset.Tables(0).NewRow
+                        mydataset.Tables(0).Rows.Add(mydatarow)
+                        mydatarow("dlong") = mytemp2000.Rows(i).Item("pno1")
+                        mydatarow("dlong1") = mytemp2000.Rows(i).Item("temp2")
+                    End If
+                Next i
                 ' Bracket quoting makes the generated insert wrap column names in [ ], as Access
                 ' needs for names that clash with reserved words.
                 If mycmdBuild.QuotePrefix.Length = 0 Then
@@ -469,6 +482,7 @@ Mid(yrto, 4, 2) & "-" & Mid(yrto, 1, 2) & "-" & Mid(yrto, 7, 4) & "#  And godown
             ' no movements were found. The per-product results are in myoprsd.
             MR_ReturnOpeningStock_WithFormat10122020 = mybal
         End If
+        myconn1000.Close()
     End Function
 
     ''' <summary>
