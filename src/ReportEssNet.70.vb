@@ -34,7 +34,10 @@ Partial Public Class ReportEssNet
 
         ' A cancelled dialog returns Nothing, leaving the grid already cleared and the history
         ' stack unchanged.
-        If CltsToParty = True Then Return ReturnValue
+        If CltsToParty = True Then
+            oleDbConnection1.Close()
+            Return ReturnValue
+        End If
 
         P_Dt1 = Format(cdt1, "yyyy/MM/dd")
         P_Dt2 = Format(cdt2, "yyyy/MM/dd")
