@@ -24,7 +24,7 @@ Partial Public Class ReportEssNet
         Dim MyCancel As Boolean = False
         Call Sk_CallDateDialog(MyCancel)
         ' Cancelling returns Nothing instead of a dictionary, and DispRecord is left unchanged.
-        If MyCancel = True Then Return returnVal
+        If MyCancel = True Then Cn.Close() : Return returnVal
 
         P_Dt1 = Format(cdt1, "yyyy/MM/dd")
         P_Dt2 = Format(cdt2, "yyyy/MM/dd")
