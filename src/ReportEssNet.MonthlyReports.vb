@@ -92,6 +92,9 @@ Partial Public Class ReportEssNet
 
             ' A True result stops the report before any rows are bound to the grid.
             If JK_ReSetProgressbar("Summary Report Of Regular Customer Consumption", "Preparing...", 0, 0, "", -1) Then
+                Call JK_CloseProgressbar()
+                adoreadconn.Close()
+                dtread.Dispose()
                 Exit Sub
             End If
 
