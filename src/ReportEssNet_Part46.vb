@@ -54,9 +54,9 @@ Partial Public Class ReportEssNet
             dtmain.Columns.Add(New DataColumn("MRP VALUE", GetType(String)))
 
 
-            ' Because of DISTINCT, sale lines with the same product, quantity, mrp and stock
-            ' quantity appear as a single row.
-            strqry = " Select distinct Product.pname as Product, saledetail.quantity as No_of_qty,stock.mrp, stock.quantity  from (((sale left join saledetail on  saledetail.invno = sale.invno) left join product on saledetail.pno1 = product.pno1)LEFT JOIN Stock On Product.Pno1 = Stock.Pno1) order by pname"
+            ' Each sale line appears as its own row, even when product, quantity, mrp and stock
+            ' quantity are the same.
+            strqry = " Select Product.pname as Product, saledetail.quantity as No_of_qty,stock.mrp, stock.quantity  from (((sale left join saledetail on  saledetail.invno = sale.invno) left join product on saledetail.pno1 = product.pno1)LEFT JOIN Stock On Product.Pno1 = Stock.Pno1) order by pname"
 
             adptr.SelectCommand = New OleDbCommand(strqry, cnn)
             adptr.Fill(dt)
@@ -72,12 +72,12 @@ Partial Public Class ReportEssNet
                         dtrow(0) = dt.Rows(i)("Product")
                         ' The value is formatted to two decimals, so 5 becomes "5.00", and Val
                         ' reads it back to add to the total.
-                        qty = Format(dt.Rows(i)("No_of_Qty"), "########0.00")
+                        qty = Format(If(IsDBNull(dt.Rows(i)("No_of_Qty")), 0, dt.Rows(i)("No_of_Qty")), "########0.00")
                         dtrow(1) = qty
                         totqty = totqty + Val(qty)
 
-                        rate = dt.Rows(i)("quantity")
-                        amt = dt.Rows(i)("mrp")
+                        rate = If(IsDBNull(dt.Rows(i)("quantity")), 0, dt.Rows(i)("quantity"))
+                        amt = If(IsDBNull(dt.Rows(i)("mrp")), 0, dt.Rows(i)("mrp"))
                         ' rate holds the stock quantity and amt holds the mrp, so 12 in stock at
                         ' 25.5 gives a value of 306.00.
                         totamt = rate * amt
@@ -163,6 +163,8 @@ Partial Public Class ReportEssNet
                 JK_CloseProgressbar()
                 cnn.Close()
                 dt.Dispose()
+            Else
+                cnn.Close()
             End If
         End With
 
@@ -203,6 +205,7 @@ Partial Public Class ReportEssNet
             Sk_CallDateDialog(cnclicked)
 
             If cnclicked Then
+                cnn.Close()
                 Exit Function
             End If
 
@@ -230,6 +233,7 @@ Partial Public Class ReportEssNet
             "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", strcust)
 
             If SK_FrmCusparty.JK_Close Then
+                cnn.Close()
                 Exit Function
             Else
 
