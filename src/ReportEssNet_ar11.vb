@@ -94,7 +94,7 @@ Partial Public Class ReportEssNet
         dt = New DataTable
         da.SelectCommand = New OleDbCommand(sSql, OpenCn)
         da.Fill(dt)
-        If JK_ReSetProgressbar("Regular Customer Product Wise Listing", "Preparing...", 0, 0, "", -1) = True Then Exit Sub
+        If JK_ReSetProgressbar("Regular Customer Product Wise Listing", "Preparing...", 0, 0, "", -1) = True Then OpenCn.Close() : JK_CloseProgressbar() : Exit Sub
 
         dr1 = dtmain.NewRow() : dtmain.Rows.Add(dr1)
 
