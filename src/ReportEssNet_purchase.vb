@@ -62,6 +62,7 @@ Partial Public Class ReportEssNet
         JK_ModCusparty.JK_LoadCusparty(optList, 1, optTitle, optWidth, optAlign, 1, C_Bnk, 0, "", "", sqlInvoice, 0, invCols, invWidths, CStr(wBlank), 1, C_Bnk, sqlParty, 0, partyCols, partyWidths, partyAlign, 1, C_Bnk, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", CStr(wTitle))
         ' Exit when the selection form reports it was closed; no report is built.
         If mdlCommon.SK_FrmCusparty.JK_Close Then
+            C_Bnk.Close()
             Exit Sub
         End If
         ' dtMain is passed ByVal, so this new table replaces only the local reference. The
@@ -83,6 +84,7 @@ Partial Public Class ReportEssNet
         dtMain.Columns.Add(New DataColumn("MARGIN AMT", GetType(String)))
         ' An empty type grid ends the run before the form is shown.
         If mdlCommon.SK_FrmCusparty.DataGridView1.RowCount = 0 Then
+            C_Bnk.Close()
             Exit Sub
         End If
         ' Row 0 is PURCHASE and row 1 is TRANSFERIN, in the order of optList. Both ticked, or
@@ -148,12 +150,13 @@ Partial Public Class ReportEssNet
         JK_Modprogress.JK_ShowProgressbar("Supplier Wise Margin Report", "Preparing...", myform, 0, 0, "")
         ' A True result skips the whole build, and nothing below runs.
         If JK_Modprogress.JK_ReSetProgressbar("Supplier Wise Margin Report", "Preparing...", 0, 0, "", -1) Then
+            C_Bnk.Close()
         Else
-            ' Ticked PUR invoices take priority: the detail queries then filter on the ticked
+            ' Ticked invoices take priority: the detail queries then filter on the ticked
             ' numbers, still within the date range, and selMode 5 ignores the type boxes.
             ' Otherwise ticked parties filter by name, and with neither ticked all bills in
             ' the range are listed.
-            If purList.Trim() <> "" Then
+            If purList.Trim() <> "" Or tinList.Trim() <> "" Then
                 ' sqlEmptyPur has the same columns as the detail queries and returns only rows
                 ' whose Pcode evaluates to 0 under Val. It fills one side of the UNION when
                 ' only one detail query is used.
@@ -480,7 +483,7 @@ Partial Public Class ReportEssNet
                             ' compared as a Double, so 49.99 and 50 differ. Each supplier is
                             ' taken once per product row, at its first and lowest net rate.
                             If otherParty <> wParty And Convert.ToDouble(dtAC.Rows(rowIdx)("Mrp")) = Convert.ToDouble(otherRow("Mrp")) Then
-                                If InStr(otherList, otherParty) = 0 Then
+                                If InStr("," & otherList & ",", "," & otherParty & ",") = 0 Then
                                     If otherList = "" Then
                                         otherList = otherParty
                                     Else
