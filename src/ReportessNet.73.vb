@@ -48,6 +48,7 @@ Partial Public Class ReportEssNet
         myform.Show()
         JK_ShowProgressbar("List of Regular Customer ", "Preparing...", myform, 0, 0, "")
         If JK_ReSetProgressbar("List of Regular Customer", "Preparing...", 0, 0, "", -1) = True Then
+            con.Close()
             Exit Sub
         End If
 
@@ -164,6 +165,7 @@ Partial Public Class ReportEssNet
         ' A True flag ends the function before anything is recorded or queried.
         Sk_CallDateDialog(blnUseReportDateUniv)
         If blnUseReportDateUniv = True Then
+            cn.Close()
             Exit Function
         End If
 
@@ -187,7 +189,7 @@ Partial Public Class ReportEssNet
                           "", P_Title)
 
         ' Closing the picker ends the function before the display stack changes.
-        If SK_FrmCusparty.JK_Close Then Exit Function
+        If SK_FrmCusparty.JK_Close Then cn.Close() : Exit Function
 
         ' 2 TRNOUT ONLY
         ' 3 SL AND TRNOUT
