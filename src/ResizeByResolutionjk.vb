@@ -541,6 +541,7 @@ err_Renamed:
                                     .Controls(k).SetBounds(.Controls(k).Left * SFX, .Controls(k).Top * SFY, .Controls(k).Width * SFX, .Controls(k).Height * SFY)
                                     .Controls(k).Font = FontChangeSize(.Controls(k).Font, .Controls(k).Font.Size * SF)
                                 ElseIf TypeOf .Controls(k) Is System.Windows.Forms.TabControl Then
+                                    .Controls(k).Location = New System.Drawing.Point(.Controls(k).Left * SFX, .Controls(k).Top * SFY)
                                     Call Resize_For_ResolutionFull(SFX, SFY, .Controls(k), 0)
                                 Else
                                     .Controls(k).SetBounds(.Controls(k).Left * SFX, .Controls(k).Top * SFY, .Controls(k).Width * SFX, .Controls(k).Height * SFY)
