@@ -42,7 +42,7 @@ Partial Class pmsdisplayRNew
             SendToFavoritemnu.Text = "Add To Favorite"
             SendToFavoritemnu.BackColor = Color.Azure
             RemoveHandler SendToFavoritemnu.Click, AddressOf SendToFavorite
-            RemoveHandler mnu.MouseLeave, AddressOf fav_DropDownClosed
+            RemoveHandler mnu.DropDownClosed, AddressOf fav_DropDownClosed
             AddHandler SendToFavoritemnu.Click, AddressOf SendToFavorite
             AddHandler mnu.DropDownClosed, AddressOf fav_DropDownClosed
             If mnu.HasDropDownItems Then
