@@ -15,9 +15,11 @@ Namespace Global.System.Data.OleDb
             SelectCommand = New OleDbCommand(selectCommandText, selectConnection)
         End Sub
 
-        ''' <summary>A name two columns share is given as table.name; declared columns keep their types; a computed column takes the type its values share (dates, numbers), else text, as Access types it.</summary>
+        ''' <summary>A name two columns share is given as table.name; declared columns keep their types; a computed column takes the type its values share (dates, numbers), else text, as Access types it. A closed connection is opened for the fill and closed again.</summary>
         Public Function Fill(dataTable As DataTable) As Integer
             Dim rows As New List(Of Object()), names As New List(Of String), created As New List(Of Boolean)
+            Dim closed = SelectCommand.Connection.State <> ConnectionState.Open
+            If closed Then SelectCommand.Connection.Open()
             Using c = SelectCommand.ToSqlite(), r = c.ExecuteReader()
                 Dim tables = r.GetSchemaTable().Rows.Cast(Of DataRow).Select(Function(x) x("BaseTableName").ToString()).ToList()
                 For i = 0 To r.FieldCount - 1
@@ -50,6 +52,7 @@ Namespace Global.System.Data.OleDb
                     If type IsNot Nothing Then dataTable.Columns(names(i)).DataType = type
                 Next
             End Using
+            If closed Then SelectCommand.Connection.Close()
             dataTable.BeginLoadData()
             For Each v In rows
                 Dim row = dataTable.NewRow()
