@@ -180,13 +180,13 @@ Partial Public Class ReportEssNet
         "GROUP BY Doctor.pname,Doctor.Sno,Party.Pname,Product.Pname"
 
         ' UNION drops rows that are identical in every column, and the Order By uses the aliases
-        ' of sSql1, which always comes first. Option 1 adds sales, option 2 adds transfers and
-        ' option 3 adds both.
+        ' of sSql1, which always comes first. Option 1 adds sales, option 2 adds transfers, with
+        ' sSql1 left without rows by HAVING 1 = 0, and option 3 adds both.
         If po = 1 Then
             sSql4 = sSql1 & " UNION " & sSql2
             sSql4 = sSql4 & " Order By Doctor,Company,Product"
         ElseIf po = 2 Then
-            sSql4 = sSql1 & " UNION " & sSql3
+            sSql4 = sSql1 & " HAVING 1 = 0 UNION " & sSql3
             sSql4 = sSql4 & " Order By Doctor,Company,Product"
 
         ElseIf po = 3 Then

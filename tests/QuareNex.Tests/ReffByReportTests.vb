@@ -72,6 +72,22 @@ Public Class ReffByReportTests
     End Sub
 
     <Fact>
+    Public Sub BillAndProductWiseWithOnlyTransfersTickedLeaveOutSalesWithoutADoctor()
+        TestSupport.NewDatabase(SaleRows.Concat({
+            "INSERT INTO Doctor (sno, pname) VALUES (0,'BLANK')",
+            "INSERT INTO sale VALUES ('6','2020-01-09 00:00:00','SALE',10,0,'Walk In','',0,15,'')",
+            "INSERT INTO saledetail (invno, pno1, quantity, freequantity, rate, amount, discount, discountper, scheme) VALUES ('6',100,1,0,15,15,0,0,'')"}).ToArray())
+        Dim w = TestSupport.OpenReportWindow()
+        Dim answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection(Sub(f) TickOnly(f.DataGridView3, "TRANSFEROUT"))
+        w.BillWiseToolStripMenuItem.PerformClick()
+        Assert.Equal(Join("||||", "Dr Brown||||", "Beta||||", "TOUT-1|08/01/20|Pat Six|30.00|", "G Total :|||30.00|", "||||"), Grid(w.dg))
+        answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection(Sub(f) TickOnly(f.DataGridView3, "TRANSFEROUT"))
+        w.ProductWiseToolStripMenuItem.PerformClick()
+        Assert.Equal(0, answers.Pending)
+        Assert.Equal(Join("|||", "Dr Brown|||", "Maker A|||", "Syrup|3|30.00|1", "|||"), Grid(w.dg))
+    End Sub
+
+    <Fact>
     Public Sub CompanyWiseListsEachMakersSaleAndTransferLines()
         TestSupport.NewDatabase(SaleRows)
         Dim w = TestSupport.OpenReportWindow()
