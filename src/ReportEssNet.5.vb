@@ -189,7 +189,7 @@ Partial Public Class ReportEssNet
             "Select * from (" & pack & vbCr & " UNION ALL " & vbCr & challan & "))" & vbCr & " UNION ALL " & vbCr & _
             "Select * from (" & salesreturn & vbCr & " UNION ALL " & vbCr & toutreturn & "))" & vbCr & " UNION ALL " & vbCr & _
             "Select * from (" & packreturn & vbCr & " UNION ALL " & vbCr & processing & "))" & vbCr & " UNION ALL " & vbCr & _
-            "Select * from (" & processingIn & " )) group by Type1,pno1 order by pno1 "
+            "Select * from (" & processingIn & " )) group by Type1,pno1 order by pno1,Type1 "
         Else
             sqlstring = "Select Type1,pno1, sum(temp) as temp2 from (" & _
             "Select * from " & _
@@ -212,7 +212,7 @@ Partial Public Class ReportEssNet
             "Select * from (" & replaceout & vbCr & " UNION ALL " & vbCr & release & "))" & vbCr & " UNION ALL " & vbCr & _
             "Select * from (" & pack & vbCr & " UNION ALL " & vbCr & challan & "))" & vbCr & " UNION ALL " & vbCr & _
             "Select * from (" & salesreturn & vbCr & " UNION ALL " & vbCr & toutreturn & "))" & vbCr & " UNION ALL " & vbCr & _
-            "Select * from (" & packreturn & " ))  group by Type1,pno1 order by pno1 "
+            "Select * from (" & packreturn & " ))  group by Type1,pno1 order by pno1,Type1 "
         End If
         mytemp200 = Nothing
         mytemp200 = New DataTable
