@@ -573,7 +573,7 @@ Partial Public Class ReportEssNet
 
             If vcntprodnm <> prodchkop Then
                 If prodchkop <> "" Then
-                    drProd = dt_MainChk.Select("Product='" & pr & "'")
+                    drProd = dt_MainChk.Select("Product='" & Replace(pr & "", "'", "''") & "'")
                     If drProd.Length > 0 Then
                         colmn = vcnt4
                     End If
@@ -679,7 +679,7 @@ Partial Public Class ReportEssNet
                 End If
                 rchk = Val(dt_Main.Rows(vcnt4).Item("Pno1"))
                 dt_Main.Rows(vcnt4).Item("BALANCE") = Format(Val(total), "########0.0#")
-                drProd = dt_MainChk.Select("Product='" & pr & "'")
+                drProd = dt_MainChk.Select("Product='" & Replace(pr & "", "'", "''") & "'")
                 If drProd.Length > 1 Then
                     colmn = Val(drProd.Length) + colmn + 1
                     dtr = dt_Main.NewRow
