@@ -339,12 +339,12 @@ jump1:
         dr = dtMain.NewRow()
         dtMain.Rows.Add(dr)
 
-        ' The final group's subtotal is written with a "G Total" label.
+        ' The final group's subtotal is written with a "Total" label in bold, like the others.
         If mystk2 > 1 Then
             dr = dtMain.NewRow()
             dtMain.Rows.Add(dr)
-            dr(1) = "G Total : " & Val(mystk2)
-            arr.Add(CStr(dtMain.Rows.Count - 1).ToString & ":" & 1 & ":Y")
+            dr(1) = "Total : " & Val(mystk2)
+            arr.Add(CStr(dtMain.Rows.Count - 1).ToString & ":" & 1 & ":B")
         End If
         dr = dtMain.NewRow()
         dtMain.Rows.Add(dr)
