@@ -57,7 +57,7 @@ Partial Public Class ReportEssNet
         myform.Show()
 
         JK_ShowProgressbar("List Of Scheme", "Preparing...", myform, 0, 0, "")
-        If JK_ReSetProgressbar("List Of Scheme", "Preparing...", 0, 0, "", -1) Then Exit Sub
+        If JK_ReSetProgressbar("List Of Scheme", "Preparing...", 0, 0, "", -1) Then ocn1.Close() : Exit Sub
 
         ad.SelectCommand = New OleDbCommand("select product.pname as PRODUCTNAME,party.pname as COMPANYNAME,stock.batchno as BATCHNO,stock.scheme as SCHEME from (stock inner join product on stock.pno1=product.pno1) left join party on product.company=party.pcode where Val(stock.scheme & '') > 0 order by product.pname,stock.batchno", ocn1)
         ad.Fill(ds)
@@ -69,7 +69,7 @@ Partial Public Class ReportEssNet
         dtMain.Columns.Add(New DataColumn("BATCH NO", GetType(String)))
         dtMain.Columns.Add(New DataColumn("SCHEME", GetType(String)))
         For i = 0 To ds.Rows.Count - 1
-            If JK_ReSetProgressbar("List Of Scheme", "Preparing...", 0, 0, "", -1) Then Exit Sub
+            If JK_ReSetProgressbar("List Of Scheme", "Preparing...", 0, 0, "", -1) Then ocn1.Close() : Exit Sub
             nr = dtMain.NewRow
             dtMain.Rows.Add(nr)
             nr(0) = ds.Rows(i).Item("PRODUCTNAME")

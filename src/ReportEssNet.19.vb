@@ -70,6 +70,7 @@ Partial Public Class ReportEssNet
 
 
         If JK_ReSetProgressbar("Regular Customer Report (Party Wise)", "Preparing...", 0, 0, "", -1) Then
+            cnMain.Close()
             Return
         End If
         sSql1 = " SELECT RegularCust.Sno, RegularCust.Sdate, Doctor.Pname AS RefBy, " & _
@@ -87,6 +88,7 @@ Partial Public Class ReportEssNet
         adpMain.SelectCommand = New OleDb.OleDbCommand(sSql1, cnMain)
 
         adpMain.Fill(dt1)
+        cnMain.Close()
 
         cntRows = dt1.Rows.Count()
 

@@ -222,6 +222,7 @@ Partial Public Class ReportEssNet
             ' With no As clause on the function, the Double total reaches the caller as Object.
             ReturnOpeningStock = tempqty
         End If
+        con.Close()
     End Function
 
 

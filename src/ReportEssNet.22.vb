@@ -142,8 +142,8 @@ Partial Public Class ReportEssNet
         JK_LoadCusparty("BY MIN/MAX,BY DAILY WANTING, BY SALES,BY SHORT STOCK,BY STOCK MIN QTY ", 1, "Select", 1000, 1, 1, con, 0, "NO OF LINES", "", "|SL|PRODUCT/SUPPLIER WISE,GROUP BY BEST SUPPLIER,GROUP BY COMPANY", 1, "Select", 1000, 1, 1, con, "INCLUDE CURR QTY,SPACE AFTER PRODUCT,ADD REMARKS", 1, "Select", 1000, 1, 1, con, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", "Please Select By Sales And Group Wise ")
         ' Closing the dialog, or an empty criteria list, ends the method before the grid is set up
         ' or any query runs.
-        If SK_FrmCusparty.JK_Close = True Then Exit Sub
-        If SK_FrmCusparty.DataGridView1.RowCount = 0 Then Exit Sub
+        If SK_FrmCusparty.JK_Close = True Then con.Close() : Exit Sub
+        If SK_FrmCusparty.DataGridView1.RowCount = 0 Then con.Close() : Exit Sub
         If SK_FrmCusparty.DataGridView1.Rows(0).Cells(0).Value = True Then
             ChkOrdGRec = 1
         Else
@@ -283,7 +283,7 @@ Partial Public Class ReportEssNet
         ' Any True result from JK_ReSetProgressbar ends the method at that point; rows already
         ' added stay in the bound table.
         JK_ShowProgressbar("Purchase Order Report", "Preparing...", myform, 0, 0, "")
-        If JK_ReSetProgressbar("Purchase Order Report", "Preparing...", 0, 0, "", True) = True Then Exit Sub
+        If JK_ReSetProgressbar("Purchase Order Report", "Preparing...", 0, 0, "", True) = True Then con.Close() : Exit Sub
         ' Each ticked criterion adds its own And-group, and the groups are joined with Or, so a
         ' product qualifies when any one group holds. Jet evaluates And before Or, so "A And B Or
         ' C And D" reads as (A And B) Or (C And D). A new criterion must keep all of its
@@ -347,7 +347,7 @@ Partial Public Class ReportEssNet
                 PurOrdWantingStr = PurOrdWantingStr & " Or (iif((" & LastPurchase & ")<>Null,(" & LastPurchase & "),0) > (0)) And (iif((" & LastPurchaseInterState & ")<>Null,(" & LastPurchaseInterState & "),0) > (0)) And (iif(Sum(Stock.Quantity)<>null,Sum(Stock.Quantity),0)) < (" & Val(CMINQTY) & ") And (IIf(Sum(Stock.Quantity) <> Null, Sum(Stock.Quantity), 0)) > (0)"
             End If
         End If
-        If JK_ReSetProgressbar("Purchase Order Report", "Preparing...", 0, 0, "", True) = True Then Exit Sub
+        If JK_ReSetProgressbar("Purchase Order Report", "Preparing...", 0, 0, "", True) = True Then con.Close() : Exit Sub
         ' The best-supplier figure is the discount off MRP as a percentage: (mrp - Netrate) / mrp
         ' * 100. With mrp 100 and Netrate 80 it is 20. Lines with mrp of 0 or below are kept out,
         ' so the division never uses a zero mrp. The supplier name is the party on a purchase line
@@ -421,7 +421,7 @@ Partial Public Class ReportEssNet
             If dtPurOD.Rows.Count > 0 Then
                 BlnkCnt = 0
                 For K = 0 To dtPurOD.Rows.Count - 1
-                    If JK_ReSetProgressbar("Purchase Order Report", "Preparing...", 0, 0, "", True) = True Then Exit Sub
+                    If JK_ReSetProgressbar("Purchase Order Report", "Preparing...", 0, 0, "", True) = True Then con.Close() : Exit Sub
                     ReqQty = 0
                     If Val(UsedSalesDayRange) = 2 Then
                         ' Under supplier grouping, a row with no Spl2 is grouped under "BLANK
@@ -676,7 +676,7 @@ Partial Public Class ReportEssNet
                     ' other value: product and both lists on one line, split like layout 2 when
                     ' longer than 80 characters.
                     If Val(NoOfItm) = 4 Then
-                        If JK_ReSetProgressbar("Purchase Order Report", "Preparing...", 0, 0, "", True) = True Then Exit Sub
+                        If JK_ReSetProgressbar("Purchase Order Report", "Preparing...", 0, 0, "", True) = True Then con.Close() : Exit Sub
                         If IncludeAdd1 = 1 Then
                             If Val(UsedSalesDayRange) = 3 Then
                                 S1 = RPNm & " (" & Val(ReqQty) & ") (" & Val(CurQty) & ")"
@@ -735,7 +735,7 @@ Partial Public Class ReportEssNet
                             dtRow = dtMain.NewRow
                             dtMain.Rows.Add(dtRow)
                         End If
-                        If JK_ReSetProgressbar("Purchase Order Report", "Preparing...", 0, 0, "", True) = True Then Exit Sub
+                        If JK_ReSetProgressbar("Purchase Order Report", "Preparing...", 0, 0, "", True) = True Then con.Close() : Exit Sub
                         If S <> "" Then
                             S = "[" & S & "]"
                             ' Supplier lists wrap the same way but break after "," or "]". Their
@@ -810,7 +810,7 @@ Partial Public Class ReportEssNet
                         dtMain.Rows.Add(dtRow)
                     Else
                         If Val(NoOfItm) = 3 Then
-                            If JK_ReSetProgressbar("Purchase Order Report", "Preparing...", 0, 0, "", True) = True Then Exit Sub
+                            If JK_ReSetProgressbar("Purchase Order Report", "Preparing...", 0, 0, "", True) = True Then con.Close() : Exit Sub
                             If IncludeAdd1 = 1 Then
                                 If Val(UsedSalesDayRange) = 3 Then
                                     S1 = RPNm & " (" & Val(ReqQty) & ") (" & Val(CurQty) & ")"
@@ -931,7 +931,7 @@ Partial Public Class ReportEssNet
                             End If
                         Else
                             If Val(NoOfItm) = 2 Then
-                                If JK_ReSetProgressbar("Purchase Order Report", "Preparing...", 0, 0, "", True) = True Then Exit Sub
+                                If JK_ReSetProgressbar("Purchase Order Report", "Preparing...", 0, 0, "", True) = True Then con.Close() : Exit Sub
                                 If IncludeAdd1 = 1 Then
                                     If Val(UsedSalesDayRange) = 3 Then
                                         S1 = RPNm & " (" & Val(ReqQty) & ") (" & Val(CurQty) & ")"
@@ -1017,7 +1017,7 @@ Partial Public Class ReportEssNet
                                 End If
                             Else
                                 If Val(UsedSalesDayRange) = 3 Then
-                                    If JK_ReSetProgressbar("Purchase Order Report", "Preparing...", 0, 0, "", True) = True Then Exit Sub
+                                    If JK_ReSetProgressbar("Purchase Order Report", "Preparing...", 0, 0, "", True) = True Then con.Close() : Exit Sub
                                     If Val(IncludeAdd3) = 1 Then
                                         If IncludeAdd1 = 1 Then
                                             S1 = RPNm & " (" & Val(ReqQty) & ") (" & Val(CurQty) & ") [" & ChkOrdGRemrks & "] [" & S & "] [" & BSlr & "]"
@@ -1117,7 +1117,7 @@ Partial Public Class ReportEssNet
                                         dtMain.Rows.Add(dtRow)
                                     End If
                                 Else
-                                    If JK_ReSetProgressbar("Purchase Order Report", "Preparing...", 0, 0, "", True) = True Then Exit Sub
+                                    If JK_ReSetProgressbar("Purchase Order Report", "Preparing...", 0, 0, "", True) = True Then con.Close() : Exit Sub
                                     If Val(IncludeAdd3) = 1 Then
                                         If IncludeAdd1 = 1 Then
                                             S1 = RPNm & " [" & dtPurOD.Rows(K).Item("Company") & "]" & " (" & Val(ReqQty) & ")" & " (" & Val(CurQty) & ")" & " [" & ChkOrdGRemrks & "]" & " [" & S & "]" & " [" & BSlr & "]"
@@ -1224,6 +1224,7 @@ Partial Public Class ReportEssNet
             End If
         End If
         JK_CloseProgressbar()
+        con.Close()
         ' A trailing blank row when remarks are included.
         If Val(IncludeAdd3) = 1 Then
             dtRow = dtMain.NewRow

@@ -62,7 +62,7 @@ Partial Public Class ReportEssNet
         myform.text = "Stock Report All Loose Qty"
         myform.show()
         JK_ShowProgressbar("Stock Report All Loose Qty", "Preparing...", myform, 0, 0, "")
-        If JK_ReSetProgressbar("Stock Report All Loose Qty", "Preparing...", 0, 0, "", -1) Then Exit Sub
+        If JK_ReSetProgressbar("Stock Report All Loose Qty", "Preparing...", 0, 0, "", -1) Then cn.Close() : Exit Sub
 
         da.SelectCommand = New OleDb.OleDbCommand("SELECT product.pno1 As Pno1,product.pname As Product,Ltrim(rtrim(Str(product.pack1))) + ' X ' + ltrim(Rtrim(Str(product.pack2))) As Packing,product.pack2 As Pack2,party.pname As Company,Sum(Stock.Quantity) As CurQty FROM (product LEFT JOIN party ON product.company = party.pcode) INNER JOIN Stock On Product.Pno1 = Stock.Pno1 GROUP BY product.pno1,product.pname,product.pack1,product.pack2,party.pname HAVING Sum(Stock.Quantity) <> 0 ORDER BY party.pname,product.pname", cn)
         da.Fill(dt)
@@ -76,7 +76,7 @@ Partial Public Class ReportEssNet
         dtMain.Columns.Add(New DataColumn("LOOSE QTY", GetType(String)))
         dr = dtMain.NewRow : dtMain.Rows.Add(dr)
         For i As Integer = 0 To dt.Rows.Count - 1
-            If JK_ReSetProgressbar("Stock Report All Loose Qty", "Preparing...", 0, 0, "", -1) Then Exit Sub
+            If JK_ReSetProgressbar("Stock Report All Loose Qty", "Preparing...", 0, 0, "", -1) Then cn.Close() : Exit Sub
             If i = 0 OrElse dt.Rows(i)("Company").ToString <> prevComp Then
                 dr = dtMain.NewRow : dtMain.Rows.Add(dr)
                 dr(1) = dt.Rows(i)("Company").ToString

@@ -112,6 +112,7 @@ Partial Public Class ReportEssNet
         ' A True result ends the report before any query runs. The same check repeats for each
         ' product.
         If JK_ReSetProgressbar("Short List-Company Wise", "Preparing...", 0, 0, "", -1) = True Then
+            cn.Close()
             Exit Sub
         End If
 
@@ -175,6 +176,7 @@ Partial Public Class ReportEssNet
 
 
             If JK_ReSetProgressbar("Short List-Company Wise", "Preparing...", 0, 0, "", -1) = True Then
+                cn.Close()
                 Exit Sub
             End If
             tot = 0
@@ -190,6 +192,7 @@ Partial Public Class ReportEssNet
             End If
 
             If JK_ReSetProgressbar("Short List-Company Wise", "Preparing...", 0, 0, "", -1) = True Then
+                cn.Close()
                 Exit Sub
             End If
 

@@ -60,6 +60,7 @@ Partial Public Class ReportEssNet
             Call JK_LoadCusparty(dg_SqlQuery, 0, dg_sqloption, dg_sqlColWidth, dg_ColAlign, 1, cn, 1, "", "", "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", RptTitle)
             ' If the selection form reports it was closed, the report is abandoned.
             If SK_FrmCusparty.JK_Close Then
+                cn.Close()
                 Exit Sub
             End If
 
@@ -85,7 +86,7 @@ Partial Public Class ReportEssNet
 
 
             ' An empty doctor list gives no report.
-            If SK_FrmCusparty.DataGridView1.RowCount = 0 Then Exit Sub
+            If SK_FrmCusparty.DataGridView1.RowCount = 0 Then cn.Close() : Exit Sub
             strDoctorcode = ""
             Dim docNames As New ArrayList
             For i = 0 To SK_FrmCusparty.DataGridView1.Rows.Count - 1
@@ -111,7 +112,7 @@ Partial Public Class ReportEssNet
             myform.Show()
             Call JK_ShowProgressbar("Doctor Wise Regular Customer Detail", "Preparing...", myform, 0, 0, "")
 
-            If JK_ReSetProgressbar("Doctor Wise Regular Customer Detail", "Preparing...", 0, 0, "", -1) Then Exit Sub
+            If JK_ReSetProgressbar("Doctor Wise Regular Customer Detail", "Preparing...", 0, 0, "", -1) Then cn.Close() : Exit Sub
             ' With nothing ticked, every doctor is reported, including customers whose doctor is
             ' missing from the LEFT JOIN. The filtered query drops those rows because a null Pname
             ' fails the In test.

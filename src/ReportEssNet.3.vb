@@ -66,6 +66,7 @@ Optional ByVal RptMenuPath As String = "" _
         Dim cancled As Boolean = False
         Call JK_ModCommonForAll.Sk_CallDateDialog(cancled)
         If cancled = True Then
+            CN.Close()
             Exit Function
         End If
         Dim SdateString, EdateString, bselection As String
@@ -144,8 +145,9 @@ Optional ByVal RptMenuPath As String = "" _
         bselection = "Select Product / Party / Company Wise"
         Call JK_ModCusparty.JK_LoadCusparty(SqlString, 0, Title, ColWidth, Hidden, 2, CN, 0, "", "SHOW BATCH SELECTION", SqlString1, 0, caption, ColWidth2, AddConstraintPackingAgency, 1, CN, SqlString3, 0, codecompany, ColWidth1, ShowPackAgency, 1, CN, "INCLUDE OP QTY IN [IN TOTAL]" _
                                            , 1, strpartyname, "3000", "1", 1, CN, "", 0, 0, 0, 0, 0, 0, 0, "", bselection)
-        If SK_FrmCusparty.JK_Close = True Then Exit Function
+        If SK_FrmCusparty.JK_Close = True Then CN.Close() : Exit Function
         If SK_FrmCusparty.DataGridView1.Rows.Count = 0 Then
+            CN.Close()
             Exit Function
         End If
 
@@ -163,6 +165,7 @@ Optional ByVal RptMenuPath As String = "" _
 
         cntBill = 0
         If SK_FrmCusparty.DataGridView1.Rows.Count = 0 Then
+            CN.Close()
             Exit Function
 
         Else
@@ -184,6 +187,7 @@ Optional ByVal RptMenuPath As String = "" _
         End If
         If strpartyname = "" Then
             MsgBox("Sorry, No Product Selected!....Exiting")
+            CN.Close()
             Exit Function
         End If
 
@@ -193,6 +197,7 @@ Optional ByVal RptMenuPath As String = "" _
         tmp2 = ""
         cntBill = 0
         If SK_FrmCusparty.DataGridView2.Rows.Count = 0 Then
+            CN.Close()
             Exit Function
 
         Else
@@ -222,6 +227,7 @@ Optional ByVal RptMenuPath As String = "" _
         End If
 
         If strpartyname = "" Then
+            CN.Close()
             Exit Function
         End If
         'code for partcode 
@@ -257,8 +263,9 @@ Optional ByVal RptMenuPath As String = "" _
 
                 Call JK_ModCusparty.JK_LoadCusparty(SqlString, 0, Title, ColWidth, Hidden, 1, CN, 1, "", "", "", 0, "",
                                              "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", bselection)
-                If SK_FrmCusparty.JK_Close = True Then Exit Function
+                If SK_FrmCusparty.JK_Close = True Then CN.Close() : Exit Function
                 If SK_FrmCusparty.DataGridView1.Rows.Count = 0 Then
+                    CN.Close()
                     Exit Function
                 End If
 
@@ -295,8 +302,9 @@ Optional ByVal RptMenuPath As String = "" _
                 bselection = "Select Batch Wise Report"
                 Call JK_ModCusparty.JK_LoadCusparty(SqlString, 0, Title, ColWidth, Hidden, 1, CN, 0, "", "", "", 0, "",
                                              "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", bselection)
-                If SK_FrmCusparty.JK_Close = True Then Exit Function
+                If SK_FrmCusparty.JK_Close = True Then CN.Close() : Exit Function
                 If SK_FrmCusparty.DataGridView1.Rows.Count = 0 Then
+                    CN.Close()
                     Exit Function
                 End If
 
@@ -329,10 +337,11 @@ Optional ByVal RptMenuPath As String = "" _
 
                 Call JK_ModCusparty.JK_LoadCusparty(SqlString, 0, Title, ColWidth, Hidden, 1, CN, 1, "", "", "", 0, "",
                                              "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", bselection)
-                If SK_FrmCusparty.JK_Close = True Then Exit Function
+                If SK_FrmCusparty.JK_Close = True Then CN.Close() : Exit Function
 
                 strpartyname = ""
                 If SK_FrmCusparty.DataGridView1.Rows.Count = 0 Then
+                    CN.Close()
                     Exit Function
                 Else
                     For i = 0 To (SK_FrmCusparty.DataGridView1.Rows.Count - 1)
@@ -353,6 +362,7 @@ Optional ByVal RptMenuPath As String = "" _
             If strpartyname = "" Then
                 MsgBox("Please Select Product !", MsgBoxStyle.Information)
                 SK_FrmCusparty.Close()
+                CN.Close()
                 Exit Function
             End If
         End If

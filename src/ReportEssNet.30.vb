@@ -36,6 +36,7 @@ Partial Public Class ReportEssNet
         Call JK_LoadCusparty(tbl1, 1, fld, tbl2, mynull, 1, cn, 0, "", "", "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", custitle)
 
         If SK_FrmCusparty.JK_Close = True Then
+            cn.Close()
             Exit Sub
         End If
         ' Grid rows 0, 1 and 2 are read as the sale, transfer-out and pack choices, in that order.
@@ -59,11 +60,13 @@ Partial Public Class ReportEssNet
 
         ' With no type ticked there is nothing to exclude, so the form is never shown.
         If chk1 = 0 And chk2 = 0 And chk3 = 0 Then
+            cn.Close()
             Exit Sub
         End If
 
         JK_ShowProgressbar("NONE TRANSACTED PARTY REPORT ", "Preparing...", myform, 0, 0, "")
         If JK_ReSetProgressbar("NONE TRANSACTED PARTY REPORT", "Preparing...", 0, 0, "", -1) Then
+            cn.Close()
             Exit Sub
 
         End If
@@ -111,6 +114,7 @@ Partial Public Class ReportEssNet
             Next I
         End If
         If JK_ReSetProgressbar("NONE TRANSACTED PARTY REPORT", "Preparing...", 0, 0, "", -1) Then
+            cn.Close()
             Exit Sub
         End If
 

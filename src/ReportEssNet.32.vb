@@ -49,7 +49,7 @@ Partial Public Class ReportEssNet
 
         'doctor
         JK_LoadCusparty("|SL|NEW,OLD", 1, "Select Type", "200,50", "1", 1, conntemp, 0, "", "SHOW MEDICINE OR DIAGNOSIS DETAIL", "SELECT pname,sno from doctor order by pname", 0, "Select Doctor,Code", "200,50", "1,1", 1, conntemp, "SELECT DISTINCT prescriptionDiagnosisDetail.diagnosisName FROM prescriptionDiagnosisDetail ORDER BY diagnosisName", 0, "SELECT DIAGNOSIS", "200", "1", 1, conntemp, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", "Select Invoice Type And Doctor Wise Report")
-        If SK_FrmCusparty.JK_Close = True Then Exit Sub
+        If SK_FrmCusparty.JK_Close = True Then conntemp.Close() : Exit Sub
 
         Dim CTstr As Integer
         ' Row 0 of the type list is NEW and row 1 is OLD. CTstr 1 means new only, 2 means old only
@@ -68,7 +68,7 @@ Partial Public Class ReportEssNet
 
         End If
         ' There is nothing to report when the doctor list is empty.
-        If SK_FrmCusparty.DataGridView2.RowCount = 0 Then Exit Sub
+        If SK_FrmCusparty.DataGridView2.RowCount = 0 Then conntemp.Close() : Exit Sub
         Dim ch, tempstr2 As String
         'Doc No
         For i = 0 To SK_FrmCusparty.DataGridView2.Rows.Count - 1
@@ -191,7 +191,7 @@ Partial Public Class ReportEssNet
         dtMain.Columns.Add(New Data.DataColumn("Date", GetType(System.String)))
 
         ' With no rows, the method shows the message and leaves before the progress bar opens.
-        If Dt0.Rows.Count > 0 Then k = k + 1 Else MsgBox("No Record Found ! ", MsgBoxStyle.Information) : Exit Sub
+        If Dt0.Rows.Count > 0 Then k = k + 1 Else MsgBox("No Record Found ! ", MsgBoxStyle.Information) : conntemp.Close() : Exit Sub
         JK_ShowProgressbar("Doctor Wise Prescription Report ", "Preparing...", myform, 0, 0, "")
         Dim AJ1 As Integer = 0
         Dim p As Integer

@@ -63,6 +63,7 @@ Partial Public Class ReportEssNet
 
 
         If SK_FrmCusparty.JK_Close = True Then
+            con1.Close()
             Exit Sub
         End If
 
@@ -82,6 +83,7 @@ Partial Public Class ReportEssNet
         Dim cnt As Integer
         Dim mstr As String = ""
         If SK_FrmCusparty.DataGridView2.RowCount = 0 Then
+            con1.Close()
             Exit Sub
         End If
 
@@ -213,7 +215,7 @@ Partial Public Class ReportEssNet
         dtMain.Rows.Add(dr)
         Dim diff As Double = 0
         For i1 As Integer = 0 To Dt_Det1.Rows.Count - 1
-            If JK_ReSetProgressbar("Breakage / Expired / Purchase Return", "Preparing...", 0, 0, "", -1) Then Exit Sub
+            If JK_ReSetProgressbar("Breakage / Expired / Purchase Return", "Preparing...", 0, 0, "", -1) Then con1.Close() : Exit Sub
             dr = dtMain.NewRow
             'Fill the Data Table
 
@@ -315,7 +317,7 @@ Partial Public Class ReportEssNet
 
 
             If op = 2 Then
-                If JK_ReSetProgressbar("Breakage / Expired / Purchase Return", "Preparing...", 0, 0, "", -1) Then Exit Sub
+                If JK_ReSetProgressbar("Breakage / Expired / Purchase Return", "Preparing...", 0, 0, "", -1) Then con1.Close() : Exit Sub
                 utilstr1 = "select sum(PurReturnDetail.quantity+PurReturnDetail.quantityfree) as m4ss1,sum(PurReturnDetail.amount) as m4ss2 from  (PurReturnDetail left join purchase on PurReturnDetail.creditno=purchase.sno)  where purchase.sdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and purchase.pcode in (" & mstr & ") and PurReturnDetail.pno1=" & pno.ToString.Trim & " and PurReturnDetail.status = 'B'"
                 adp.SelectCommand = New OleDb.OleDbCommand(utilstr1, con1)
                 adp.Fill(Dt_Par3)
@@ -332,7 +334,7 @@ Partial Public Class ReportEssNet
 
             'transfer in
             If op = 2 Then
-                If JK_ReSetProgressbar("Breakage / Expired / Purchase Return", "Preparing...", 0, 0, "", -1) Then Exit Sub
+                If JK_ReSetProgressbar("Breakage / Expired / Purchase Return", "Preparing...", 0, 0, "", -1) Then con1.Close() : Exit Sub
                 utilstr1 = "select sum(TinReturnDetail.quantity+TinReturnDetail.quantityfree) as m4ss1,sum(TinReturnDetail.amount) as m4ss2 from  (TinReturnDetail left join transferin on TinReturnDetail.creditno=transferin.sno) where transferin.sdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and transferin.pcode in (" & mstr & ") and TinReturnDetail.pno1 = " & pno.ToString.Trim & " and TinReturnDetail.status = 'B'"
                 adp.SelectCommand = New OleDb.OleDbCommand(utilstr1, con1)
                 adp.Fill(Dt_Par7)
@@ -392,7 +394,7 @@ Partial Public Class ReportEssNet
 
             'PurchaseRet - EXP
             If op = 2 Then
-                If JK_ReSetProgressbar("Breakage / Expired / Purchase Return", "Preparing...", 0, 0, "", -1) Then Exit Sub
+                If JK_ReSetProgressbar("Breakage / Expired / Purchase Return", "Preparing...", 0, 0, "", -1) Then con1.Close() : Exit Sub
                 utilstr1 = "select sum(PurReturnDetail.quantity+PurReturnDetail.quantityfree) as m4ss1,sum(PurReturnDetail.amount) as m4ss2 from  (PurReturnDetail left join purchase on PurReturnDetail.creditno=purchase.sno)  where purchase.sdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and purchase.pcode in (" & mstr & ") and PurReturnDetail.pno1=" & LTrim(Str(pno)) & " and PurReturnDetail.status = 'E'"
                 adp.SelectCommand = New OleDb.OleDbCommand(utilstr1, con1)
                 adp.Fill(Dt_Par5)
@@ -409,7 +411,7 @@ Partial Public Class ReportEssNet
 
             'transfer in - EXP
             If op = 3 Then
-                If JK_ReSetProgressbar("Breakage / Expired / Purchase Return", "Preparing...", 0, 0, "", -1) Then Exit Sub
+                If JK_ReSetProgressbar("Breakage / Expired / Purchase Return", "Preparing...", 0, 0, "", -1) Then con1.Close() : Exit Sub
                 utilstr1 = "select sum(TinReturnDetail.quantity+TinReturnDetail.quantityfree) as m4ss1,sum(TinReturnDetail.amount) as m4ss2 from  (TinReturnDetail left join transferin on TinReturnDetail.creditno=transferin.sno) where transferin.sdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and transferin.pcode in (" & mstr & ") and TinReturnDetail.pno1 = " & pno.ToString.Trim & " and TinReturnDetail.status = 'E'"
                 adp.SelectCommand = New OleDb.OleDbCommand(utilstr1, con1)
                 adp.Fill(Dt_Par5)
@@ -466,7 +468,7 @@ Partial Public Class ReportEssNet
 
             'PurchaseRet - SRET
             If op = 2 Then
-                If JK_ReSetProgressbar("Breakage / Expired / Purchase Return", "Preparing...", 0, 0, "", -1) Then Exit Sub
+                If JK_ReSetProgressbar("Breakage / Expired / Purchase Return", "Preparing...", 0, 0, "", -1) Then con1.Close() : Exit Sub
                 utilstr1 = "select sum(PurReturnDetail.quantity+PurReturnDetail.quantityfree) as m4ss1,sum(PurReturnDetail.amount) as m4ss2 from  (PurReturnDetail left join purchase on PurReturnDetail.creditno=purchase.sno)  where purchase.sdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and purchase.pcode in (" & mstr & ") and PurReturnDetail.pno1=" & pno.ToString.Trim & " and PurReturnDetail.status = 'F'"
                 adp.SelectCommand = New OleDb.OleDbCommand(utilstr1, con1)
                 adp.Fill(dt_Det2)
@@ -484,7 +486,7 @@ Partial Public Class ReportEssNet
 
             'transfer in - SRET
             If op = 3 Then
-                If JK_ReSetProgressbar("Breakage / Expired / Purchase Return", "Preparing...", 0, 0, "", -1) Then Exit Sub
+                If JK_ReSetProgressbar("Breakage / Expired / Purchase Return", "Preparing...", 0, 0, "", -1) Then con1.Close() : Exit Sub
                 utilstr1 = "select sum(TinReturnDetail.quantity+TinReturnDetail.quantityfree) as m4ss1,sum(TinReturnDetail.amount) as m4ss2 from  (TinReturnDetail left join transferin on TinReturnDetail.creditno=transferin.sno) where transferin.sdate between # " & P_Dt1 & " # and  # " & P_Dt2 & "# and transferin.pcode in (" & mstr & ") and TinReturnDetail.pno1 = " & pno.ToString.Trim & " and TinReturnDetail.status = 'F'"
                 adp.SelectCommand = New OleDb.OleDbCommand(utilstr1, con1)
                 adp.Fill(Dt_Par7)
@@ -660,6 +662,7 @@ Partial Public Class ReportEssNet
         dt_par9.Dispose()
         SK_FrmCusparty.Close()
         JK_CloseProgressbar()
+        con1.Close()
     End Sub
 
 End Class

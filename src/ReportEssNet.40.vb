@@ -77,7 +77,7 @@ Partial Public Class ReportEssNet
         Dim sSql As String
 
         JK_LoadCusparty("SELECT pname,pcode from party where accounttype=2 order by pname", 0, "COMPANY ,CODE", "4000,1000", "1,1", 1, cn, 0, "", "", "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", "Company Wise Selection")
-        If SK_FrmCusparty.JK_Close = True Then Exit Sub
+        If SK_FrmCusparty.JK_Close = True Then cn.Close() : Exit Sub
         For i As Integer = 0 To SK_FrmCusparty.DataGridView1.RowCount - 1
             If SK_FrmCusparty.DataGridView1.Rows(i).Cells(0).Value = True Then
                 If compList = "" Then
@@ -93,7 +93,7 @@ Partial Public Class ReportEssNet
         myform.text = "Listing Product Detail"
         myform.show()
         JK_ShowProgressbar("Listing Product Detail", "Preparing...", myform, 0, 0, "")
-        If JK_ReSetProgressbar("Listing Product Detail", "Preparing...", 0, 0, "", -1) Then Exit Sub
+        If JK_ReSetProgressbar("Listing Product Detail", "Preparing...", 0, 0, "", -1) Then cn.Close() : Exit Sub
 
         sSql = "SELECT product.pno1 As Pno1,product.pname As Product,Ltrim(Rtrim(Str(product.pack1))) + ' X ' + Ltrim(Rtrim(Str(product.pack2))) As Packing,unit.subhead1 As Unit,product.groupname As Groupname,product.mfg As Mfg,product.Mrp As Mrp,product.Minimum As MinQty,product.Maximum As MaxQty,product.PURCHASETAX As Ptax,product.ScheduleH As SchH,party.pname As Company FROM (product LEFT JOIN party ON product.company = party.pcode) LEFT JOIN unit ON product.unit = unit.unitno"
         If compList <> "" Then sSql = sSql & " Where product.company In (" & AddCodeListParameters(cmd, compList) & ")"
@@ -109,7 +109,7 @@ Partial Public Class ReportEssNet
         Next
         dr = dtMain.NewRow : dtMain.Rows.Add(dr)
         For i As Integer = 0 To dt.Rows.Count - 1
-            If JK_ReSetProgressbar("Listing Product Detail", "Preparing...", 0, 0, "", -1) Then Exit Sub
+            If JK_ReSetProgressbar("Listing Product Detail", "Preparing...", 0, 0, "", -1) Then cn.Close() : Exit Sub
             If i = 0 OrElse dt.Rows(i)("Company").ToString <> prevComp Then
                 dr = dtMain.NewRow : dtMain.Rows.Add(dr)
                 dr(1) = dt.Rows(i)("Company").ToString

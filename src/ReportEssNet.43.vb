@@ -25,7 +25,7 @@ Partial Public Class ReportEssNet
         Dim Canceled As Boolean = False
         Sk_CallDateDialog(Canceled)
         ' On cancel the function returns Nothing and the history stack is left unchanged.
-        If Canceled = True Then Exit Function
+        If Canceled = True Then cnetWholeSale1.Close() : Exit Function
         P_Dt1 = Format(cdt1, "yyyy/MM/dd")
         P_Dt2 = Format(cdt2, "yyyy/MM/dd")
         ' DispStack is passed ByVal, so the new depth reaches the caller only through key "1" of

@@ -44,7 +44,7 @@ Partial Public Class ReportEssNet
             PartyColWidth = "3500"
             SelCaption = "Invoice Type Party Wise Selection"
             JK_LoadCusparty(TypeList, 1, TypeCaption, TypeColWidth, TypeFlag, 2, con, 0, "", "", PartySql, 0, PartyCaption, PartyColWidth, PartyFlag, 1, con, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", SelCaption)
-            If SK_FrmCusparty.JK_Close Then Exit Sub
+            If SK_FrmCusparty.JK_Close Then con.Close() : Exit Sub
 
             ' Row 0 is read as PURCHASE and row 1 as TRANSFERIN, following the order in TypeList.
             ' Ticking both, or neither, gives Chk = 3, which uses both sources.
@@ -120,7 +120,7 @@ Partial Public Class ReportEssNet
                 For vRow = 0 To dt.Rows.Count - 1
 
                     ' A True result leaves the method here, before the grid is bound.
-                    If JK_ReSetProgressbar("Company Wise Supplier List", "Preparing...") = True Then Exit Sub
+                    If JK_ReSetProgressbar("Company Wise Supplier List", "Preparing...") = True Then con.Close() : Exit Sub
 
                     SupplierNMT = dt.Rows(vRow)("Supplier")
                     ' Rows arrive sorted by Supplier, then Company. A change of supplier writes

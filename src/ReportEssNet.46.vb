@@ -71,6 +71,7 @@ Partial Public Class ReportEssNet
 
         ' If the dialog was closed, the method stops before any query runs.
         If SK_FrmCusparty.JK_Close Then
+            ocon.Close()
             Exit Sub
         End If
 
@@ -100,6 +101,7 @@ Partial Public Class ReportEssNet
         dtMain.Columns.Add(New DataColumn("TAX", GetType(String)))
 
         If SK_FrmCusparty.DataGridView2.RowCount = 0 Then
+            ocon.Close()
             Exit Sub
         End If
 
@@ -184,6 +186,7 @@ Partial Public Class ReportEssNet
                 ' When JK_ReSetProgressbar returns True, the method stops here and the grid is not
                 ' bound.
                 If JK_ReSetProgressbar("Company Wise Supplier List", "Preparing...", 0, 0, "", -1) Then
+                    ocon.Close()
                     Exit Sub
                 End If
 

@@ -57,7 +57,7 @@ Partial Public Class ReportEssNet
         xPcode = "Invoice Type Party Wise Selection"
         Call JK_LoadCusparty(mcon, 0, vitel, vpcent, vAData, 1, dbconobj, 0, "No. of Best Supplier", "", vbColun, 1, vbcap, vbcolsz, vbcoln, 1, dbconobj, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", xPcode)
         ' Closing the selection form ends the report before any output is built.
-        If SK_FrmCusparty.JK_Close = True Then Exit Sub
+        If SK_FrmCusparty.JK_Close = True Then dbconobj.Close() : Exit Sub
 
 
 
@@ -80,7 +80,7 @@ Partial Public Class ReportEssNet
         dtMain.Columns.Add(New DataColumn("LOT QTY", GetType(String)))
 
         ' With no source-type rows there is nothing to choose from, so nothing is shown.
-        If SK_FrmCusparty.DataGridView2.RowCount = 0 Then Exit Sub
+        If SK_FrmCusparty.DataGridView2.RowCount = 0 Then dbconobj.Close() : Exit Sub
 
         Dim MOrder As Double
         Dim MOrow As Integer
@@ -223,7 +223,7 @@ Partial Public Class ReportEssNet
                     msup = "" : msup1 = ""
                 End If
                 ' When this returns True, the report stops right away and the grid is never bound.
-                If JK_ReSetProgressbar("Supplier Wise Purchase Net Detail", "Preparing...") = True Then Exit Sub
+                If JK_ReSetProgressbar("Supplier Wise Purchase Net Detail", "Preparing...") = True Then dbconobj.Close() : Exit Sub
                 mcom2 = dtCust1.Rows(mRow).Item("Company")
 
                 mpro1 = dtCust1.Rows(mRow).Item("Product")
@@ -385,8 +385,8 @@ labl2:
             End If
         Next
 
-        ' The connection and the selection form are released only on this path. An early Exit Sub
-        ' above skips these steps.
+        ' The selection form is released only on this path. An early Exit Sub above closes the
+        ' connection but skips the other steps.
         dtCust1.Dispose()
         dbconobj.Close()
         SK_FrmCusparty.Close()

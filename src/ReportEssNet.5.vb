@@ -111,6 +111,7 @@ Partial Public Class ReportEssNet
         If yearto < Yearfrom Then
             myoprsd = mytemp2000.Copy
             MR_ReturnOpeningStock = tempcheck
+            Cn.Close()
             Exit Function
         End If
         If Gname = "" Then
@@ -295,6 +296,7 @@ Partial Public Class ReportEssNet
             dbtemp20.Dispose()
         End If
         MR_ReturnOpeningStock = tempcheck
+        Cn.Close()
     End Function
 
 End Class

@@ -32,6 +32,7 @@ Partial Public Class ReportEssNet
         JK_ShowProgressbar("Sale Purchase Percentage ", "Preparing...", myform, 0, 0, "")
         Dim totjk As Double
         If JK_ReSetProgressbar("Sale Purchase Percentage ", "Preparing...", 0, 0, "", -1) Then
+            pmsconn.Close()
             Exit Sub
         End If
         Dim salepur As Integer
@@ -142,6 +143,7 @@ Partial Public Class ReportEssNet
             col = col + 1
         Next
         If JK_ReSetProgressbar("Sale Purchase Percentage ", "Preparing...", 0, 0, "", -1) Then
+            pmsconn.Close()
             Exit Sub
         End If
         dr = dtmain.NewRow

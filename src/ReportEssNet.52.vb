@@ -61,6 +61,7 @@ Partial Public Class ReportEssNet
 
         JK_ShowProgressbar("Ref By Report Party Wise ", "Preparing...", myform, 0, 0, "")
         If (JK_ReSetProgressbar("Ref By Report Party Wise ", "Preparing...", 0, 0, "", -1)) Then
+            objConnection.Close()
             Exit Sub
         End If
         Dim strsql1 As String = String.Empty

@@ -111,7 +111,7 @@ UseReportDateUniv As Object, cddt1 As Date, cddt2 As Date, ByVal DispStack As Ob
         Dim s_Cond() As String = {"Commissiondetail.Pno1 = ?", "Commissiondetail.Company = ?", "Commissiondetail.Gno = ?", "Commissiondetail.Company = 0 And Commissiondetail.Pno1 = 0 And Commissiondetail.Gno Is Null"}
 
         JK_LoadCusparty("Select PNAME,SNO From Doctor ORDER BY PNAME", 0, "DOCTOR NAME, D NO", "3000,1000", "1,1", 1, pmsConnection, 0, "", "", "Select Distinct Party.Pname As Party,PARTY.PCODE From Sale INNER JOIN Party On Sale.Pcode = Party.Pcode UNION Select Distinct Party.Pname As Party,PARTY.PCODE From Transferout INNER JOIN Party On Transferout.Pcode = Party.Pcode Order By Party", 0, "PARTY NAME, PCODE", "3000,1000", "1,1", 1, pmsConnection, "|SL|SALE,TRANSFEROUT", 1, "SELECT INVOICE TYPE", "2000", "1", 1, pmsConnection, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", "Invoice Type Doctor Or Party Wise Selection")
-        If SK_FrmCusparty.JK_Close = True Then Exit Sub
+        If SK_FrmCusparty.JK_Close = True Then pmsConnection.Close() : Exit Sub
         If SK_FrmCusparty.DataGridView3.Rows(0).Cells(0).Value = True Then
             i_Prog = IIf(SK_FrmCusparty.DataGridView3.Rows(1).Cells(0).Value = True, 3, 1)
         Else
@@ -129,7 +129,7 @@ UseReportDateUniv As Object, cddt1 As Date, cddt2 As Date, ByVal DispStack As Ob
         myform.text = "Doctor Wise Sales Commission(Product)"
         myform.show()
         JK_ShowProgressbar("Doctor Sales Commission", "Preparing...", myform, 0, 0, "")
-        If JK_ReSetProgressbar("Doctor Sales Commission", "Preparing...", 0, 0, "", -1) Then Exit Sub
+        If JK_ReSetProgressbar("Doctor Sales Commission", "Preparing...", 0, 0, "", -1) Then pmsConnection.Close() : Exit Sub
 
         For Each s_Tbl As String In New String() {"Sale", "Transferout"}
             If (s_Tbl = "Sale" And i_Prog = 2) Or (s_Tbl = "Transferout" And i_Prog = 1) Then Continue For
@@ -154,7 +154,7 @@ UseReportDateUniv As Object, cddt1 As Date, cddt2 As Date, ByVal DispStack As Ob
         dtMain.Columns.Add(New DataColumn("COMMISSION", GetType(String)))
         dtMain.Rows.Add(dtMain.NewRow)
         For i_Row As Integer = 0 To dt.Rows.Count - 1
-            If JK_ReSetProgressbar("Doctor Sales Commission", "Preparing...", 0, 0, "", -1) Then Exit Sub
+            If JK_ReSetProgressbar("Doctor Sales Commission", "Preparing...", 0, 0, "", -1) Then pmsConnection.Close() : Exit Sub
             d_Qty = Val(dt.Rows(i_Row)("Qty").ToString)
             d_Amt = Val(dt.Rows(i_Row)("Amount").ToString)
             sar_ComPer = 0

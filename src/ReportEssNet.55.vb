@@ -120,6 +120,7 @@ Partial Public Class ReportEssNet
 
         JK_LoadCusparty(sar_SelectFld1, 1, s_Item, s_Sno, s_Col, 1, pmsConnection, 0, "", "", scs_SelectFld1, 1, scs_Item, scs_sno, scs_Col, 2, pmsConnection, s1_SelectFld1, 1, s1_Item, s1_sno, s1_Col, 1, pmsConnection, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", s_RepTitle)
         If SK_FrmCusparty.JK_Close Then
+            pmsConnection.Close()
             Exit Sub
         End If
         If SK_FrmCusparty.DataGridView2.Rows(0).Cells(0).Value = True Then
@@ -225,6 +226,7 @@ Partial Public Class ReportEssNet
             s_RepTitle = "Invoice Type Selection"
             JK_LoadCusparty(sar_SelectFld1, 0, s_Item, s_Sno, s_Col, 1, pmsConnection, 0, "", "", scs_SelectFld1, 0, scs_Item, scs_sno, scs_Col, 1, pmsConnection, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", s_RepTitle)
             If SK_FrmCusparty.JK_Close Then
+                pmsConnection.Close()
                 Exit Sub
             End If
 
@@ -330,7 +332,7 @@ Partial Public Class ReportEssNet
                 JK_ShowProgressbar("Doctor Sales Commission", "Preparing...", myform, 0, 0, "")
                 i_DtRow = 0
                 For ar_GrpCol = 0 To dt_Head.Rows.Count - 1
-                    If JK_ReSetProgressbar("Doctor Sales Commission ", "Preparing...", 0, 0, "", -1) Then Exit Sub
+                    If JK_ReSetProgressbar("Doctor Sales Commission ", "Preparing...", 0, 0, "", -1) Then pmsConnection.Close() : Exit Sub
 
                     If Not IsDBNull(dt_Head.Rows(ar_GrpCol)("Company")) Then
                         dtMain.Columns.Add(New DataColumn(dt_Head.Rows(ar_GrpCol)("Company") & "(AMT)", GetType(System.String)))
@@ -386,7 +388,7 @@ Partial Public Class ReportEssNet
                 dr_Main = dtMain.NewRow
                 dtMain.Rows.Add(dr_Main)
                 For i_DtRow = 0 To SK_FrmCusparty.DataGridView1.RowCount - 1
-                    If JK_ReSetProgressbar("Doctor Sales Commission ", "Preparing...", 0, 0, "", -1) Then Exit Sub
+                    If JK_ReSetProgressbar("Doctor Sales Commission ", "Preparing...", 0, 0, "", -1) Then pmsConnection.Close() : Exit Sub
 
                     If i_Flag = 0 Or SK_FrmCusparty.DataGridView1.Rows(i_DtRow).Cells(0).Value = True Then
 
@@ -441,7 +443,7 @@ Partial Public Class ReportEssNet
                             i_DocRow = 5
                             i_DocFlag = 0
                             For i_Inv = 0 To dt_LastCol.Rows.Count - 1
-                                If JK_ReSetProgressbar("Doctor Sales Commission ", "Preparing...", 0, 0, "", -1) Then Exit Sub
+                                If JK_ReSetProgressbar("Doctor Sales Commission ", "Preparing...", 0, 0, "", -1) Then pmsConnection.Close() : Exit Sub
                                 s_Comp = 0
                                 d_TAmt = 0
                                 d_PAmt = 0
@@ -724,7 +726,7 @@ Partial Public Class ReportEssNet
 
                 '-----------Common---------
                 For i_DtRow = 0 To SK_FrmCusparty.DataGridView1.RowCount - 1
-                    If JK_ReSetProgressbar("Doctor Sales Commison ", "Preparing...", 0, 0, "", -1) Then Exit Sub
+                    If JK_ReSetProgressbar("Doctor Sales Commison ", "Preparing...", 0, 0, "", -1) Then pmsConnection.Close() : Exit Sub
                     If i_Flag = 0 Or SK_FrmCusparty.DataGridView1.Rows(i_DtRow).Cells(0).Value = True Then
                         i_DocFlag = 5
                         i_InvCnt = 0
@@ -777,7 +779,7 @@ Partial Public Class ReportEssNet
                             i_RowIdx = 0
 
                             For i_Loop = 0 To dt_LastCol.Rows.Count - 1
-                                If JK_ReSetProgressbar("Doctor Sales Commison ", "Preparing...", 0, 0, "", -1) Then Exit Sub
+                                If JK_ReSetProgressbar("Doctor Sales Commison ", "Preparing...", 0, 0, "", -1) Then pmsConnection.Close() : Exit Sub
                                 s_Comp = 0
                                 d_TAmt = 0
                                 d_PAmt = 0
@@ -1020,6 +1022,7 @@ Partial Public Class ReportEssNet
             Next
         End If
         JK_CloseProgressbar()
+        pmsConnection.Close()
     End Sub
 
     Private Sub AddDoctorCommListParameters(ByVal cmd As OleDb.OleDbCommand, ByVal values As System.Collections.ArrayList, ByVal times As Integer)

@@ -90,7 +90,7 @@ Partial Public Class ReportEssNet
         myform.text = "Short List-Current"
         myform.show()
         JK_ShowProgressbar("Short List-Current", "Preparing...", myform, 0, 0, "")
-        If JK_ReSetProgressbar("Short List-Current", "Preparing...", 0, 0, "", -1) = True Then Exit Sub
+        If JK_ReSetProgressbar("Short List-Current", "Preparing...", 0, 0, "", -1) = True Then cn.Close() : Exit Sub
 
         selectstr = "select saledetail.pno1 from saledetail inner join sale on saledetail.invno=sale.invno " &
                 "where invdate between # " & cddt1 & "# and # " & cddt2 & "#  " &
@@ -116,7 +116,7 @@ Partial Public Class ReportEssNet
 
         dr = dtMain.NewRow : dtMain.Rows.Add(dr)
         For i As Integer = 0 To t1.Rows.Count - 1
-            If JK_ReSetProgressbar("Short List-Current", "Preparing...", 0, 0, "", -1) = True Then Exit Sub
+            If JK_ReSetProgressbar("Short List-Current", "Preparing...", 0, 0, "", -1) = True Then cn.Close() : Exit Sub
             mno = CLng(t1.Rows(i)("pno1"))
             If ReturnOpeningStock(mno, cdt2, constring, "", "") > 0 Then Continue For
 

@@ -61,6 +61,7 @@ Partial Public Class ReportEssNet
         sOk = JK_LoadCusparty(tProd, 1, "", "3000", "1", 1, cnt, 1, "", "Selection of Batch", sqlstring, 0, "SELECT PRODUCT,CODE", "4000,1000", "1,1", 1, cnt, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", MsgTitle)
         ' When JK_Close is True the method returns before dtMain is built or the form is shown.
         If SK_FrmCusparty.JK_Close = True Then
+            cnt.Close()
             Exit Sub
         End If
 
@@ -118,6 +119,7 @@ Partial Public Class ReportEssNet
             sOk = JK_LoadCusparty(tProd, 0, "SELECT BATCH", "3000", "1", 1, cnt, 0, "", "", "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", MsgTitle)
             ' Closing the batch selection likewise ends the method with nothing shown.
             If SK_FrmCusparty.JK_Close = True Then
+                cnt.Close()
                 Exit Sub
             End If
             For i As Integer = 0 To SK_FrmCusparty.DataGridView1.Rows.Count - 1
@@ -258,6 +260,7 @@ Partial Public Class ReportEssNet
             ReDim strDB(I1)
             For I1 = LBound(strDB) To UBound(strDB)
                 If JK_ReSetProgressbar("Product Analysis Report", "Preparing...", 0, 0, "", -1) = True Then
+                    cnt.Close()
                     Exit Sub
                 End If
                 If dt.Rows(I1)(0) = False Then
@@ -474,6 +477,7 @@ Partial Public Class ReportEssNet
         dtMain.Rows.Add(row)
 
         dt.Dispose()
+        cnt.Close()
 
         ' The selection form stays open until this point because its grids are still read above.
         ' Closing it earlier would empty those reads.

@@ -103,7 +103,7 @@ Partial Public Class ReportEssNet
         JK_LoadCusparty(Param0str1, 1, Param1, Param2, Param3, 1, cn, 0, "", "", Param4, 0, Param5, Param6, Param7, 1, cn, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", Pparam)
 
         ' Closing the dialog ends the report before the form is shown.
-        If SK_FrmCusparty.JK_Close = True Then Exit Sub
+        If SK_FrmCusparty.JK_Close = True Then cn.Close() : Exit Sub
         ' PrFlag drives every later choice: 1 uses only the Purchase tables, 2 only Transferin, 3
         ' both. Row 0 alone gives 1, row 1 alone gives 2, both or neither give 3.
         If SK_FrmCusparty.DataGridView1.Rows(0).Cells(0).Value = True Then
@@ -232,7 +232,7 @@ Partial Public Class ReportEssNet
             For I1 = 0 To dt.Rows.Count - 1
                 ' Returns as soon as the progress bar reports a cancel. The grid is then left
                 ' without the new data.
-                If JK_ReSetProgressbar("Supplier Summary Report", "Preparing...") = True Then Exit Sub
+                If JK_ReSetProgressbar("Supplier Summary Report", "Preparing...") = True Then cn.Close() : Exit Sub
 
                 NOP = 0
                 ' Null fields read as 0, so a party with no activity in the range still converts
@@ -549,7 +549,7 @@ Partial Public Class ReportEssNet
                     Frstr = dt_A.Rows.Count
                     dt_A.Clear()
 
-                    If JK_ReSetProgressbar("Supplier Summary Report", "Preparing...") = True Then Exit Sub
+                    If JK_ReSetProgressbar("Supplier Summary Report", "Preparing...") = True Then cn.Close() : Exit Sub
 
                     If Val(Frstr) > 0 Then
                         dr = dtMain.NewRow
@@ -708,7 +708,7 @@ Partial Public Class ReportEssNet
 
                     If Val(Frstr) > 0 Then
                         For I4 = 0 To dt_A.Rows.Count - 1
-                            If JK_ReSetProgressbar("Supplier Summary Report", "Preparing...") = True Then Exit Sub
+                            If JK_ReSetProgressbar("Supplier Summary Report", "Preparing...") = True Then cn.Close() : Exit Sub
 
                             Param2 = dt_A.Rows(I4)("Product")
                             Mrp = Format(dt_A.Rows(I4)("Mrp"), "########0.00")

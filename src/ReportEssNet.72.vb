@@ -67,7 +67,7 @@ Partial Public Class ReportEssNet
         Dim gTot(5) As Double
 
         JK_LoadCusparty("Select PNAME,SNO From Doctor ORDER BY PNAME", 0, "DOCTOR NAME, D NO", "3000,1000", "1,1", 1, cn, 0, "", "", "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", "Doctor Wise Selection")
-        If SK_FrmCusparty.JK_Close = True Then Exit Sub
+        If SK_FrmCusparty.JK_Close = True Then cn.Close() : Exit Sub
         For i As Integer = 0 To SK_FrmCusparty.DataGridView1.RowCount - 1
             If SK_FrmCusparty.DataGridView1.Rows(i).Cells(0).Value = True Then
                 If strDoctorno = "" Then
@@ -83,7 +83,7 @@ Partial Public Class ReportEssNet
         myform.text = "Reff By Summary"
         myform.show()
         JK_ShowProgressbar("Reff By Summary", "Preparing...", myform, 0, 0, "")
-        If JK_ReSetProgressbar("Reff By Summary", "Preparing...", 0, 0, "", -1) = True Then Exit Sub
+        If JK_ReSetProgressbar("Reff By Summary", "Preparing...", 0, 0, "", -1) = True Then cn.Close() : Exit Sub
 
         For Each sTable As String In New String() {"Sale", "Transferout"}
             sWhere = ""
@@ -105,7 +105,7 @@ Partial Public Class ReportEssNet
         Next
         dtMain.Rows.Add(dtMain.NewRow)
         For i As Integer = 0 To dt.Rows.Count - 1
-            If JK_ReSetProgressbar("Reff By Summary", "Preparing...", 0, 0, "", -1) = True Then Exit Sub
+            If JK_ReSetProgressbar("Reff By Summary", "Preparing...", 0, 0, "", -1) = True Then cn.Close() : Exit Sub
             If i = 0 OrElse dt.Rows(i)("Doctor").ToString <> prevDoctor Then
                 dR = dtMain.NewRow
                 dtMain.Rows.Add(dR)

@@ -23,6 +23,7 @@ Partial Public Class ReportEssNet
         JK_Modprogress.JK_ShowProgressbar("Monthly Regular Customer Missing List ", "Preparing...", myform, 0, 0, "")
         ' The report is built only when the reset call returns False.
         If JK_Modprogress.JK_ReSetProgressbar("Monthly Regular Customer Missing List", "Preparing...", 0, 0, "", -1) Then
+            con.Close()
         Else
             ' The right joins keep every RegularCust row even without detail or product, and
             ' the left join to Sale keeps customers with no sale, giving a null LastSaleDate.

@@ -40,9 +40,9 @@ Partial Public Class ReportEssNet
         ' supplier rows only (Prtyp 0), otherwise each supplier is followed by its product list
         ' (Prtyp 5).
         JK_LoadCusparty("|SL|SUPPLIER LIST ONLY,WITH PRODUCT LIST", 1, "Select Type", "2000", "1", 2, cn, 0, "", "", "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", "Supplier List or Product List Selection")
-        If SK_FrmCusparty.JK_Close = True Then Exit Sub
+        If SK_FrmCusparty.JK_Close = True Then cn.Close() : Exit Sub
         ' An empty selection grid ends the report without touching the form.
-        If SK_FrmCusparty.DataGridView1.RowCount = 0 Then Exit Sub
+        If SK_FrmCusparty.DataGridView1.RowCount = 0 Then cn.Close() : Exit Sub
         If SK_FrmCusparty.DataGridView1.Rows(0).Cells(0).Value = True Then
             Prtyp = 0
             myform.lblGSTR.text = "List Of Product Suppliers "
@@ -78,7 +78,7 @@ Partial Public Class ReportEssNet
             Dim INRow As Integer
             For CurrentRow = 0 To ds.Rows.Count - 1
                 ' A True result leaves at once, before the progress bar is closed at the end.
-                If JK_ReSetProgressbar("List Of Product Suppliers", "Preparing...", 0, 0, "", -1) = True Then Exit Sub
+                If JK_ReSetProgressbar("List Of Product Suppliers", "Preparing...", 0, 0, "", -1) = True Then cn.Close() : Exit Sub
                 Prodrow = dtMain.NewRow
                 dtMain.Rows.Add(Prodrow)
                 If Not IsDBNull(Val(ds.Rows(CurrentRow).Item("Pcode"))) Then
@@ -248,6 +248,7 @@ Partial Public Class ReportEssNet
 
         JK_CloseProgressbar()
         dd = Nothing
+        cn.Close()
 
     End Sub
 
