@@ -634,11 +634,11 @@ Partial Public Class ReportEssNet
                         ' FinalNetRate is reused here for the supplier name; its SQL text is no
                         ' longer needed once the main query has run.
                         FinalNetRate = psp1.Rows(a).Item("BSpl")
-                        ' InStr tests for a substring of the list built so far. A name contained
-                        ' in an already listed name is therefore skipped, as are exact repeats.
+                        ' InStr tests for the whole name, between commas, in the list built so far,
+                        ' so only exact repeats are skipped.
                         ' BlnkCnt counts the names added, and the loop stops when it reaches 5; it
                         ' is reset only at a group change, not per product.
-                        If InStr(S, FinalNetRate) = 0 Then
+                        If InStr("," & S & ",", "," & FinalNetRate & ",") = 0 Then
                             BlnkCnt = BlnkCnt + 1
                             If S = "" Then
                                 S = psp1.Rows(a).Item("BSpl")
@@ -651,7 +651,7 @@ Partial Public Class ReportEssNet
                         End If
                     Next a
                     ' Master suppliers come from ProdSupplier, matched on either the product or
-                    ' its company. Names already in the best-supplier list, by the same substring
+                    ' its company. Names already in the best-supplier list, by the same whole-name
                     ' test, are left out.
                     MSupRec = "Select Distinct Party.Pname As MSpl From ProdSupplier INNER JOIN Party On Prodsupplier.Pcode = Party.Pcode Where Val(Prodsupplier.Pno1) = '" & Pno & "' Or Val(Prodsupplier.Company) = '" & CmpCode & "' Order By Party.Pname"
                     da.SelectCommand = New OleDbCommand(MSupRec, con)
@@ -660,7 +660,7 @@ Partial Public Class ReportEssNet
                     da.Fill(psp1)
                     For a = 0 To psp1.Rows.Count - 1
                         BSN = psp1.Rows(a).Item("MSpl").ToString
-                        If InStr(S, BSN) = 0 Then
+                        If InStr("," & S & ",", "," & BSN & ",") = 0 Then
                             itm3 = itm3 + 1
                             If BSlr = "" Then
                                 BSlr = psp1.Rows(a).Item("MSpl").ToString

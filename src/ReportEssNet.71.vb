@@ -405,9 +405,10 @@ Partial Public Class ReportEssNet
                         If dt_C.Rows(I3)("Pcode") = Val(I2) Then
                             If Val(SrNo1) > 0 And Val(SrNo1) < 5 Then
                                 ' StrDiff collects the products already seen for this supplier,
-                                ' including its position-0 hits. The InStr test lets each product
-                                ' count at most once across both the dt_C and dt_P passes.
-                                If InStr(StrDiff, SrNo2) = 0 Then NopAry(SrNo1) = Val(NopAry(SrNo1)) + 1
+                                ' including its position-0 hits. The InStr test, on whole codes
+                                ' between commas, lets each product count at most once across both
+                                ' the dt_C and dt_P passes.
+                                If InStr(StrDiff & ",", "," & SrNo2 & ",") = 0 Then NopAry(SrNo1) = Val(NopAry(SrNo1)) + 1
                             End If
                             If Val(SrNo1) < 5 Then StrDiff = StrDiff & "," & SrNo2
                         End If
@@ -429,7 +430,7 @@ Partial Public Class ReportEssNet
                         SrNo3 = dt_P.Rows(I3)("Pno1")
                         If dt_P.Rows(I3)("Pcode") = Val(I2) Then
                             If Val(SrNo1) > 0 And Val(SrNo1) < 5 Then
-                                If InStr(StrDiff, SrNo2) = 0 Then NopAry(SrNo1) = Val(NopAry(SrNo1)) + 1
+                                If InStr(StrDiff & ",", "," & SrNo2 & ",") = 0 Then NopAry(SrNo1) = Val(NopAry(SrNo1)) + 1
                             End If
                             If Val(SrNo1) < 5 Then StrDiff = StrDiff & "," & SrNo2
                         End If
