@@ -172,6 +172,18 @@ Public Class ReffByReportTests
     End Sub
 
     <Fact>
+    Public Sub CompanyGroupWiseWithNeitherGroupingTickedHeadsEachGroupOnce()
+        TestSupport.NewDatabase(RegularRows)
+        Dim w = TestSupport.OpenReportWindow()
+        Dim answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection(Sub(f) TickOnly(f.DataGridView4))
+        w.CompanyGroupWiseToolStripMenuItem1.PerformClick()
+        Assert.Equal(0, answers.Pending)
+        Assert.Equal(Join(
+            "||||||", "Liquids||||||", "01/04/19 - 31/03/20|Syrup|1|10|Maker A|Beta|Dr Adams",
+            "Tabs||||||", "01/01/20 - 31/03/20|Cream|2|15|Maker B|Alpha|Dr Adams", "|Pill|30|30|Maker A|Alpha|Dr Adams", "20/01/20 - 20/02/20|Cream|5|20|Maker B|Gamma|Dr Brown", "||||||"), Grid(w.dg))
+    End Sub
+
+    <Fact>
     Public Sub CompanyGroupWiseWithDoctorGroupingHeadsEachDoctorsGroups()
         TestSupport.NewDatabase(RegularRows)
         Dim w = TestSupport.OpenReportWindow()
@@ -202,6 +214,20 @@ Public Class ReffByReportTests
             "Beta|||||", "01/04/19 - 31/03/20|Syrup|1|10|Liquids|Maker A", "|||||",
             "Dr Brown|||||", "Gamma|||||", "20/01/20 - 20/02/20|Cream|5|20|Tabs|Maker B", "|||||"), Grid(w.dg))
         Assert.Equal(New Integer() {228, 228, 228, 200, 200, 200, 200, 200}, seen)
+    End Sub
+
+    <Fact>
+    Public Sub ProductDetailShowsATickedDoctorWithAnApostropheInHisName()
+        TestSupport.NewDatabase(RegularRows.Concat({"INSERT INTO Doctor (sno, pname) VALUES (4,'Dr D''Souza')",
+            "INSERT INTO RegularCust VALUES (5,'2020-01-20 00:00:00',NULL,NULL,11,4,1,'')", "INSERT INTO RegularCustdetail VALUES (5,100,3,7)"}).ToArray())
+        Dim w = TestSupport.OpenReportWindow()
+        Dim answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection(
+            Sub(f) f.DataGridView1.Rows.Cast(Of DataGridViewRow)().ToList().ForEach(Sub(r) r.Cells(0).Value = {"Dr Brown", "Dr D'Souza"}.Contains(CStr(r.Cells(1).Value))))
+        w.ToolStripMenuItem1.PerformClick()
+        Assert.Equal(0, answers.Pending)
+        Assert.Equal(Join(
+            "|||||", "Dr Brown|||||", "Gamma|||||", "20/01/20 - 20/02/20|Cream|5|20|Tabs|Maker B", "|||||",
+            "Dr D'Souza|||||", "Beta|||||", "01/04/19 - 31/03/20|Pill|3|7|Tabs|Maker A", "|||||"), Grid(w.dg))
     End Sub
 
     <Fact>

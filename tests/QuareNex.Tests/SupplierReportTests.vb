@@ -123,6 +123,26 @@ Public Class SupplierReportTests
     End Sub
 
     <Fact>
+    Public Sub PurchaseNetSummaryShowsATickedCompanyWithAnApostropheInItsName()
+        TestSupport.NewDatabase(
+            "INSERT INTO party (pcode, pname) VALUES (1,'Alpha Dist'),(10,'Cipla'),(12,'Dr Reddy''s')",
+            "INSERT INTO product (pno1, pname, company) VALUES (100,'Para',10),(104,'Omez',12)",
+            "INSERT INTO purchase (sno, sdate, invno, type, pcode) VALUES ('P1','2020-01-05 00:00:00','A1','PB',1)",
+            "INSERT INTO purchasedetail (sno, pno1, netrate, mrp) VALUES ('P1',100,6,10),('P1',104,6,10)")
+        Dim w = TestSupport.OpenReportWindow()
+        Dim answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection(
+            Sub(f)
+                f.Text1.Text = "1"
+                DialogAnswers.TickRows(f.DataGridView1, "Dr Reddy's")
+            End Sub)
+        w.PurchaseNetSummaryToolStripMenuItem1.PerformClick()
+        Assert.Equal(0, answers.Pending)
+        Assert.Equal(3, w.dg.Rows.Count)
+        Assert.Equal(New String() {"Dr Reddy's", ""}, Cells(w.dg, 0))
+        Assert.Equal(New String() {"Omez", "Alpha Dist [10-6-40]"}, Cells(w.dg, 1))
+    End Sub
+
+    <Fact>
     Public Sub SupplierListWithProductListsEachSupplierWithTheProductsItBringsAndTheirMargins()
         TestSupport.NewDatabase(
             "INSERT INTO party (pcode, pname, address1, address2, city, phone1, phone2, bstno, supplier) VALUES " &
