@@ -177,4 +177,24 @@ Public Class RegularCustomerReportTests
             "||||||||||||", "||||||G Total : 1|2-5|||||", "||||||||||||"},
             Run(Function(w) w.ShedualH1RegisterToolStripMenuItem, June().Selection(Sub(f) Choose(f.DataGridView1, 1)).Selection()))
     End Sub
+
+    <Fact>
+    Public Sub ScheduleH1RegisterDefaultsToGroupWiseAndSubtotalsOnlyEachGroupsOwnLines()
+        TestSupport.NewDatabase(Base.Concat({
+            "INSERT INTO sale (invno, invdate, type, pcode, doctorno, address1, address2) VALUES ('S4','2020-06-28 00:00:00','SL',1,5,'Alpha','Pune')",
+            "INSERT INTO saledetail (invno, pno1, batchno, quantity, freequantity, repqty) VALUES ('S4',11,'B1',1,0,0)"}).ToArray())
+        ' Neither type ticked: group-wise, so Brufen (not Schedule H) is listed too.
+        Assert.Equal(New String() {
+            "||||||||||||",
+            "S1|02/06/20|Dr Rao||Alpha|Pune|Aspirin|2-5|B1|Bayer|05/2022|INV9|20/05/20",
+            "S2|25/06/20|Dr Shah||Alpha|Pune|Brufen|3-0|B2|Abbott|||",
+            "S4|28/06/20|Dr Rao||Alpha|Pune|Aspirin|1-0|B1|Bayer|05/2022|INV9|20/05/20",
+            "||||||||||||", "||||||G Total : 3|6-5|||||", "||||||||||||"},
+            Run(Function(w) w.ShedualH1RegisterToolStripMenuItem, June().Selection(Sub(f) Choose(f.DataGridView1, -1)).Selection()))
+        ' Grouped: Caps has one line, and Tabs' subtotal counts only its own two lines.
+        Dim grouped = Run(Function(w) w.ShedualH1RegisterToolStripMenuItem, June().Selection().Selection(Sub(f) f.Check1.Checked = True))
+        Assert.Equal("||||||Caps|||||||", grouped(2))
+        Assert.Equal("||||||Tabs|||||||", grouped(5))
+        Assert.Equal("||||||Total : 2|3-5||||||", grouped(8))
+    End Sub
 End Class

@@ -206,6 +206,24 @@ Public Class SupplierReportTests
     End Sub
 
     <Fact>
+    Public Sub PurchaseMarginComparisonListsOnlyTheTickedTransferInBillAndEachOtherSupplierByItsWholeName()
+        TestSupport.NewDatabase(
+            "INSERT INTO party (pcode, pname) VALUES (1,'Alpha Dist'),(2,'Cipla Ltd'),(3,'Cipla'),(4,'Delta Dist')",
+            "INSERT INTO product (pno1, pname, company, pack1, pack2) VALUES (100,'Para',10,10,1)",
+            "INSERT INTO purchase (sno, sdate, invno, type, pcode) VALUES ('P1','2020-01-05 00:00:00','A1','PB',1),('P2','2020-01-10 00:00:00','C1','PB',2),('P3','2020-01-12 00:00:00','C2','PB',3)",
+            "INSERT INTO purchasedetail (sno, pno1, qtybilled, qtyfree, purchaserate, netrate, mrp) VALUES ('P1',100,10,0,7,8,10),('P2',100,1,0,4,5,10),('P3',100,1,0,6,7,10)",
+            "INSERT INTO transferin (sno, sdate, invno, type, pcode) VALUES ('T1','2020-01-15 00:00:00','D1','TI',4)",
+            "INSERT INTO transferindetail (sno, pno1, qtybilled, qtyfree, purchaserate, netrate, mrp) VALUES ('T1',100,2,0,5,5.5,10)")
+        Dim w = TestSupport.OpenReportWindow()
+        Dim answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection(Sub(f) DialogAnswers.TickRows(f.DataGridView2, "T1"))
+        w.PurchaseMarginComparisonToolStripMenuItem.PerformClick()
+        Assert.Equal(0, answers.Pending)
+        Assert.Equal(New String() {"", "Delta Dist", "TIN-T1", ""}, Column(w.dg, 0))
+        Assert.Equal(New String() {"TIN-T1", "15/01/20", "Para", "10 X 1", "10.00", "2.0", "0.0", "5.00", "5.50", "11.00", "45.00", "9.00",
+                                   "Cipla Ltd[10-5-50.00]", "10.00", "10.00", "Cipla[10-7-30.00]", "14.00", "6.00"}, Cells(w.dg, 2))
+    End Sub
+
+    <Fact>
     Public Sub SalePurchasePercentGivesEachTickedPartysShareOfSalesAndEachTickedSuppliersShareOfPurchases()
         TestSupport.NewDatabase(
             "INSERT INTO district (districtno, districtname) VALUES (1,'North HQ')",
