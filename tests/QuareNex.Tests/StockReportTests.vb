@@ -127,7 +127,9 @@ Public Class StockReportTests
     <Fact>
     Public Sub StockLedgerRunsTheBalanceThroughEachMovementFiltersByPartyAndRunsWithOneParty()
         TestSupport.NewDatabase(LedgerRows.Concat({"INSERT INTO sale (invno,invdate,type,pcode) VALUES ('S4','2020-02-10 00:00:00','CA',20)",
-                                                   "INSERT INTO saledetail (invno,pno1,batchno,quantity,freequantity,repqty) VALUES ('S4',101,'Z3',1,0,0)"}).ToArray())
+                                                   "INSERT INTO saledetail (invno,pno1,batchno,quantity,freequantity,repqty) VALUES ('S4',101,'Z3',1,0,0)",
+                                                   "INSERT INTO pack VALUES (2,'2020-02-15 00:00:00',20,0,'',1,0)",
+                                                   "INSERT INTO packreturndetail VALUES (2,101,'Z3',2,0,50,100,'F','')"}).ToArray())
         Dim w = TestSupport.OpenReportWindow()
         Dim answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection(Sub(f) DialogAnswers.TickRows(f.DataGridView1, "Zincovit"))
         w.StockLedgerProductToolStripMenuItem.PerformClick()
@@ -163,6 +165,33 @@ Public Class StockReportTests
         Assert.Equal(0, answers.Pending)
         Assert.Equal("05/02/2020|PUR-3/INV13|Medico|Z3|7|0|0|7|0|0|0|0|40.00|41.0|280.00||||", Row(w.dg, 2))
         Assert.Equal({"SALE-S4", "40.0"}, {1, 13}.Select(Function(c) Cells(w.dg, 3)(c)).ToArray())
+
+        answers = New DialogAnswers().Dates("01/02/2020", "29/02/2020").Selection(Sub(f)
+                                                                                       DialogAnswers.TickRows(f.DataGridView1, "Zincovit")
+                                                                                       DialogAnswers.TickRows(f.DataGridView2, "Cash")
+                                                                                   End Sub)
+        w.StockLedgerProductToolStripMenuItem.PerformClick()
+        Assert.Equal(0, answers.Pending)
+        Assert.Equal("10/02/2020|SALE-S4|Cash|Z3|0|0|0|0|1|0|0|1||33.0|||||", Row(w.dg, 2))
+        Assert.Equal("||GTotal:||0|0|0|0|1|0|0|1|||||||", Row(w.dg, 4))
+    End Sub
+
+    <Fact>
+    Public Sub StockLedgerTotalsAProductWithAnApostropheInItsName()
+        TestSupport.NewDatabase(StockRows.Concat({
+            "INSERT INTO product VALUES (401,401,'Baby''s Oil',1,'OIL',1,1,1,'M',90,0,0,0,0)",
+            "INSERT INTO purchase (sno,sdate,invno,invdate,type,pcode,remarks) VALUES ('5','2020-01-05 00:00:00','INV15','2020-01-04 00:00:00','GST',10,'')",
+            "INSERT INTO purchasedetail (sno,pno1,batchno,qtybilled,qtyfree,qtyrepl,purchaserate,excise,godownname) VALUES ('5',401,'B1',6,0,0,40,0,'')",
+            "INSERT INTO replacein VALUES (1,'2020-01-18 00:00:00',10,'')",
+            "INSERT INTO replaceindetail VALUES (1,401,'B1',1,0,40,40,'F','')",
+            "INSERT INTO release VALUES (1,'2020-01-19 00:00:00',10,'')",
+            "INSERT INTO releasedetail VALUES (1,401,'B1',1,0,40,40,'')"}).ToArray())
+        Dim w = TestSupport.OpenReportWindow()
+        Dim answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection(Sub(f) DialogAnswers.TickRows(f.DataGridView1, "Baby's Oil"))
+        w.StockLedgerProductToolStripMenuItem.PerformClick()
+        Assert.Equal(0, answers.Pending)
+        Assert.Equal("||Baby's Oil|0|||||||||||||||", Row(w.dg, 1))
+        Assert.Equal("||Total:||8|0|0|8|0|0|0|0||8.0|||||", Row(w.dg, 5))
     End Sub
 
     <Fact>

@@ -48,6 +48,22 @@ Public Class SupplierReportTests
     End Sub
 
     <Fact>
+    Public Sub SupplierWiseProductListShowsAProductFoundInBothSourcesOnceWithNoBlankRowAfterIt()
+        TestSupport.NewDatabase(
+            "INSERT INTO party (pcode, pname) VALUES (1,'Alpha Dist'),(10,'Cipla')",
+            "INSERT INTO product (pno1, pname, company) VALUES (100,'Para',10),(102,'Amla',10)",
+            "INSERT INTO purchase (sno, sdate, type, pcode) VALUES ('P1','2020-01-05 00:00:00','PB',1)",
+            "INSERT INTO purchasedetail (sno, pno1, qtybilled) VALUES ('P1',102,10),('P1',100,5)",
+            "INSERT INTO transferin (sno, sdate, type, pcode) VALUES ('T1','2020-01-15 00:00:00','TI',1)",
+            "INSERT INTO transferindetail (sno, pno1, qtybilled) VALUES ('T1',102,3)")
+        Dim w = TestSupport.OpenReportWindow()
+        Dim answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection(Sub(f) DialogAnswers.TickRows(f.DataGridView1, "PURCHASE", "TRANSFERIN"))
+        w.SupplierWiseProductListToolStripMenuItem1.PerformClick()
+        Assert.Equal(0, answers.Pending)
+        Assert.Equal(New String() {"", "Alpha Dist", "Amla", "Para", ""}, Column(w.dg, 0))
+    End Sub
+
+    <Fact>
     Public Sub CompanyWiseSupplierListShowsTransfersOnlyWhenOnlyTransferInIsTicked()
         TestSupport.NewDatabase(
             "INSERT INTO party (pcode, pname) VALUES (1,'Alpha Dist'),(2,'Beta Dist'),(3,'Gamma Dist'),(10,'Cipla'),(11,'Sun Pharma')",
