@@ -11,8 +11,8 @@ Partial Public Class ReportEssNet
         On Error Resume Next
         pmsConnectionString = constring
 
-        Dim s_ As New OleDbConnection
-        pmsOpenConnection(s_)
+        Dim cn As New OleDbConnection
+        pmsOpenConnection(cn)
 
         Dim adp_ As New OleDbDataAdapter
         Dim cmh As New DataTable
@@ -39,15 +39,15 @@ Partial Public Class ReportEssNet
 
         optname = "Select Invoice Type Group Or Product Wise Report"
 
-        JK_LoadCusparty(strformat, 1, lbltext, strformatname, strformatwidth, 1, s_, 0, "", "SHOW GROUP WISE", cmd1, 0, txtlbl1, frmpos, frmwidth, 1, s_, cmd2, 0, txtlbl2, wfrmpos, wwidth, 1, s_, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", optname)
+        JK_LoadCusparty(strformat, 1, lbltext, strformatname, strformatwidth, 1, cn, 0, "", "SHOW GROUP WISE", cmd1, 0, txtlbl1, frmpos, frmwidth, 1, cn, cmd2, 0, txtlbl2, wfrmpos, wwidth, 1, cn, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", optname)
 
-        JK_LoadCusparty(strformat, 1, lbltext, strformatname, strformatwidth, 1, s_, 0, "", "SHOW GROUP WISE", cmd1, 0, txtlbl1, frmpos, frmwidth, 1, s_, cmd2, 0, txtlbl2, wfrmpos, wwidth, 1, s_, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", optname)
+        JK_LoadCusparty(strformat, 1, lbltext, strformatname, strformatwidth, 1, cn, 0, "", "SHOW GROUP WISE", cmd1, 0, txtlbl1, frmpos, frmwidth, 1, cn, cmd2, 0, txtlbl2, wfrmpos, wwidth, 1, cn, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", optname)
 
-        JK_LoadCusparty(strformat, 1, lbltext, strformatname, strformatwidth, 1, s_, 0, "", "SHOW GROUP WISE", cmd1, 0, txtlbl1, frmpos, frmwidth, 1, s_, cmd2, 0, txtlbl2, wfrmpos, wwidth, 1, s_, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", optname)
+        JK_LoadCusparty(strformat, 1, lbltext, strformatname, strformatwidth, 1, cn, 0, "", "SHOW GROUP WISE", cmd1, 0, txtlbl1, frmpos, frmwidth, 1, cn, cmd2, 0, txtlbl2, wfrmpos, wwidth, 1, cn, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", optname)
 
 
         If SK_FrmCusparty.JK_Close Then
-            s_.Close()
+            cn.Close()
             Exit Sub
         End If
         Dim billtype As Double
@@ -192,7 +192,7 @@ Partial Public Class ReportEssNet
 
         End If
 
-        adp_.SelectCommand = New OleDbCommand(cmd, s_)
+        adp_.SelectCommand = New OleDbCommand(cmd, cn)
         adp_.Fill(cmh)
 
         dtMain = Nothing
@@ -234,7 +234,7 @@ Partial Public Class ReportEssNet
             If JK_ReSetProgressbar("Product Wise Prescription Report", "Preparing...", 0, 0, "", -1) Then
                 SK_FrmCusparty.Close()
                 JK_CloseProgressbar()
-                s_.Close()
+                cn.Close()
                 Exit Sub
             End If
             If grpwise = 1 Then
@@ -316,7 +316,7 @@ Partial Public Class ReportEssNet
                     ") ORDER BY pdate DESC,psno DESC" & _
                     ")"
 
-            adp_.SelectCommand = New OleDbCommand(cmd, s_)
+            adp_.SelectCommand = New OleDbCommand(cmd, cn)
             cms.Clear()
             adp_.Fill(cms)
             If grpwise = 1 Then
@@ -426,7 +426,7 @@ Partial Public Class ReportEssNet
 
         cms.Dispose()
         cmh.Dispose()
-        s_.Close()
+        cn.Close()
 
     End Sub
 

@@ -18,10 +18,10 @@ Partial Public Class ReportEssNet
     Sub ar_DoctorSalePartyBillWise_200320(myform As Object, constring As String, ByVal P_Dt1 As String, ByVal P_Dt2 As String, ByVal cddt1 As Date, ByVal cddt2 As Date, ByVal dtMain As DataTable, ByVal LoginOperator As String, Optional RptMenuPath As String = "", Optional RptLegend As String = "", Optional letterformat As Integer = 0)
         On Error Resume Next
         Dim strSql As String
-        Dim lngslab1, lngslab2 As OleDbConnection
-        lngslab1 = New OleDbConnection
-        lngslab1.ConnectionString = constring
-        lngslab1.Open()
+        Dim cn As OleDbConnection
+        cn = New OleDbConnection
+        cn.ConnectionString = constring
+        cn.Open()
 
         Dim strKey As String
         Dim CompTotal As Double
@@ -98,10 +98,10 @@ Partial Public Class ReportEssNet
 
         Frm_Criteria = "Invoice Type Doctor Or Party Wise Selection"
 
-        JK_LoadCusparty(Doctor, 0, DoctorItemno, Doctorfldsizes, Doctorfldalign, 1, lngslab1, 0, "", "", Party, 0, Partyitemno, Partyfldsizes, Partyfldalign, 1, lngslab1, CatFld, 1, CatHead, CatSizes, CatAlign, 1, lngslab1, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", Frm_Criteria)
+        JK_LoadCusparty(Doctor, 0, DoctorItemno, Doctorfldsizes, Doctorfldalign, 1, cn, 0, "", "", Party, 0, Partyitemno, Partyfldsizes, Partyfldalign, 1, cn, CatFld, 1, CatHead, CatSizes, CatAlign, 1, cn, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", Frm_Criteria)
 
         If SK_FrmCusparty.JK_Close = True Then
-            lngslab1.Close()
+            cn.Close()
             Exit Sub
         End If
 
@@ -201,7 +201,7 @@ Partial Public Class ReportEssNet
 
         ' A True result ends the method at once. The grid is left unfilled and the selection
         ' form and progress bar stay open.
-        If JK_ReSetProgressbar("Reff By Report Bill Wise", "Preparing...", 0, 0, "", -1) = True Then lngslab1.Close() : Exit Sub
+        If JK_ReSetProgressbar("Reff By Report Bill Wise", "Preparing...", 0, 0, "", -1) = True Then cn.Close() : Exit Sub
 
         Dim SqlQry1 As String
         Dim SqlQry2 As String
@@ -233,7 +233,7 @@ Partial Public Class ReportEssNet
 
         ' The grouping loop only starts a new group when Doctor or Party changes from the
         ' previous row. It depends on this ORDER BY putting Doctor first and Party second.
-        DA.SelectCommand = New OleDbCommand(SqlFinalQry, lngslab1)
+        DA.SelectCommand = New OleDbCommand(SqlFinalQry, cn)
         DA.Fill(myTable)
 
         srNo = 0
@@ -246,7 +246,7 @@ Partial Public Class ReportEssNet
 
             For cnt = 0 To myTable.Rows.Count - 1
 
-                If JK_ReSetProgressbar("Reff By Report Bill Wise", "Preparing...", 0, 0, "", -1) = True Then lngslab1.Close() : Exit Sub
+                If JK_ReSetProgressbar("Reff By Report Bill Wise", "Preparing...", 0, 0, "", -1) = True Then cn.Close() : Exit Sub
 
                 strCondition = myTable.Rows(cnt).Item("Doctor")
 
@@ -451,7 +451,7 @@ Partial Public Class ReportEssNet
         ' Reached only when the progress bar was not cancelled. The selection form and
         ' progress bar close after the grid is filled.
         myTable.Dispose()
-        lngslab1.Close()
+        cn.Close()
         SK_FrmCusparty.Close()
         JK_CloseProgressbar()
 

@@ -8,8 +8,8 @@ Partial Public Class ReportEssNet
         pmsConnectionString = constring
 
         Dim P_Qry1, P_Qry2, P_Qry3, P_Qry4, P_Qry5, P_Qry6, P_Qry7, P_Qry8, P_Qry10, P_Qry11, P_Qry12, P_Qry13, ACaption, P_Qry9 As Object
-        Dim OleConstr As New OleDbConnection
-        pmsOpenConnection(OleConstr)
+        Dim cn As New OleDbConnection
+        pmsOpenConnection(cn)
         Dim mycurform As New ListDictionary
         Dim dg As New DataGrid
         myform.dg.Rows.Clear()
@@ -22,7 +22,7 @@ Partial Public Class ReportEssNet
         Dim CallDateDialog As Boolean = False
         Sk_CallDateDialog(CallDateDialog)
         ' When the date dialog sets the flag, the function returns Nothing and no report runs.
-        If CallDateDialog = True Then OleConstr.Close() : Exit Function
+        If CallDateDialog = True Then cn.Close() : Exit Function
 
         ' The yyyy/MM/dd strings are embedded between # marks as date literals in the list queries
         ' below.
@@ -48,10 +48,10 @@ Partial Public Class ReportEssNet
         P_Qry12 = "3000"
         P_Qry13 = "5000,1000"
         ACaption = "Select Invoice Type Party / Company / Doctor"
-        JK_LoadCusparty(P_Qry1, 1, P_Qry5, P_Qry12, P_Qry10, 1, OleConstr, 0, "", "", P_Qry2, 0, P_Qry6, P_Qry13, P_Qry11, 1, OleConstr, P_Qry3, 0, P_Qry7, P_Qry13, P_Qry11, 1, OleConstr, P_Qry4, 0, P_Qry8, P_Qry13, P_Qry11, 1, OleConstr, "", 0, 0, 0, 0, 0, 0, 0, "", ACaption)
+        JK_LoadCusparty(P_Qry1, 1, P_Qry5, P_Qry12, P_Qry10, 1, cn, 0, "", "", P_Qry2, 0, P_Qry6, P_Qry13, P_Qry11, 1, cn, P_Qry3, 0, P_Qry7, P_Qry13, P_Qry11, 1, cn, P_Qry4, 0, P_Qry8, P_Qry13, P_Qry11, 1, cn, "", 0, 0, 0, 0, 0, 0, 0, "", ACaption)
         ' If the picker was closed or returned no invoice-type rows, the function returns Nothing.
-        If SK_FrmCusparty.JK_Close = True Then OleConstr.Close() : Exit Function
-        If SK_FrmCusparty.DataGridView1.Rows.Count = 0 Then OleConstr.Close() : Exit Function
+        If SK_FrmCusparty.JK_Close = True Then cn.Close() : Exit Function
+        If SK_FrmCusparty.DataGridView1.Rows.Count = 0 Then cn.Close() : Exit Function
         ' Row 0 alone gives type 1 and row 1 alone gives type 2. Both ticked or neither ticked
         ' gives type 3.
         If SK_FrmCusparty.DataGridView1.Rows.Item(0).Cells(0).Value = True Then
@@ -75,7 +75,7 @@ Partial Public Class ReportEssNet
         PCnt = 0
         ' A party grid with only the BLANK row (code 0) ends the function. The party loops pass
         ' over the BLANK row wherever it sorts, so it never contributes a code.
-        If SK_FrmCusparty.DataGridView2.Rows.Count = 1 Then OleConstr.Close() : Exit Function
+        If SK_FrmCusparty.DataGridView2.Rows.Count = 1 Then cn.Close() : Exit Function
         For K2 = 0 To SK_FrmCusparty.DataGridView2.Rows.Count - 1
             If SK_FrmCusparty.DataGridView2.Rows.Item(K2).Cells(2).Value = 0 Then Continue For
             If SK_FrmCusparty.DataGridView2.Rows.Item(K2).Cells(0).Value = True Then
@@ -106,7 +106,7 @@ Partial Public Class ReportEssNet
         PCnt = 0
         CompCode = ""
         ' The company loops start at row 0 because the supplier query adds no BLANK row.
-        If SK_FrmCusparty.DataGridView3.RowCount = 0 Then OleConstr.Close() : Exit Function
+        If SK_FrmCusparty.DataGridView3.RowCount = 0 Then cn.Close() : Exit Function
         For K2 = 0 To SK_FrmCusparty.DataGridView3.Rows.Count - 1
             If SK_FrmCusparty.DataGridView3.Rows.Item(K2).Cells(0).Value = True Then
                 If CompCode = "" Then
@@ -178,7 +178,7 @@ Partial Public Class ReportEssNet
         ' Key "1" holds the stack depth and key "2" holds the record array.
         mycurform.Add("1", Dispstack)
         mycurform.Add("2", Disprecord)
-        OleConstr.Close()
+        cn.Close()
         Return mycurform
     End Function
 End Class

@@ -35,9 +35,9 @@ Partial Public Class ReportEssNet
         On Error Resume Next
         Dim MsgTitle
 
-        Dim cnt As New OleDbConnection
-        cnt.ConnectionString = constring
-        cnt.Open()
+        Dim cn As New OleDbConnection
+        cn.ConnectionString = constring
+        cn.Open()
 
         Dim iType As Integer
         Dim CompanyCount As Integer
@@ -58,10 +58,10 @@ Partial Public Class ReportEssNet
 
         sqlstring = "SELECT PNAME,pno1 from product order by pname"
         MsgTitle = "Select Invoice Type Report"
-        sOk = JK_LoadCusparty(tProd, 1, "", "3000", "1", 1, cnt, 1, "", "Selection of Batch", sqlstring, 0, "SELECT PRODUCT,CODE", "4000,1000", "1,1", 1, cnt, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", MsgTitle)
+        sOk = JK_LoadCusparty(tProd, 1, "", "3000", "1", 1, cn, 1, "", "Selection of Batch", sqlstring, 0, "SELECT PRODUCT,CODE", "4000,1000", "1,1", 1, cn, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", MsgTitle)
         ' When JK_Close is True the method returns before dtMain is built or the form is shown.
         If SK_FrmCusparty.JK_Close = True Then
-            cnt.Close()
+            cn.Close()
             Exit Sub
         End If
 
@@ -116,10 +116,10 @@ Partial Public Class ReportEssNet
             tHead = "2000"
             tAssets = "1"
             MsgTitle = "HQtr Wise Batch Wise Selection"
-            sOk = JK_LoadCusparty(tProd, 0, "SELECT BATCH", "3000", "1", 1, cnt, 0, "", "", "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", MsgTitle)
+            sOk = JK_LoadCusparty(tProd, 0, "SELECT BATCH", "3000", "1", 1, cn, 0, "", "", "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", MsgTitle)
             ' Closing the batch selection likewise ends the method with nothing shown.
             If SK_FrmCusparty.JK_Close = True Then
-                cnt.Close()
+                cn.Close()
                 Exit Sub
             End If
             For i As Integer = 0 To SK_FrmCusparty.DataGridView1.Rows.Count - 1
@@ -233,7 +233,7 @@ Partial Public Class ReportEssNet
 
         Dim da As New OleDbDataAdapter
         Dim dt As New DataTable
-        da.SelectCommand = New OleDbCommand(mSubQuery, cnt)
+        da.SelectCommand = New OleDbCommand(mSubQuery, cn)
         da.SelectCommand.Parameters.AddWithValue("?", cddt1)
         da.SelectCommand.Parameters.AddWithValue("?", cddt2)
         If InvType = 3 Then
@@ -245,7 +245,7 @@ Partial Public Class ReportEssNet
         Dim strSQL As String
 
         strSQL = "Select * From CompanyList"
-        da.SelectCommand = New OleDbCommand(strSQL, cnt)
+        da.SelectCommand = New OleDbCommand(strSQL, cn)
         Dim rowcount As Integer = 0
         Dim row As DataRow
 
@@ -260,7 +260,7 @@ Partial Public Class ReportEssNet
             ReDim strDB(I1)
             For I1 = LBound(strDB) To UBound(strDB)
                 If JK_ReSetProgressbar("Product Analysis Report", "Preparing...", 0, 0, "", -1) = True Then
-                    cnt.Close()
+                    cn.Close()
                     Exit Sub
                 End If
                 If dt.Rows(I1)(0) = False Then
@@ -365,7 +365,7 @@ Partial Public Class ReportEssNet
         If tmpProdCnt > 0 Then
             For K = LBound(dt.Rows(0)(0)) To UBound(dt.Rows(0)(0))
                 dt.Dispose()
-                cnt.Dispose()
+                cn.Dispose()
             Next K
         End If
         K = SK_FrmCusparty.DataGridView1.Rows.Count - 1
@@ -477,7 +477,7 @@ Partial Public Class ReportEssNet
         dtMain.Rows.Add(row)
 
         dt.Dispose()
-        cnt.Close()
+        cn.Close()
 
         ' The selection form stays open until this point because its grids are still read above.
         ' Closing it earlier would empty those reads.

@@ -18,8 +18,8 @@ Partial Public Class ReportEssNet
         ' a failed query or empty grid does not stop the function from reaching its return.
         On Error Resume Next
         pmsConnectionString = constring
-        Dim cmd As OleDb.OleDbConnection = New OleDb.OleDbConnection
-        pmsOpenConnection(cmd)
+        Dim cn As OleDb.OleDbConnection = New OleDb.OleDbConnection
+        pmsOpenConnection(cn)
         Dim listMain As ListDictionary = New ListDictionary
         Dim DG As New DataGrid
         myform.dg.Rows.Clear()
@@ -32,7 +32,7 @@ Partial Public Class ReportEssNet
         Dim cap, sp, sq, sr, ss, st, su, sv As String
         Dim choice As Integer = 1
         Sk_CallDateDialog(cancel)
-        If cancel = True Then cmd.Close() : Exit Function
+        If cancel = True Then cn.Close() : Exit Function
         ' The range comes from cdt1/cdt2 as set by the date dialog, not from cddt1/cddt2; those
         ' arguments are only passed through to the report routines.
         P_Dt1 = Format(cdt1, "yyyy/MM/dd")
@@ -43,9 +43,9 @@ Partial Public Class ReportEssNet
         st = "3600"
         ss = "1"
         sqlstr = "Please Select Either Party Wise Or Product Wise "
-        JK_LoadCusparty(sp, 1, cap, st, ss, 2, cmd, 0, "", "", "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", sqlstr)
+        JK_LoadCusparty(sp, 1, cap, st, ss, 2, cn, 0, "", "", "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", sqlstr)
         ' Closing the chooser exits early, so the caller gets Nothing instead of the dictionary.
-        If SK_FrmCusparty.JK_Close = True Then cmd.Close() : Exit Function
+        If SK_FrmCusparty.JK_Close = True Then cn.Close() : Exit Function
         ' Only the first row being ticked means party wise; any other state falls through to
         ' product wise.
         If SK_FrmCusparty.DataGridView1.Rows(0).Cells(0).Value = True Then
@@ -66,14 +66,14 @@ Partial Public Class ReportEssNet
             sq = "1"
             sqlstr = "Party / Refer By Selection"
 
-            JK_LoadCusparty(sp, 0, cap, st, ss, 1, cmd, 1, "", "", sv, 0, sr, su, sq, 1, cmd, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", sqlstr)
-            If SK_FrmCusparty.JK_Close = True Then cmd.Close() : Exit Function
+            JK_LoadCusparty(sp, 0, cap, st, ss, 1, cn, 1, "", "", sv, 0, sr, su, sq, 1, cn, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", sqlstr)
+            If SK_FrmCusparty.JK_Close = True Then cn.Close() : Exit Function
             Dim party As String = AS_GetItemFromGridCustomeDelimetion_060311(SK_FrmCusparty.DataGridView1, 2, ",")
             Dim refby As String = AS_GetItemFromGridCustomeDelimetion_060311(SK_FrmCusparty.DataGridView2, 2, ",")
             ' An empty result means nothing was ticked in that grid, so no report is recorded or
             ' run.
-            If party = "" Then cmd.Close() : Exit Function
-            If refby = "" Then cmd.Close() : Exit Function
+            If party = "" Then cn.Close() : Exit Function
+            If refby = "" Then cn.Close() : Exit Function
             SK_FrmCusparty.Close()
             ' DispStack arrives ByVal, so the caller only sees the new depth through key "1" of
             ' the returned dictionary. DispRecord must already have a row at this index.
@@ -92,10 +92,10 @@ Partial Public Class ReportEssNet
             st = "200,200"
             ss = "1"
             sqlstr = "Product Wise Selection"
-            JK_LoadCusparty(sp, 0, cap, st, ss, 1, cmd, 1, "", "", "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", sqlstr)
-            If SK_FrmCusparty.JK_Close = True Then cmd.Close() : Exit Function
+            JK_LoadCusparty(sp, 0, cap, st, ss, 1, cn, 1, "", "", "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", sqlstr)
+            If SK_FrmCusparty.JK_Close = True Then cn.Close() : Exit Function
             Dim product As String = AS_GetItemFromGridCustomeDelimetion_060311(SK_FrmCusparty.DataGridView1, 6, ",")
-            If product = "" Then cmd.Close() : Exit Function
+            If product = "" Then cn.Close() : Exit Function
             DispStack += 1
             DispRecord(DispStack, 0) = "Regular Customer Report [ Product Wise ]" & "|PMS|" & 5
             DispRecord(DispStack, 1) = myform
@@ -110,7 +110,7 @@ Partial Public Class ReportEssNet
         listMain.Clear()
         listMain.Add("1", DispStack)
         listMain.Add("2", DispRecord)
-        cmd.Close()
+        cn.Close()
         Return listMain
     End Function
 #End Region

@@ -15,9 +15,9 @@ Partial Public Class ReportEssNet
         ' blank rows rather than raising an error.
         On Error Resume Next
         Dim wTitle, wBlank, wIntg
-        Dim C_Bnk As New OleDb.OleDbConnection
-        C_Bnk.ConnectionString = constring
-        C_Bnk.Open()
+        Dim cn As New OleDb.OleDbConnection
+        cn.ConnectionString = constring
+        cn.Open()
 
         Dim dtAC As New DataTable
         Dim dbCMD As New OleDb.OleDbDataAdapter
@@ -59,10 +59,10 @@ Partial Public Class ReportEssNet
         partyWidths = "200"
         partyAlign = "1"
         wTitle = "Invoice Type Selection"
-        JK_ModCusparty.JK_LoadCusparty(optList, 1, optTitle, optWidth, optAlign, 1, C_Bnk, 0, "", "", sqlInvoice, 0, invCols, invWidths, CStr(wBlank), 1, C_Bnk, sqlParty, 0, partyCols, partyWidths, partyAlign, 1, C_Bnk, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", CStr(wTitle))
+        JK_ModCusparty.JK_LoadCusparty(optList, 1, optTitle, optWidth, optAlign, 1, cn, 0, "", "", sqlInvoice, 0, invCols, invWidths, CStr(wBlank), 1, cn, sqlParty, 0, partyCols, partyWidths, partyAlign, 1, cn, "", 0, "", "", "", 0, Nothing, "", 0, 0, 0, 0, 0, 0, 0, "", CStr(wTitle))
         ' Exit when the selection form reports it was closed; no report is built.
         If mdlCommon.SK_FrmCusparty.JK_Close Then
-            C_Bnk.Close()
+            cn.Close()
             Exit Sub
         End If
         ' dtMain is passed ByVal, so this new table replaces only the local reference. The
@@ -84,7 +84,7 @@ Partial Public Class ReportEssNet
         dtMain.Columns.Add(New DataColumn("MARGIN AMT", GetType(String)))
         ' An empty type grid ends the run before the form is shown.
         If mdlCommon.SK_FrmCusparty.DataGridView1.RowCount = 0 Then
-            C_Bnk.Close()
+            cn.Close()
             Exit Sub
         End If
         ' Row 0 is PURCHASE and row 1 is TRANSFERIN, in the order of optList. Both ticked, or
@@ -150,7 +150,7 @@ Partial Public Class ReportEssNet
         JK_Modprogress.JK_ShowProgressbar("Supplier Wise Margin Report", "Preparing...", myform, 0, 0, "")
         ' A True result skips the whole build, and nothing below runs.
         If JK_Modprogress.JK_ReSetProgressbar("Supplier Wise Margin Report", "Preparing...", 0, 0, "", -1) Then
-            C_Bnk.Close()
+            cn.Close()
         Else
             ' Ticked invoices take priority: the detail queries then filter on the ticked
             ' numbers, still within the date range, and selMode 5 ignores the type boxes.
@@ -236,9 +236,9 @@ Partial Public Class ReportEssNet
                     End If
                 End If
             End If
-            dbCmd2.SelectCommand = New OleDb.OleDbCommand(sqlMain, C_Bnk)
+            dbCmd2.SelectCommand = New OleDb.OleDbCommand(sqlMain, cn)
             dbCmd2.Fill(dtAC)
-            dbCMD.SelectCommand = New OleDb.OleDbCommand(sqlRates, C_Bnk)
+            dbCMD.SelectCommand = New OleDb.OleDbCommand(sqlRates, cn)
             dbCMD.Fill(dtDRILL)
             ' A blank first row; every row index recorded in barray counts it.
             xDR = dtMain.NewRow()
@@ -795,7 +795,7 @@ Partial Public Class ReportEssNet
             Next
             dtAC.Dispose()
             dtDRILL.Dispose()
-            C_Bnk.Close()
+            cn.Close()
             ' The selection form is closed only now; its grids were read at the start and are
             ' not used after this point.
             mdlCommon.SK_FrmCusparty.Close()

@@ -37,7 +37,7 @@ Module ResizeByResolutionjk
         Dim recCount As Integer = 0
         Dim sSQL As String = String.Empty
         Dim oRd As New ADODB.Recordset
-        Dim oCommd As New ADODB.Connection
+        Dim oConn As New ADODB.Connection
         ' When OLDBStrcnn is empty it is filled from pmsConnectionString. This global is therefore
         ' changed as a side effect. With neither string set, the settings keep their current
         ' values.
@@ -51,12 +51,12 @@ Module ResizeByResolutionjk
             End If
             If OLDBStrcnn = String.Empty Then Exit Sub
         End If
-        oCommd.Open(OLDBStrcnn)
+        oConn.Open(OLDBStrcnn)
         recCount = 0
         sSQL = "select * from parameter2 where UCASE(FieldName1)='FULLSCREEN'"
         ' 3 is adOpenStatic. A forward-only cursor reports RecordCount as -1, and this test would
         ' then treat an existing row as missing.
-        oRd.Open(sSQL, oCommd, 3, 1)        ' over here 1 means adLockReadOnly
+        oRd.Open(sSQL, oConn, 3, 1)        ' over here 1 means adLockReadOnly
         recCount = oRd.RecordCount
         If recCount > 0 Then
             ' 0 turns scaling off and 2 selects stretch-to-fill. Any other value selects
@@ -82,7 +82,7 @@ Module ResizeByResolutionjk
         If oRd IsNot Nothing Then
             oRd.Close()
         End If
-        oCommd.Close()
+        oConn.Close()
 
     End Sub
     ''' <summary>
