@@ -14,7 +14,7 @@ Partial Public Class ReportEssNet
         Dim cn As New OleDb.OleDbConnection
         pmsOpenConnection(cn)
         Dim ctrlno, i As Integer
-        Dim lastSdate, bfstring, prnstring, strprod, strcustname, sql As String
+        Dim prevGroup, bfstring, prnstring, strprod, strcustname, sql As String
         Dim afont As System.Drawing.Font
         Dim alst As New ArrayList
         Dim da As New OleDb.OleDbDataAdapter
@@ -22,7 +22,7 @@ Partial Public Class ReportEssNet
         Dim ds As New DataTable
         Dim ro As DataRow
         Dim strCAT As String = String.Empty
-        bfstring = "" : lastSdate = ""
+        bfstring = "" : prevGroup = ""
         myform.text = "Group Company Wise Regular Customer Detail"
         myform.show()
         Dim SQLComp As String = "Select * from company"
@@ -127,7 +127,7 @@ Partial Public Class ReportEssNet
                         ro(0) = tempcust
                         alst.Add((dtMain.Rows.Count - 1).ToString & ":" & 0 & ":Y")
                         totalcustrec = 0
-                        lastSdate = ""
+                        prevGroup = ""
                     End If
                     If ds.Rows(i)("Doctor") <> "" Then
                         strCAT = ds.Rows(i)("Doctor")
@@ -140,7 +140,7 @@ Partial Public Class ReportEssNet
                 Else
                     prnstring = ds.Rows(i)("GROUPNAME")
                 End If
-                If prnstring <> lastSdate Then
+                If prnstring <> prevGroup Then
                     ro = dtMain.NewRow
                     dtMain.Rows.Add(ro)
                     ro(0) = prnstring
@@ -151,9 +151,9 @@ Partial Public Class ReportEssNet
                 End If
 
                 If R_GROUP = 1 Then
-                    lastSdate = ds.Rows(i)("COMPANY")
+                    prevGroup = ds.Rows(i)("COMPANY")
                 Else
-                    lastSdate = ds.Rows(i)("GROUPNAME")
+                    prevGroup = ds.Rows(i)("GROUPNAME")
                 End If
 
                 firstctrl = Format(ds.Rows(i)("Fdate"), "dd/MM/yy") & " - " & Format(ds.Rows(i)("Tdate"), "dd/MM/yy")

@@ -20,7 +20,7 @@ Partial Public Class ReportEssNet
         Dim optotal2(11) As Double
         Dim prodchk As Boolean = False
         Dim lastprodchk As Boolean = False
-        Dim cmd_Main As New OleDbDataAdapter
+        Dim da_Main As New OleDbDataAdapter
         Dim dt_Main As New DataTable
         Dim dt_MainChk As New DataTable
         Dim dt_KMP_OPNG As New DataTable
@@ -50,8 +50,8 @@ Partial Public Class ReportEssNet
         Dim sql_strpcnt As String = "SELECT fieldname1, fieldvalue1, filedvalue2 FROM parameter2 WHERE fieldname1 in('ConvInReportWord','ConvOutReportWord')"
         dt_NodeSetup = Nothing
         dt_NodeSetup = New DataTable
-        cmd_Main.SelectCommand = New OleDbCommand(sql_strpcnt, n_cn)
-        cmd_Main.Fill(dt_NodeSetup)
+        da_Main.SelectCommand = New OleDbCommand(sql_strpcnt, n_cn)
+        da_Main.Fill(dt_NodeSetup)
         If dt_NodeSetup.Rows.Count > 0 Then
             For I = 0 To dt_NodeSetup.Rows.Count - 1
                 If dt_NodeSetup.Rows(I).Item("fieldname1").ToString = "ConvInReportWord" Then
@@ -88,19 +88,19 @@ Partial Public Class ReportEssNet
         sql_strpcnt = "select * from parameter"
         dt_prodlist = Nothing
         dt_prodlist = New DataTable
-        cmd_Main = Nothing
-        cmd_Main = New OleDbDataAdapter
-        cmd_Main.SelectCommand = New OleDbCommand(sql_strpcnt, n_cn)
-        cmd_Main.Fill(dt_prodlist)
+        da_Main = Nothing
+        da_Main = New OleDbDataAdapter
+        da_Main.SelectCommand = New OleDbCommand(sql_strpcnt, n_cn)
+        da_Main.Fill(dt_prodlist)
         If dt_prodlist.Rows.Count > 0 Then
             If dt_prodlist.Rows(0).Item("multidiscount") = True Then
                 sql_strpcnt = "select * from parameter2 ORDER BY fieldname1"
                 dt2 = Nothing
                 dt2 = New DataTable
-                cmd_Main = Nothing
-                cmd_Main = New OleDbDataAdapter
-                cmd_Main.SelectCommand = New OleDbCommand(sql_strpcnt, n_cn)
-                cmd_Main.Fill(dt2)
+                da_Main = Nothing
+                da_Main = New OleDbDataAdapter
+                da_Main.SelectCommand = New OleDbCommand(sql_strpcnt, n_cn)
+                da_Main.Fill(dt2)
                 For I = 0 To dt2.Rows.Count - 1
                     If UCase(dt2.Rows(I).Item("fieldname1")) = "BATCHTOPRINTMDISC" And dt2.Rows(I).Item("FIELDVALUE1") = 1 Then
                         recount = 1
@@ -424,18 +424,18 @@ Partial Public Class ReportEssNet
         strUnion1 = strPurchase & vbCr & " Union ALL " & vbCr & strCredit & vbCr & " Union ALL " & vbCr & strTransferIn & vbCr & " Union ALL " & vbCr & strSurplus & vbCr & " Union ALL " & vbCr & strChallan & vbCr & " Union ALL " & vbCr & strSaleReturn & vbCr & " Union ALL " & vbCr & strToutReturn & vbCr
         dt_Main = Nothing
         dt_Main = New DataTable
-        cmd_Main = Nothing
-        cmd_Main = New OleDbDataAdapter
-        cmd_Main.SelectCommand = New OleDbCommand(strUnion1, n_cn)
-        cmd_Main.Fill(dt_Main)
+        da_Main = Nothing
+        da_Main = New OleDbDataAdapter
+        da_Main.SelectCommand = New OleDbCommand(strUnion1, n_cn)
+        da_Main.Fill(dt_Main)
 
         strUnion2 = strReplaceIn & vbCr & " Union ALL " & vbCr & strRelease & vbCr & " Union ALL " & vbCr & strPackReturn & vbCr & " Union ALL " & vbCr & strProcessOut
         dt_MainChk = Nothing
         dt_MainChk = New DataTable
-        cmd_Main = Nothing
-        cmd_Main = New OleDbDataAdapter
-        cmd_Main.SelectCommand = New OleDbCommand(strUnion2, n_cn)
-        cmd_Main.Fill(dt_MainChk)
+        da_Main = Nothing
+        da_Main = New OleDbDataAdapter
+        da_Main.SelectCommand = New OleDbCommand(strUnion2, n_cn)
+        da_Main.Fill(dt_MainChk)
         If JK_ReSetProgressbar("Stock Ledger", "Preparing...", 0, 0, "", -1) = True Then
             JK_CloseProgressbar()
             n_cn.Close()
@@ -445,18 +445,18 @@ Partial Public Class ReportEssNet
         strUnion3 = strSale & vbCr & " Union ALL " & vbCr & strSample & vbCr & " Union ALL " & vbCr & strTransferOut & vbCr & " Union ALL " & vbCr & strDebit & vbCr & " Union ALL " & vbCr & strBreakage & vbCr & " Union ALL " & vbCr & strShortage & vbCr & " Union ALL " & vbCr & strPack
         dt1 = Nothing
         dt1 = New DataTable
-        cmd_Main = Nothing
-        cmd_Main = New OleDbDataAdapter
-        cmd_Main.SelectCommand = New OleDbCommand(strUnion3, n_cn)
-        cmd_Main.Fill(dt1)
+        da_Main = Nothing
+        da_Main = New OleDbDataAdapter
+        da_Main.SelectCommand = New OleDbCommand(strUnion3, n_cn)
+        da_Main.Fill(dt1)
 
         strUnion4 = strHold & vbCr & " Union ALL " & vbCr & strPurReturn & vbCr & " Union ALL " & vbCr & strTinReturn & vbCr & " Union ALL " & vbCr & strReplaceOut & vbCr & " Union ALL " & vbCr & strProcessIn
         Dt_Totstock1 = Nothing
         Dt_Totstock1 = New DataTable
-        cmd_Main = Nothing
-        cmd_Main = New OleDbDataAdapter
-        cmd_Main.SelectCommand = New OleDbCommand(strUnion4, n_cn)
-        cmd_Main.Fill(Dt_Totstock1)
+        da_Main = Nothing
+        da_Main = New OleDbDataAdapter
+        da_Main.SelectCommand = New OleDbCommand(strUnion4, n_cn)
+        da_Main.Fill(Dt_Totstock1)
         If JK_ReSetProgressbar("Stock Ledger", "Preparing...", 0, 0, "", -1) = True Then
             JK_CloseProgressbar()
             n_cn.Close()

@@ -43,7 +43,7 @@ Partial Public Class ReportEssNet
         Dim purchasereturn As String
         Dim tinreturn As String
         Dim processingIn As String
-        Dim sunitname As System.Data.OleDb.OleDbCommand
+        Dim cmd As System.Data.OleDb.OleDbCommand
         Dim da As System.Data.OleDb.OleDbDataAdapter
         Dim ds As New DataSet
         Dim cb As New System.Data.OleDb.OleDbCommandBuilder
@@ -228,8 +228,8 @@ Partial Public Class ReportEssNet
             myoprsd200 = mytemp200.Copy
         End If
         sqlstring = "delete * from temp1"
-        sunitname = New OleDb.OleDbCommand(sqlstring, Cn)
-        sunitname.ExecuteNonQuery()
+        cmd = New OleDb.OleDbCommand(sqlstring, Cn)
+        cmd.ExecuteNonQuery()
         If mytemp200.Rows.Count > 0 Or mytemp2000.Rows.Count > 0 Then
             sqlstring = "Select * from temp1"
             ds = New DataSet

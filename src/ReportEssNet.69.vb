@@ -23,7 +23,7 @@ Partial Public Class ReportEssNet
         Dim sSql3 As String = ""
         Dim sSql4 As String = ""
         Dim cgroupname As String = ""
-        Dim tinvdate As String = ""
+        Dim prevDoctor As String = ""
         Dim tAmount As Double
         Dim tfinaldocamt As Double
         Dim tgfinalqty As Integer
@@ -206,7 +206,7 @@ Partial Public Class ReportEssNet
                 ' a TOTAL if it had more than one product, and the doctor gets a DOCTOR TOTAL if
                 ' it had more than one company. A blank spacer follows unless this is the first
                 ' doctor.
-                If cgroupname <> tinvdate Then
+                If cgroupname <> prevDoctor Then
                     If cnt1 > 1 Then
                         z1 = dtMain.NewRow
                         dtMain.Rows.Add(z1)
@@ -246,7 +246,7 @@ Partial Public Class ReportEssNet
                     ' header, even when it matches the previous doctor's last company.
                     cOldParty = ""
                 End If
-                tinvdate = t_Table.Rows(z)("Doctor")
+                prevDoctor = t_Table.Rows(z)("Doctor")
 
                 cPname = t_Table.Rows(z)("Company")
                 If cPname <> cOldParty Then

@@ -84,7 +84,7 @@ Partial Public Class ReportEssNet
             adoapater.Fill(dtread)
             Dim stqty As Object
             Dim tempVar As Object
-            Dim stockqty As Object
+            Dim stockMrp As Object
             Dim mrpval As Object
             Dim dt As Object
 
@@ -121,13 +121,13 @@ Partial Public Class ReportEssNet
                 qtytotal = qtytotal + Val(nQty)
                 ' The value uses the raw summed quantity, not the rounded nQty.
                 stqty = dtread.Rows(i).Item("qty")
-                stockqty = 0
+                stockMrp = 0
                 If dt.Rows.Count > 0 Then
-                    stockqty = dt.Rows(0).Item("stmrp")
+                    stockMrp = dt.Rows(0).Item("stmrp")
                 End If
                 ' For example, a quantity of 12 at a price of 25.5 gives 306, shown as "306.00". A
                 ' product with no stock rows gets a price of 0.
-                mrpval = stqty * Val(stockqty)
+                mrpval = stqty * Val(stockMrp)
                 Dim totmrpval As Object = Format(mrpval, "########0.00")
                 addrow(2) = totmrpval
                 ' This adds the rounded row values, so the total matches the figures shown.
