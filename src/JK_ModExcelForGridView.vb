@@ -971,7 +971,7 @@ BackXRpt:
 
             Dim kl As Integer
             ' The search for a saved key runs over all columns, and a match is moved to display
-            ' position kl by DisplayIndex only (mended where Mono's grid leaves it elsewhere). The
+            ' position kl by DisplayIndex only (corrected where Mono's grid leaves it elsewhere). The
             ' Columns index stays unchanged.
             For kl = LBound(chk_col) To UBound(chk_col)
                 p_col = chk_col(kl)
@@ -981,7 +981,7 @@ BackXRpt:
 
                         If P_Tgt.Columns(p).DisplayIndex <> kl Then
                             P_Tgt.Columns(p).DisplayIndex = kl
-                            JK_MendDisplayIndexInDataGrid(P_Tgt, P_Tgt.Columns(p), kl)
+                            JK_CorrectDisplayIndexInDataGrid(P_Tgt, P_Tgt.Columns(p), kl)
                         End If
                         Exit For
                     End If

@@ -42,7 +42,7 @@ Module JK_ModGridSetting
     ''' right of k, behind the column that held k; moving that column two places on puts the column
     ''' at k. On .NET the column is already at k and nothing changes.
     ''' </summary>
-    Public Sub JK_MendDisplayIndexInDataGrid(ByVal grid As DataGridView, ByVal column As DataGridViewColumn, ByVal k As Integer)
+    Public Sub JK_CorrectDisplayIndexInDataGrid(ByVal grid As DataGridView, ByVal column As DataGridViewColumn, ByVal k As Integer)
         If column.DisplayIndex <> k Then grid.Columns.Cast(Of DataGridViewColumn).OrderBy(Function(c) c.DisplayIndex).ElementAt(k).DisplayIndex = k + 2
     End Sub
 

@@ -65,7 +65,7 @@ Partial Friend Class pmsdisplayRNew
         ' Moves the column whose index is in intDragColumn to the display position of the column
         ' under the drop point. If the point is not over a column the index is -1, the lookup
         ' throws, and On Error Resume Next leaves the column at its own position. The new order is
-        ' laid down from the left, each place mended where Mono's grid leaves its column elsewhere.
+        ' laid down from the left, each place corrected where Mono's grid leaves its column elsewhere.
         Dim order As List(Of DataGridViewColumn) = dg.Columns.Cast(Of DataGridViewColumn).OrderBy(Function(c) c.DisplayIndex).ToList()
         Dim onto As Integer = dg.Columns.Item(intDragColumn).DisplayIndex
         onto = dg.Columns.Item(ri.ColumnIndex).DisplayIndex
@@ -73,7 +73,7 @@ Partial Friend Class pmsdisplayRNew
         order.Insert(onto, dg.Columns.Item(intDragColumn))
         For k As Integer = 0 To order.Count - 1
             order(k).DisplayIndex = k
-            JK_MendDisplayIndexInDataGrid(dg, order(k), k)
+            JK_CorrectDisplayIndexInDataGrid(dg, order(k), k)
         Next
     End Sub
 
