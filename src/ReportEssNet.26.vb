@@ -196,7 +196,7 @@ Partial Public Class ReportEssNet
                 Exit Sub
             End If
 
-            mstr1 = CStr(t1.Rows(I)("pnme").ToString)
+            mstr1 = t1.Rows(I)("pnme").ToString
 
             ' Group breaks rely on the query being ordered by company name. The name comparison
             ' ignores case.
@@ -207,7 +207,7 @@ Partial Public Class ReportEssNet
                     dr = dtMain.NewRow()
                     dtMain.Rows.Add(dr)
                     dr(1) = "Total : " & Trim(mystk2.ToString)
-                    arr.Add(CStr(dtMain.Rows.Count - 1).ToString & ":" & 1 & ":B")
+                    arr.Add(CStr(dtMain.Rows.Count - 1) & ":" & 1 & ":B")
                 End If
                 mrtot1 = mrtot1 + mystk2
                 mystk2 = 0
@@ -215,13 +215,13 @@ Partial Public Class ReportEssNet
 
                 ' The index is taken before the row below is added, so it points at the row that
                 ' was last in the table at that moment.
-                arr.Add(CStr(dtMain.Rows.Count - 1).ToString & ":" & 1 & ":Y")
+                arr.Add(CStr(dtMain.Rows.Count - 1) & ":" & 1 & ":Y")
                 dr = dtMain.NewRow()
                 dtMain.Rows.Add(dr)
 
             End If
 
-            s1 = CStr(t1.Rows(I)("pnme").ToString)
+            s1 = t1.Rows(I)("pnme").ToString
 
             ' The row is added before its cells are set. Later assignments change the same row
             ' object, so they still reach the table.
@@ -347,13 +347,13 @@ jump1:
             dr = dtMain.NewRow()
             dtMain.Rows.Add(dr)
             dr(1) = "Total : " & Val(mystk2)
-            arr.Add(CStr(dtMain.Rows.Count - 1).ToString & ":" & 1 & ":B")
+            arr.Add(CStr(dtMain.Rows.Count - 1) & ":" & 1 & ":B")
         End If
         dr = dtMain.NewRow()
         dtMain.Rows.Add(dr)
         ' Grand total of listed products across all companies.
         dr(1) = "G Total - " & Val(mrtot1)
-        arr.Add(CStr(dtMain.Rows.Count - 1).ToString & ":" & 1 & ":Y")
+        arr.Add(CStr(dtMain.Rows.Count - 1) & ":" & 1 & ":Y")
 
         ' Cell styles can only be set on grid rows, which exist once dtMain is bound.
         With myform

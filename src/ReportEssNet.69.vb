@@ -214,17 +214,17 @@ Partial Public Class ReportEssNet
                         ' Each tag is "row:column:style" and is applied after binding. Because the
                         ' grid shows dtMain rows in the same order, the index Rows.Count - 1 taken
                         ' just after Add is the grid row.
-                        myTag.Add(CStr((dtMain.Rows.Count - 1).ToString) & ":0:B")
+                        myTag.Add((dtMain.Rows.Count - 1).ToString & ":0:B")
                         z1(2) = Format(Val(tAmount), "########0.00")
-                        myTag.Add(CStr((dtMain.Rows.Count - 1).ToString) & ":2:B")
+                        myTag.Add((dtMain.Rows.Count - 1).ToString & ":2:B")
                     End If
                     If cnt2 > 1 Then
                         z1 = dtMain.NewRow
                         dtMain.Rows.Add(z1)
                         z1(0) = "DOCTOR TOTAL : "
-                        myTag.Add(CStr((dtMain.Rows.Count - 1).ToString) & ":0:B")
+                        myTag.Add((dtMain.Rows.Count - 1).ToString & ":0:B")
                         z1(2) = Format(Val(tfinaldocamt), "########0.00")
-                        myTag.Add(CStr((dtMain.Rows.Count - 1).ToString) & ":2:B")
+                        myTag.Add((dtMain.Rows.Count - 1).ToString & ":2:B")
                     End If
                     If cnt2 > 0 Then
                         z1 = dtMain.NewRow
@@ -233,7 +233,7 @@ Partial Public Class ReportEssNet
                     z1 = dtMain.NewRow
                     dtMain.Rows.Add(z1)
                     z1(0) = t_Table.Rows(z)("Doctor")
-                    myTag.Add(CStr((dtMain.Rows.Count - 1).ToString) & ":0:Y")
+                    myTag.Add((dtMain.Rows.Count - 1).ToString & ":0:Y")
                     cnt1 = 0
                     cnt2 = 0
                     tAmount = 0
@@ -255,15 +255,15 @@ Partial Public Class ReportEssNet
                         dtMain.Rows.Add(z1)
 
                         z1(0) = "TOTAL : "
-                        myTag.Add(CStr((dtMain.Rows.Count - 1).ToString) & ":0:B")
+                        myTag.Add((dtMain.Rows.Count - 1).ToString & ":0:B")
                         z1(2) = Format(Val(tAmount), "########0.00")
-                        myTag.Add(CStr((dtMain.Rows.Count - 1).ToString) & ":2:B")
+                        myTag.Add((dtMain.Rows.Count - 1).ToString & ":2:B")
 
                     End If
                     z1 = dtMain.NewRow
                     dtMain.Rows.Add(z1)
                     z1(0) = t_Table.Rows(z)("Company")
-                    myTag.Add(CStr((dtMain.Rows.Count - 1).ToString) & ":0:B")
+                    myTag.Add((dtMain.Rows.Count - 1).ToString & ":0:B")
                     cnt1 = 0
                     tAmount = 0
                     cnt2 = cnt2 + 1
@@ -298,17 +298,17 @@ Partial Public Class ReportEssNet
                 z1 = dtMain.NewRow
                 dtMain.Rows.Add(z1)
                 z1(0) = "TOTAL : "
-                myTag.Add(CStr((dtMain.Rows.Count - 1).ToString) & ":0:B")
+                myTag.Add((dtMain.Rows.Count - 1).ToString & ":0:B")
                 z1(2) = Format(Val(tAmount), "########0.00")
-                myTag.Add(CStr((dtMain.Rows.Count - 1).ToString) & ":2:B")
+                myTag.Add((dtMain.Rows.Count - 1).ToString & ":2:B")
             End If
             If cnt2 > 1 Then
                 z1 = dtMain.NewRow
                 dtMain.Rows.Add(z1)
                 z1(0) = "DOCTOR TOTAL : "
-                myTag.Add(CStr((dtMain.Rows.Count - 1).ToString) & ":0:B")
+                myTag.Add((dtMain.Rows.Count - 1).ToString & ":0:B")
                 z1(2) = Format(Val(tfinaldocamt), "########0.00")
-                myTag.Add(CStr((dtMain.Rows.Count - 1).ToString) & ":2:B")
+                myTag.Add((dtMain.Rows.Count - 1).ToString & ":2:B")
             End If
 
             If tgfinalqty > 1 Then
@@ -318,9 +318,9 @@ Partial Public Class ReportEssNet
                 z1 = dtMain.NewRow
                 dtMain.Rows.Add(z1)
                 z1(0) = "G TOTAL : "
-                myTag.Add(CStr((dtMain.Rows.Count - 1).ToString) & ":0:Y")
+                myTag.Add((dtMain.Rows.Count - 1).ToString & ":0:Y")
                 z1(2) = Format(Val(nmsg), "########0.00")
-                myTag.Add(CStr((dtMain.Rows.Count - 1).ToString) & ":2:Y")
+                myTag.Add((dtMain.Rows.Count - 1).ToString & ":2:Y")
             End If
             If Val(tfinaldocqty) > 0 Then
                 t_Table.Dispose()
