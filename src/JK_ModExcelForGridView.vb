@@ -587,7 +587,7 @@ SkError:
                 ReDim tArr(SkRowCnt + 1)
                 j = -1 : jj = -1 : j1 = 0 : j2 = 0
                 jj = -1 : j1 = 0
-                tArr(0) = "<TABLE Align=center CELLSPACING=0 BORDER=0 CELLPADDING=3 style=" & Chr(34) & "FONT-SIZE: smaller" & Chr(34) & "><tr>"
+                tArr(0) = "<TABLE Align=center CELLSPACING=0 BORDER=0 CELLPADDING=3 style=" & ControlChars.Quote & "FONT-SIZE: smaller" & ControlChars.Quote & "><tr>"
                 For sc = 0 To SkColCnt - 1
                     jj = jj + 1
                     j1 = scol + jj
@@ -693,7 +693,7 @@ OpenInExplorer_Error:
         ReDim tArr(SkRowCnt + 1)
         j = -1 : jj = -1 : j1 = 0 : j2 = 0
         jj = -1 : j1 = 0
-        tArr(0) = "<TABLE Align=center CELLSPACING=0 BORDER=0 CELLPADDING=3 style=" & Chr(34) & "FONT-SIZE: smaller" & Chr(34) & "><tr>"
+        tArr(0) = "<TABLE Align=center CELLSPACING=0 BORDER=0 CELLPADDING=3 style=" & ControlChars.Quote & "FONT-SIZE: smaller" & ControlChars.Quote & "><tr>"
         For sc = 0 To SkColCnt - 1
             jj = jj + 1
             j1 = mCol(sc)
@@ -769,7 +769,7 @@ OpenInExplorer_Error:
         ReDim tArr(SkRowCnt + 1)
         j = -1 : jj = -1 : j1 = 0 : j2 = 0
         jj = -1 : j1 = 0
-        tArr(0) = "<TABLE Align=center CELLSPACING=0 BORDER=0 CELLPADDING=3 style=" & Chr(34) & "FONT-SIZE: smaller" & Chr(34) & "><tr>"
+        tArr(0) = "<TABLE Align=center CELLSPACING=0 BORDER=0 CELLPADDING=3 style=" & ControlChars.Quote & "FONT-SIZE: smaller" & ControlChars.Quote & "><tr>"
         For sc = 0 To SkColCnt - 1
             jj = jj + 1
             j1 = mCol(sc)

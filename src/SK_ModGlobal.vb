@@ -9,13 +9,13 @@ Module SK_ModGlobal
         On Error Resume Next
         ' Backspace (8) and Enter (13) stay allowed so editing and submitting still work; any
         ' other key not listed is cleared.
-        Dim SK_Validate As String = "0123456789.[]" & Chr(8) & Chr(13)
+        Dim SK_Validate As String = "0123456789.[]" & vbBack & vbCr
         If InStr(SK_Validate, Intkeyvalue.KeyChar) = 0 Then Intkeyvalue.KeyChar = ""
         Return 0
     End Function
     Public Function KeyValidateOtherAdj(Intkeyvalue As KeyPressEventArgs) As Integer
         On Error Resume Next
-        Dim SK_Validate As String = "0123456789.-+[]" & Chr(8) & Chr(13) & "q"
+        Dim SK_Validate As String = "0123456789.-+[]" & vbBack & vbCr & "q"
         If InStr(SK_Validate, Intkeyvalue.KeyChar) = 0 Then Intkeyvalue.KeyChar = ""
         Return 0
     End Function
@@ -23,7 +23,7 @@ Module SK_ModGlobal
         On Error Resume Next
         ' Only the listed characters pass, which means letters are accepted only as they appear in
         ' this list.
-        Dim SK_Validate As String = "ABCDEFGHIJKLMNOPQRSTUVWXYZ0123456789.:/" & Chr(8) & Chr(13)
+        Dim SK_Validate As String = "ABCDEFGHIJKLMNOPQRSTUVWXYZ0123456789.:/" & vbBack & vbCr
         If InStr(SK_Validate, Intkeyvalue.KeyChar) = 0 Then Intkeyvalue.KeyChar = ""
         Return 0
     End Function
@@ -167,7 +167,7 @@ Module SK_ModGlobal
                         cdt1 = Format(CDate(cdt1), "dd/MM/yyyy")
                         cdt2 = Format(CDate(cdt2), "dd/MM/yyyy")
                         If CDate(P_Msk.Text) < cdt1 Or CDate(P_Msk.Text) > cdt2 Then
-                            MsgBox("                  PLEASE !!!" & Chr(13) & "Date In Range of Financial Year.")
+                            MsgBox("                  PLEASE !!!" & vbCr & "Date In Range of Financial Year.")
                             Sk_MskDateValidate = False
                         End If
                     End If
