@@ -288,12 +288,6 @@ Optional ByVal RptMenuPath As String = "" _
 
                     End If
                 Next i
-                If strpartyname = "" Then
-                    MsgBox("Please Select Product !", MsgBoxStyle.Information)
-                    SK_FrmCusparty.Close()
-                    CN.Close()
-                    Exit Function
-                End If
             Else
                 ' Batches of the chosen products from stock and four detail tables. UNION lists
                 ' each batch once.
@@ -363,8 +357,8 @@ Optional ByVal RptMenuPath As String = "" _
 
                 End If
             End If
-            ' As in the batch-wise branch, an empty product list ends here. The dialog is closed
-            ' before leaving.
+            ' Only this branch checks for an empty product list. The dialog is closed before
+            ' leaving.
             If strpartyname = "" Then
                 MsgBox("Please Select Product !", MsgBoxStyle.Information)
                 SK_FrmCusparty.Close()
