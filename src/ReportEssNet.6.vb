@@ -251,12 +251,6 @@ Partial Public Class ReportEssNet
                         End If
                     End If
                 Next
-                If strPartyCode = "" Then
-                    MsgBox("Please Select Product !", vbInformation)
-                    SK_FrmCusparty.Close()
-                    cn.Close()
-                    Return Nothing
-                End If
             Else
 
                 'list batch nos
