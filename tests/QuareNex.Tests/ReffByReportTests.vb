@@ -7,7 +7,7 @@ Public Class ReffByReportTests
     ''' <summary>Ticks exactly the rows of the grid that show one of the texts.</summary>
     Private Shared Sub TickOnly(ByVal grid As DataGridView, ParamArray Texts() As String)
         For Each r As DataGridViewRow In grid.Rows
-            r.Cells(0).Value = r.Cells.Cast(Of DataGridViewCell)().Any(Function(c) Texts.Contains(Trim(CStr(If(c.Value, "")))))
+            r.Cells(0).Value = r.Cells.Cast(Of DataGridViewCell)().Any(Function(c) Texts.Contains(Trim(Convert.ToString(c.Value))))
         Next
     End Sub
 
@@ -221,8 +221,7 @@ Public Class ReffByReportTests
         TestSupport.NewDatabase(RegularRows.Concat({"INSERT INTO Doctor (sno, pname) VALUES (4,'Dr D''Souza')",
             "INSERT INTO RegularCust VALUES (5,'2020-01-20 00:00:00',NULL,NULL,11,4,1,'')", "INSERT INTO RegularCustdetail VALUES (5,100,3,7)"}).ToArray())
         Dim w = TestSupport.OpenReportWindow()
-        Dim answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection(
-            Sub(f) f.DataGridView1.Rows.Cast(Of DataGridViewRow)().ToList().ForEach(Sub(r) r.Cells(0).Value = {"Dr Brown", "Dr D'Souza"}.Contains(CStr(r.Cells(1).Value))))
+        Dim answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection(Sub(f) TickOnly(f.DataGridView1, "Dr Brown", "Dr D'Souza"))
         w.ToolStripMenuItem1.PerformClick()
         Assert.Equal(0, answers.Pending)
         Assert.Equal(Join(

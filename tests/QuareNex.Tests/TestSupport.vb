@@ -106,7 +106,7 @@ Public Class DialogAnswers
     Public Shared Sub TickRows(ByVal grid As DataGridView, ParamArray Texts() As String)
         For Each r As DataGridViewRow In grid.Rows
             For Each c As DataGridViewCell In r.Cells
-                If Texts.Contains(Trim(CStr(If(c.Value, "")))) Then r.Cells(0).Value = True
+                If Texts.Contains(Trim(Convert.ToString(c.Value))) Then r.Cells(0).Value = True
             Next
         Next
     End Sub
