@@ -294,9 +294,10 @@ Partial Public Class ReportEssNet
             dRow(15) = Dt0.Rows(rowcount).Item("prescription")
 
             If strMedShow = True Then
-                p = AJ1
+                p = dtMain.Rows.Count
                 strsql = "SELECT DISTINCT product.pname, Dosage.Dosagename, medicineRecommended.noofdays FROM ((medicineRecommended LEFT JOIN Dosage ON medicineRecommended.dosage = Dosage.dosageno) LEFT JOIN product ON medicineRecommended.medicinename = product.pno1) LEFT JOIN prescriptionDiagnosisDetail ON prescriptionDiagnosisDetail.SNO=medicineRecommended.SNO WHERE medicineRecommended.sno='" & Convert.ToString(Dt0.Rows(AJ1).Item("sno")).Replace("'", "''") & "' AND prescriptionDiagnosisDetail.diagnosisName IN(" & xDiag & ") ORDER BY product.pname"
                 da0.SelectCommand = New OleDbCommand(strsql, conntemp)
+                dt1 = New DataTable
                 da0.Fill(dt1)
 
                 dRow = dtMain.NewRow
@@ -319,16 +320,16 @@ Partial Public Class ReportEssNet
 
                 strsql = "SELECT * FROM prescriptionDiagnosisDetail WHERE SNO='" & Convert.ToString(Dt0.Rows(AJ1).Item("sno")).Replace("'", "''") & "' AND prescriptionDiagnosisDetail.diagnosisName IN(" & xDiag & ")"
                 da0.SelectCommand = New OleDbCommand(strsql, conntemp)
+                dt1 = New DataTable
                 da0.Fill(dt1)
-                For rowno = 0 To Dt0.Rows.Count - 1
-                    If p > AJ1 Then
+                For rowno = 0 To dt1.Rows.Count - 1
+                    If p > dtMain.Rows.Count - 1 Then
                         dRow = dtMain.NewRow
                         dtMain.Rows.Add(dRow)
                     End If
                     dtMain.Rows(p).Item(19) = dt1.Rows(rowno).Item("diagnosisName")
                     dtMain.Rows(p).Item(20) = dt1.Rows(rowno).Item("diagnosisValue")
                     p = p + 1
-                    AJ1 = AJ1 + 1
                 Next
 
 

@@ -153,6 +153,17 @@ Public Class RegularCustomerReportTests
             "O1|10/06/20|P2|Sita|Ram|25Y|Female|Goa|Y St|50|1|50.00||Check|OK|None||",
             "|||G Total : 2||||||||150.00||||||", blank},
             Run(Function(w) w.PrescriptionRegisterToolStripMenuItem1, New DialogAnswers().Dates("01/06/2020", "14/06/2020").Selection(Sub(f) DialogAnswers.TickRows(f.DataGridView1, "NEW", "OLD"))))
+        ' With the detail ticked, each prescription lists its own medicines and diagnoses beside them.
+        TestSupport.NewDatabase(Base.Concat({
+            "INSERT INTO prescriptionDiagnosisDetail (sno, diagnosisName, diagnosisValue) VALUES ('N1','Fever','High'),('N1','Flu','Mild'),('N2','Cough','Dry')",
+            "INSERT INTO Dosage (dosageno, dosagename) VALUES (1,'BD'),(2,'OD')",
+            "INSERT INTO medicineRecommended (sno, medicinename, dosage, noofdays) VALUES ('N1',11,1,5),('N1',12,2,3),('N2',12,2,2)"}).ToArray())
+        Assert.Equal(New String() {
+            "N1|03/06/20|P1|Ravi|Mohan|30Y|Male|Pune|X St|70|7|100.00|10/06/20|Fever|Flu|Rest|||||||",
+            "||||||||||||||||Aspirin|BD|5|Fever|High||", "||||||||||||||||Brufen|OD|3|Flu|Mild|77|03/06/20",
+            "N2|15/06/20|P2|Sita|Ram|25Y|Female|Goa|Y St|50|5|150.00||Cough|Cold|Syrup|||||||",
+            "||||||||||||||||Brufen|OD|2|Cough|Dry||", "|||D.Total : 2||||||||250.00|||||||||||"},
+            Run(Function(w) w.PrescriptionRegisterToolStripMenuItem1, June().Selection(Sub(f) f.Check1.Checked = True)).Skip(2).Take(6))
     End Sub
 
     <Fact>
