@@ -209,7 +209,7 @@ Partial Public Class ReportEssNet
         rsmain.SelectCommand = New OleDbCommand(sqlstr_in1, PmsCommonConnection)
         rsmain.Fill(dt)
 
-        sqlstr_in2 = sqlstr_replin & vbCr & " Union ALL " & vbCr & sqlstr_release & vbCr & " Union ALL " & vbCr & sqlstr_packret & vbCr & " Union ALL " & vbCr & sqlstr_procout
+        sqlstr_in2 = sqlstr_replin & vbCr & " Union ALL " & vbCr & sqlstr_release & vbCr & " Union ALL " & vbCr & sqlstr_packret & IIf(processingexist, vbCr & " Union ALL " & vbCr & sqlstr_procout, "")
         dt1pmode = Nothing
         dt1pmode = New DataTable
         rsmain = Nothing
@@ -228,7 +228,7 @@ Partial Public Class ReportEssNet
         rsmain.SelectCommand = New OleDbCommand(sqlstr_out1, PmsCommonConnection)
         rsmain.Fill(dtBill)
 
-        sqlstr_out2 = sqlstr_hold & vbCr & " Union ALL " & vbCr & sqlstr_purret & vbCr & " Union ALL " & vbCr & sqlstr_tinret & vbCr & " Union ALL " & vbCr & sqlstr_replout & vbCr & " Union ALL " & vbCr & sqlstr_procin
+        sqlstr_out2 = sqlstr_hold & vbCr & " Union ALL " & vbCr & sqlstr_purret & vbCr & " Union ALL " & vbCr & sqlstr_tinret & vbCr & " Union ALL " & vbCr & sqlstr_replout & IIf(processingexist, vbCr & " Union ALL " & vbCr & sqlstr_procin, "")
         dtBillTo = Nothing
         dtBillTo = New DataTable
         rsmain = Nothing
