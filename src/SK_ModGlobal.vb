@@ -159,6 +159,7 @@ Module SK_ModGlobal
                     Dim SK_Recordset As ADODB.Recordset
                     Dim SK_Connstring, SK_Title As String, SK_Count
                     SK_Recordset = New ADODB.Recordset
+                    SK_Connstring = pmsConnectionString
                     SK_Recordset.Open("Select * From Company", SK_Connstring, ADODB.CursorTypeEnum.adOpenStatic)
                     SK_Count = SK_Recordset.RecordCount
                     If SK_Count > 0 Then
@@ -268,6 +269,7 @@ Module SK_ModGlobal
         Dim SK_Recordset As ADODB.Recordset
         Dim SK_Connstring, SK_Title As String, SK_Count, SK_Updatefrom, SK_Updateto
         SK_Recordset = New ADODB.Recordset
+        SK_Connstring = pmsConnectionString
         SK_Recordset.Open("Select * From Company", SK_Connstring, ADODB.CursorTypeEnum.adOpenDynamic)
         If IsDate(SK_FrmDateDialog.MaskedTextBox1.Text) Then
             ' A blank date mask trims to "/  /". Both this and invalid input fall back to the
