@@ -41,6 +41,10 @@ Namespace Global.ExcelStandIn
                 _visible = value
             End Set
         End Property
+
+        ''' <summary>The stand-in runs inside this process, so there is no program to end.</summary>
+        Public Sub Quit()
+        End Sub
     End Class
 
     Public Class Workbooks
