@@ -32,6 +32,7 @@ Module JK_ModExcelForGridView
         Else
             SkMaxRow = 65535
         End If
+        SkxlApp.Quit()
 
         cntRow = 0
         sRow = target.Rows.Count - 1
