@@ -129,7 +129,8 @@ Public Class StockReportTests
         TestSupport.NewDatabase(LedgerRows.Concat({"INSERT INTO sale (invno,invdate,type,pcode) VALUES ('S4','2020-02-10 00:00:00','CA',20)",
                                                    "INSERT INTO saledetail (invno,pno1,batchno,quantity,freequantity,repqty) VALUES ('S4',101,'Z3',1,0,0)",
                                                    "INSERT INTO pack VALUES (2,'2020-02-15 00:00:00',20,0,'',1,0)",
-                                                   "INSERT INTO packreturndetail VALUES (2,101,'Z3',2,0,50,100,'F','')"}).ToArray())
+                                                   "INSERT INTO packreturndetail VALUES (2,101,'Z3',2,0,50,100,'F',''),(3,101,'Z3',1,0,50,50,'F','')",
+                                                   "INSERT INTO pack VALUES (3,'2020-02-16 00:00:00',20,0,'',0,0)"}).ToArray())
         Dim w = TestSupport.OpenReportWindow()
         Dim answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection(Sub(f) DialogAnswers.TickRows(f.DataGridView1, "Zincovit"))
         w.StockLedgerProductToolStripMenuItem.PerformClick()
@@ -173,7 +174,8 @@ Public Class StockReportTests
         w.StockLedgerProductToolStripMenuItem.PerformClick()
         Assert.Equal(0, answers.Pending)
         Assert.Equal("10/02/2020|SALE-S4|Cash|Z3|0|0|0|0|1|0|0|1||33.0|||||", Row(w.dg, 2))
-        Assert.Equal("||GTotal:||0|0|0|0|1|0|0|1|||||||", Row(w.dg, 4))
+        Assert.Equal("16/02/2020|PACK RT- 3|Cash|Z3|1|0|0|1|0|0|0|0|50.00|34.0|50.00||||", Row(w.dg, 3))
+        Assert.Equal("||GTotal:||1|0|0|1|1|0|0|1|||||||", Row(w.dg, 6))
     End Sub
 
     <Fact>
