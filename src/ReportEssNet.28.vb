@@ -163,8 +163,8 @@ Partial Public Class ReportEssNet
             dtMain.Rows.Add(dR)
             If detailDatatable.Rows.Count > 0 Then
                 For SrNo = 0 To detailDatatable.Rows.Count - 1
-                    ' An empty doctor name is grouped and headed as "BLANK".
-                    If detailDatatable.Rows(SrNo).Item("Doctor") <> "" Then
+                    ' An empty or missing doctor name is grouped and headed as "BLANK".
+                    If detailDatatable.Rows(SrNo).Item("Doctor").ToString <> "" Then
                         NoOfCustomersByDocName = detailDatatable.Rows(SrNo).Item("Doctor")
                     Else
                         NoOfCustomersByDocName = "BLANK"
@@ -198,7 +198,7 @@ Partial Public Class ReportEssNet
                     End If
                     ' This is set after the header check so that the next row is compared with the
                     ' doctor just headed.
-                    If detailDatatable.Rows(SrNo).Item("Doctor") <> "" Then
+                    If detailDatatable.Rows(SrNo).Item("Doctor").ToString <> "" Then
                         LastNoOfCustomersByDoc = detailDatatable.Rows(SrNo).Item("Doctor")
                     Else
                         LastNoOfCustomersByDoc = "BLANK"

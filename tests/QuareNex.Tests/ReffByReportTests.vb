@@ -231,14 +231,15 @@ Public Class ReffByReportTests
 
     <Fact>
     Public Sub RefBySaleListsEachDoctorsRegularCustomers()
-        TestSupport.NewDatabase(RegularRows.Concat({"INSERT INTO RegularCust VALUES (5,'2020-01-20 00:00:00',NULL,NULL,11,2,3,'')"}).ToArray())
+        ' Regular customer 6 names doctor 9, who is not in the Doctor table, so its group is BLANK.
+        TestSupport.NewDatabase(RegularRows.Concat({"INSERT INTO RegularCust VALUES (5,'2020-01-20 00:00:00',NULL,NULL,11,2,3,''),(6,'2020-01-21 00:00:00',NULL,NULL,12,9,4,'')"}).ToArray())
         Dim w = TestSupport.OpenReportWindow()
         Dim answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection()
         w.RefBySaleToolStripMenuItem.PerformClick()
         Assert.Equal(0, answers.Pending)
         Assert.Equal("Doctor Wise Regular Customer Detail From : 01/01/20 To 31/01/20", Trim(w.lblGSTR.Text))
         Assert.Equal(Join(
-            "||||||||", "Dr Adams||||||||", "Alpha|01/01/20|31/03/20|Main St|Near Park|Kochi|111|2|monthly", "Beta|||||||1|", "TOTAL NO OF CUSTOMERS : 2||||||||", "||||||||",
+            "||||||||", "BLANK||||||||", "Gamma|||||||4|", "||||||||", "Dr Adams||||||||", "Alpha|01/01/20|31/03/20|Main St|Near Park|Kochi|111|2|monthly", "Beta|||||||1|", "TOTAL NO OF CUSTOMERS : 2||||||||", "||||||||",
             "Dr Brown||||||||", "Beta|||||||3|", "Gamma|20/01/20|20/02/20|||||1|x", "TOTAL NO OF CUSTOMERS : 2||||||||", "||||||||"), Grid(w.dg))
     End Sub
 End Class
