@@ -93,6 +93,7 @@ Partial Public Class ReportEssNet
 
         Dim xDiag As String = ""
 
+        temploop = 0
         For i = 0 To SK_FrmCusparty.DataGridView3.Rows.Count - 1
             If SK_FrmCusparty.DataGridView3.Rows(i).Cells(0).Value = True Then
                 ' Each name is wrapped in single quotes, and any quote inside it is doubled, so
@@ -102,8 +103,7 @@ Partial Public Class ReportEssNet
             End If
         Next
 
-        ' temploop is not reset after the doctor loop. So when any doctor was ticked, this
-        ' all-diagnoses fallback is skipped, and xDiag stays empty unless a diagnosis was ticked.
+        ' If no diagnosis is ticked, every diagnosis in the list is taken.
         If temploop = 0 Then
 
             For i = 0 To SK_FrmCusparty.DataGridView3.Rows.Count - 1

@@ -158,12 +158,19 @@ Public Class RegularCustomerReportTests
             "INSERT INTO prescriptionDiagnosisDetail (sno, diagnosisName, diagnosisValue) VALUES ('N1','Fever','High'),('N1','Flu','Mild'),('N2','Cough','Dry')",
             "INSERT INTO Dosage (dosageno, dosagename) VALUES (1,'BD'),(2,'OD')",
             "INSERT INTO medicineRecommended (sno, medicinename, dosage, noofdays) VALUES ('N1',11,1,5),('N1',12,2,3),('N2',12,2,2)"}).ToArray())
-        Assert.Equal(New String() {
+        Dim detail = New String() {
             "N1|03/06/20|P1|Ravi|Mohan|30Y|Male|Pune|X St|70|7|100.00|10/06/20|Fever|Flu|Rest|||||||",
             "||||||||||||||||Aspirin|BD|5|Fever|High||", "||||||||||||||||Brufen|OD|3|Flu|Mild|77|03/06/20",
             "N2|15/06/20|P2|Sita|Ram|25Y|Female|Goa|Y St|50|5|150.00||Cough|Cold|Syrup|||||||",
-            "||||||||||||||||Brufen|OD|2|Cough|Dry||", "|||D.Total : 2||||||||250.00|||||||||||"},
+            "||||||||||||||||Brufen|OD|2|Cough|Dry||", "|||D.Total : 2||||||||250.00|||||||||||"}
+        Assert.Equal(detail,
             Run(Function(w) w.PrescriptionRegisterToolStripMenuItem1, June().Selection(Sub(f) f.Check1.Checked = True)).Skip(2).Take(6))
+        ' The same detail with a doctor ticked and no diagnosis ticked.
+        Assert.Equal(detail, Run(Function(w) w.PrescriptionRegisterToolStripMenuItem1, June().Selection(
+            Sub(f)
+                f.Check1.Checked = True
+                DialogAnswers.TickRows(f.DataGridView2, "Dr Rao")
+            End Sub)).Skip(2).Take(6))
     End Sub
 
     <Fact>
