@@ -171,6 +171,10 @@ Public Class RegularCustomerReportTests
                 f.Check1.Checked = True
                 DialogAnswers.TickRows(f.DataGridView2, "Dr Rao")
             End Sub)).Skip(2).Take(6))
+        ' Old visits only: a prescription with two diagnoses is listed once.
+        TestSupport.NewDatabase(Base.Concat({"INSERT INTO prescriptionDiagnosisDetail (sno, diagnosisName, diagnosisValue) VALUES ('O1','BP','Normal'),('O1','Sugar','High')"}).ToArray())
+        Assert.Equal(New String() {"|||||||||||||||||", "|||Dr Rao||||||||||||||", "O1|10/06/20|P2|Sita|Ram|25Y|Female|Goa|Y St|50|1|50.00||Check|OK|None||", "|||||||||||||||||"},
+            Run(Function(w) w.PrescriptionRegisterToolStripMenuItem1, June().Selection(Sub(f) Choose(f.DataGridView1, 1))))
     End Sub
 
     <Fact>
