@@ -131,7 +131,7 @@ Module JK_ModExcelForGridView
                             aCellArray(jjc, jj) = target(ii, ik).Value
                             ' A '-' in any cell of the column also forces the whole column to text
                             ' format.
-                            If InStr(UCase(target(ii, ik).Value), "-") > 0 Then
+                            If InStr(Convert.ToString(target(ii, ik).Value).ToUpper, "-") > 0 Then
                                 SkSubCol = 5
                             End If
                             jjc = jjc + 1
@@ -1080,6 +1080,7 @@ BackXRpt:
                 If applySetting = 1 Then 'New Arrangement
                     If olddcolpos = "255" Then
                         P_Tgt.Columns(ll).Width = Val(newcolpos)
+                        P_Tgt.Columns(ll).Visible = True
                     Else
                         P_Tgt.Columns(ll).Width = 0
                         P_Tgt.Columns(ll).Visible = False
