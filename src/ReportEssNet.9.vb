@@ -285,7 +285,8 @@ Partial Public Class ReportEssNet
         nextproduct = dt.Rows(i)("Product")
         drrprt = dt.NewRow()
         dt.Rows.InsertAt(drrprt, 0)
-        While i <= totrows - 1
+        ' A single movement row has no later row to end the loop on, so it enters the loop alone.
+        While i <= totrows - 1 Or totrows = 1
             curproduct = dt.Rows(i)("Product")
             cur_code = Val(dt.Rows(i)("Pno1"))
             dr3n = dt1temp.Select("pno1=" & cur_code)
