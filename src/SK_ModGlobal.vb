@@ -201,12 +201,13 @@ Module SK_ModGlobal
 
             Dim ln As String = constr.ToLower
             ' The log database sits beside the main one. For a file named "pmsabc.accdb", every
-            ' "pms" is removed and "pmsur" is prefixed, giving "pmsurabc.accdb". The whole
-            ' connection string is lowercased first so the split and replace match.
+            ' "pms" is removed and "pmsur" is prefixed, giving "pmsurabc.accdb". The name is found
+            ' in a lowercased copy, and replaced ignoring case, so the rest of the string, such as
+            ' a database password, keeps its case.
             Dim UserlogFileName As String = Split(ln, ".accdb")(0)
             Dim newFileName = UserlogFileName.Substring(UserlogFileName.LastIndexOf("\") + 1)
             Dim finalUserLogFileName = "pmsur" & newFileName.Replace("pms", "").ToString + ".accdb"
-            ln = ln.Replace("\" & newFileName & ".accdb", "\" & finalUserLogFileName)
+            ln = Replace(constr, "\" & newFileName & ".accdb", "\" & finalUserLogFileName, 1, -1, CompareMethod.Text)
             cn.ConnectionString = ln
             cn.Open()
             Dim avrString As String = ""
