@@ -27,5 +27,19 @@ Public Class CommissionReportTests
             "TOTAL :||170.50|150.50|11.01|20.00|8.00|170.50|19.01", "||||||||",
             "Dr Brown||||||||", "SALE-5|31/01/20|70.00|||70.00|7.00|70.00|7.00", "||||||||",
             "G TOTAL :||240.50|150.50|11.01|90.00|15.00|240.50|26.01"), Grid(w.dg))
+
+        answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection(Sub(f)
+                                                                                       DialogAnswers.TickRows(f.DataGridView1, "Distribution")
+                                                                                       f.DataGridView2.Rows(0).Cells(0).Value = False
+                                                                                       DialogAnswers.TickRows(f.DataGridView2, "GROUP WISE")
+                                                                                   End Sub).Selection(Sub(f) DialogAnswers.TickRows(f.DataGridView1, "Dr Adams", "Dr Brown"))
+        w.CommissionToolStripMenuItem.PerformClick()
+        Assert.Equal(0, answers.Pending)
+        Assert.Equal(String.Join(vbLf,
+            "||||||||", "||||||||", "Dr Adams||||||||",
+            "SALE-1|05/01/20|100.50|50.50|1.01|50.00|5.00|100.50|6.01", "SALE-2|06/01/20|50.00|||50.00|5.00|50.00|5.00", "SALE-3|07/01/20|20.00|||20.00|8.00|20.00|8.00",
+            "TOTAL :||170.50|50.50|1.01|120.00|18.00|170.50|19.01", "||||||||",
+            "Dr Brown||||||||", "SALE-5|31/01/20|70.00|||70.00|7.00|70.00|7.00", "||||||||",
+            "G TOTAL :||240.50|50.50|1.01|190.00|25.00|240.50|26.01"), Grid(w.dg))
     End Sub
 End Class
