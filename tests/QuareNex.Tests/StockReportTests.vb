@@ -130,7 +130,9 @@ Public Class StockReportTests
                                                    "INSERT INTO saledetail (invno,pno1,batchno,quantity,freequantity,repqty) VALUES ('S4',101,'Z3',1,0,0)",
                                                    "INSERT INTO pack VALUES (2,'2020-02-15 00:00:00',20,0,'',1,0)",
                                                    "INSERT INTO packreturndetail VALUES (2,101,'Z3',2,0,50,100,'F',''),(3,101,'Z3',1,0,50,50,'F','')",
-                                                   "INSERT INTO pack VALUES (3,'2020-02-16 00:00:00',20,0,'',0,0)"}).ToArray())
+                                                   "INSERT INTO pack VALUES (3,'2020-02-16 00:00:00',20,0,'',0,0)",
+                                                   "INSERT INTO challan VALUES (4,'2020-03-01 00:00:00','CH4','2020-02-12 00:00:00',20,0,'',0)",
+                                                   "INSERT INTO challandetail VALUES (4,101,'Z3',2,0,0,0,40,80,'')"}).ToArray())
         Dim w = TestSupport.OpenReportWindow()
         Dim answers = New DialogAnswers().Dates("01/01/2020", "31/01/2020").Selection(Sub(f) DialogAnswers.TickRows(f.DataGridView1, "Zincovit"))
         w.StockLedgerProductToolStripMenuItem.PerformClick()
@@ -174,8 +176,9 @@ Public Class StockReportTests
         w.StockLedgerProductToolStripMenuItem.PerformClick()
         Assert.Equal(0, answers.Pending)
         Assert.Equal("10/02/2020|SALE-S4|Cash|Z3|0|0|0|0|1|0|0|1||33.0|||||", Row(w.dg, 2))
-        Assert.Equal("16/02/2020|PACK RT- 3|Cash|Z3|1|0|0|1|0|0|0|0|50.00|34.0|50.00||||", Row(w.dg, 3))
-        Assert.Equal("||GTotal:||1|0|0|1|1|0|0|1|||||||", Row(w.dg, 6))
+        Assert.Equal("12/02/2020|CH- 4|Cash|Z3|2|0|0|2|0|0|0|0|40.00|35.0|80.00||||", Row(w.dg, 3))
+        Assert.Equal("16/02/2020|PACK RT- 3|Cash|Z3|1|0|0|1|0|0|0|0|50.00|36.0|50.00||||", Row(w.dg, 4))
+        Assert.Equal("||GTotal:||3|0|0|3|1|0|0|1|||||||", Row(w.dg, 7))
     End Sub
 
     <Fact>
