@@ -170,7 +170,9 @@ Partial Friend Class pmsdisplayRNew
                 End If
 
             Case "FreezeGrid"
-                ' The caption, not the Tag, carries the freeze state between clicks.
+                ' The caption, not the Tag, carries the freeze state between clicks. With no
+                ' current cell, as in an empty grid, the click does nothing.
+                If dg.CurrentCell Is Nothing Then Exit Sub
                 If ToolItem.Text = "Unfreeze" Then
                     ToolItem.Text = "Freeze"
                     Dim colIndex As Integer = dg.CurrentCell.ColumnIndex
@@ -184,11 +186,12 @@ Partial Friend Class pmsdisplayRNew
                 End If
 
             Case "sortasc"
-                ' Sorts by the current cell's column. With no current cell this line throws, and
-                ' this handler has no error trap.
+                ' Sorts by the current cell's column. With no current cell there is nothing to sort by.
+                If dg.CurrentCell Is Nothing Then Exit Sub
                 dg.Sort(dg.Columns(dg.CurrentCell.ColumnIndex), System.ComponentModel.ListSortDirection.Ascending)
 
             Case "sortdesc"
+                If dg.CurrentCell Is Nothing Then Exit Sub
                 dg.Sort(dg.Columns(dg.CurrentCell.ColumnIndex), System.ComponentModel.ListSortDirection.Descending)
 
             Case "irow"

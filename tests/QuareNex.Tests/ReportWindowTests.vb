@@ -87,7 +87,11 @@ Public Class ReportWindowTests
 
     <Fact>
     Public Sub ToolbarSortsByTheCurrentColumnBothWays()
-        Dim w = AreaWindow()
+        TestSupport.NewDatabase()
+        Dim w = TestSupport.OpenReportWindow()
+        w.AscendingToolStripMenuItem.PerformClick()
+        w.DescendingToolStripMenuItem.PerformClick()
+        w = AreaWindow()
         w.dg.CurrentCell = w.dg(1, 0)
         w.AscendingToolStripMenuItem.PerformClick()
         Assert.Equal("||Beach|Hills|North|Total : 3", Column(w.dg, 1))
@@ -98,7 +102,11 @@ Public Class ReportWindowTests
 
     <Fact>
     Public Sub FreezeEditableAndSplitToggleAndUnfreezeFromToolbarAndPopup()
-        Dim w = AreaWindow()
+        TestSupport.NewDatabase()
+        Dim w = TestSupport.OpenReportWindow()
+        w.FreezeToolStripMenuItem.PerformClick()
+        Assert.Equal("Freeze", w.FreezeToolStripMenuItem.Text)
+        w = AreaWindow()
         w.dg.CurrentCell = w.dg(0, 1)
         w.FreezeToolStripMenuItem.PerformClick()
         Assert.True(w.dg.Columns(0).Frozen)
