@@ -247,7 +247,7 @@ Partial Friend Class pmsdisplayRNew
         ' Otherwise nothing is saved.
         If dg.Rows.Count > 0 Then
 
-            If dg.Item(0, 0).Value.ToString = "" Then
+            If dg.Item(0, 0).Value & "" = "" Then
                 MsgBox("Please Display Any Report First. !!", MsgBoxStyle.Information, "PMS")
                 Exit Sub
             End If
