@@ -169,10 +169,10 @@ Partial Public Class ReportEssNet
                 obcon.Dispose()
             Next irec
         End If
-        irow = SK_FrmCusparty.DataGridView1.Rows.Count - 1
-        For irec = 2 To SK_FrmCusparty.DataGridView1.Rows.Count - 1
-            If LTrim(RTrim(SK_FrmCusparty.DataGridView1.Rows(irec).Cells(11).Value)) = False Then
-                sqq = SK_FrmCusparty.DataGridView1.Rows(irec).Cells(10).Value
+        irow = dtMain.Rows.Count - 1
+        For irec = 0 To dtMain.Rows.Count - 1
+            If dtMain.Rows(irec)(10) & "" <> "" Then
+                sqq = dtMain.Rows(irec)(10)
                 If sqq <> sqq1 Then
                     If TSRNo > 0 Then
                         irow = irow + 1
@@ -180,31 +180,31 @@ Partial Public Class ReportEssNet
                     irow = irow + 1
                     TSRNo = 0
                 End If
-                sqq1 = SK_FrmCusparty.DataGridView1.Rows(irec).Cells(10).Value
+                sqq1 = dtMain.Rows(irec)(10)
                 TSRNo = TSRNo + 1
             End If
         Next irec
         TSRNo = 0
+        sqq1 = ""
         Dim irow1 As Integer = 2
-        For irec = 1 To irow
-            If LTrim(RTrim(SK_FrmCusparty.DataGridView1.Rows(irec).Cells(11).Value)) = False Or SK_FrmCusparty.DataGridView1.Rows(irec).Cells(0).Value = "20" Then
-                sqq = SK_FrmCusparty.DataGridView1.Rows(irec).Cells(10).Value
+        For irec = 0 To irow
+            If dtMain.Rows(irec)(10) & "" <> "" Then
+                sqq = dtMain.Rows(irec)(10)
                 irow1 = irec
-                SK_FrmCusparty.DataGridView1.Rows(irec).Cells(0).Value = 20
                 If sqq <> sqq1 Then
                     If TSRNo > 0 Then
                         dr = dtMain.NewRow
-                        dtMain.Rows.Add(dr)
-                        dr.Item(osql1) = irow1
+                        dtMain.Rows.InsertAt(dr, irow1)
                         irow1 = irow1 + 1
                     End If
-                    dr.Item(osql1) = irow1
+                    dr = dtMain.NewRow
+                    dtMain.Rows.InsertAt(dr, irow1)
                     dr(0) = sqq
-                    imarr.Add(dtMain.Rows.Count - 1 & ":" & "0" & ":" & "Y")
+                    imarr.Add(irow1 & ":" & "0" & ":" & "Y")
                     TSRNo = 0
                     irow1 = irow1 + 1
                 End If
-                sqq1 = dr(10)
+                sqq1 = sqq
                 TSRNo = TSRNo + 1
                 irec = irow1
             End If
